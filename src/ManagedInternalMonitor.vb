@@ -1,0 +1,104 @@
+Option Explicit On
+
+''' <summary>
+''' Represents InternalMonitor object and its values/behaviors
+''' </summary>
+Public Class ManagedInternalMonitor
+    Inherits ManagedObject
+    Implements IManagedInternalMonitor
+
+
+#Region "Properties"
+
+    ''' <summary>
+    ''' This id doubles as the MspObjectId of the monitor.
+    ''' </summary>
+    Public Property AgentId As Integer Implements IManagedInternalMonitor.AgentId
+
+    Public Property AlertAction As Integer Implements IManagedInternalMonitor.AlertAction
+
+    Public Property AlertMessage As String Implements IManagedInternalMonitor.AlertMessage
+
+    Public Property CheckAction As Integer Implements IManagedInternalMonitor.CheckAction
+
+    ''' <summary>
+    ''' The client, computer and location ids are independent values. Nothing in this class
+    ''' keeps them consistent with each other.
+    ''' </summary>
+    Public Property ClientId As Integer Implements IManagedInternalMonitor.ClientId
+
+    Public Property ComputerId As Integer Implements IManagedInternalMonitor.ComputerId
+
+    Public Property DataOut As String Implements IManagedInternalMonitor.DataOut
+
+    Public Property FailCount As Integer Implements IManagedInternalMonitor.FailCount
+
+    Public Property LocationId As Integer Implements IManagedInternalMonitor.LocationId
+
+    Public Property Name As String Implements IManagedInternalMonitor.Name
+
+    Public Property What As String Implements IManagedInternalMonitor.What
+
+    Public Property Where As String Implements IManagedInternalMonitor.Where
+
+#End Region
+
+#Region " Explicitly Implemented functions "
+
+    ''' <summary>
+    ''' The IMspObject id is AgentId, not a separate monitor id. Setting MspObjectId overwrites
+    ''' AgentId, so the two always match.
+    ''' </summary>
+    Public Property MspObjectId As Integer Implements IMspObject.MspObjectId
+        Get
+            Return AgentId
+        End Get
+        Set
+            AgentId = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The IMspObject name is the monitor Name, and both properties read and write the same
+    ''' value.
+    ''' </summary>
+    Public Property MspObjectName As String Implements IMspObject.MspObjectName
+        Get
+            Return Name
+        End Get
+        Set
+            Name = value
+        End Set
+    End Property
+
+    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IMspObject.RetrieveFromXml
+    End Sub
+
+    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IMspObject.StoreInXml
+    End Sub
+
+#Region "IFieldMap Functions"
+
+    ''' <summary>
+    ''' Field map prefix passed to the shared helpers, so lookups resolve against the names
+    ''' registered under "InternalMonitor".
+    ''' </summary>
+    Private Const FieldMapBase As String = "InternalMonitor"
+
+    Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IFieldMap.GetValueFromFieldMap
+        Return GetValueFromFieldMapForType(fieldMap, FieldMapBase, context, doComparerOverride)
+    End Function
+
+    Public Function GetStaticFieldMapNames() As List(Of String) Implements IFieldMap.GetStaticFieldMapNames
+        Return GetStaticFieldMapNamesForType(FieldMapBase)
+    End Function
+
+    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IFieldMap.GetFieldMapInformation
+        Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
+    End Function
+
+#End Region
+
+#End Region
+
+End Class

@@ -1,0 +1,46 @@
+Imports System.Xml
+Public Class ManagedSqlOpportunityRepository
+    Implements IManagedOpportunityRepository
+
+#Region "Privates"
+    Private _sqlRepository As IManagedSqlRepository
+
+    Private _context As IContext
+#End Region
+
+    Public Sub New(ByRef argSqlRepository As IManagedSqlRepository, ByRef context As IContext)
+        _sqlRepository = argSqlRepository
+        _context = context
+    End Sub
+
+    ''' <summary>
+    ''' Stores the whole opportunity as one XML document under an "Opportunity" root element. Status
+    ''' and ExternalId always start at 0. The new identifier is written back onto the argument and
+    ''' returned.
+    ''' </summary>
+    Public Function Create(argOpportunity As ManagedOpportunity) As Integer Implements IManagedOpportunityRepository.Create
+        Dim sql As String
+        Dim helper As New SqlHelper("Opportunities")
+        Dim xmlDoc As New XmlDocument()
+        Dim rootElement As XmlElement = xmlDoc.CreateElement("Opportunity")
+        xmlDoc.AppendChild(rootElement)
+        argOpportunity.StoreInXml(rootElement)
+
+        helper.AddQuickSetData("OpportunityData", xmlDoc.OuterXml)
+        helper.AddQuickSetData("OpportunityStatus", 0)
+        helper.AddQuickSetData("ExternalId", 0)
+        argOpportunity.OpportunityId = _sqlRepository.ExecuteInsertGetIdentifier(helper.BuildQuickInsertSqlStatment())
+
+        'log opportunity creation
+        sql = String.Format("INSERT IGNORE INTO PluginCalls" +
+                   "(" + "`PluginType`, `ID`, `Param1`, `Param2`, `Param3`, `Param4`" + ")" +
+               " VALUES (-655361, 0, {0}, 0, '', '');", argOpportunity.OpportunityId)
+        _sqlRepository.ExecuteInsertGetIdentifier(sql)
+
+        Return argOpportunity.OpportunityId
+    End Function
+
+    Public Function GetByOpportunityId(ID As Integer) As ManagedOpportunity Implements IManagedOpportunityRepository.GetByOpportunityId
+        Throw New NotImplementedException
+    End Function
+End Class

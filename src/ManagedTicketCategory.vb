@@ -1,0 +1,79 @@
+Imports System.Xml
+''' <summary>
+''' Category lookup object whose generic id and name map straight to Id and CategoryName.
+''' </summary>
+Public Class ManagedTicketCategory
+    Inherits ManagedObject
+    Implements IManagedObject
+    Implements IManagedTicketCategory
+
+    ''' <summary>
+    ''' Prefix shared by the three field-map lookups below, so a change here moves all of them
+    ''' together.
+    ''' </summary>
+    Private Const FieldMapBase As String = "TicketCategory"
+
+    Public Sub New()
+
+    End Sub
+
+#Region "IManagedObject"
+
+    ''' <summary>
+    ''' Pass-through to Id; both names read and write one value.
+    ''' </summary>
+    Public Property MspObjectId As Integer Implements IManagedObject.MspObjectId
+        Get
+            Return Id
+        End Get
+        Set(ByVal value As Integer)
+            Id = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Pass-through to CategoryName, which is the member that implements
+    ''' IManagedTicketCategory.Name.
+    ''' </summary>
+    Public Property MspObjectName As String Implements IManagedObject.MspObjectName
+        Get
+            Return CategoryName
+        End Get
+        Set(ByVal value As String)
+            CategoryName = value
+        End Set
+    End Property
+
+    Public Sub RetrieveFromXml(ByVal argXmlNode As XmlNode) Implements IManagedObject.RetrieveFromXml
+
+    End Sub
+
+    Public Sub StoreInXml(ByVal argXmlNode As XmlNode) Implements IManagedObject.StoreInXml
+
+    End Sub
+
+#End Region
+
+    Public Property Id As Integer Implements IManagedTicketCategory.Id
+    ''' <summary>
+    ''' Named CategoryName in the class but exposed as Name through IManagedTicketCategory, so
+    ''' callers holding the interface see Name.
+    ''' </summary>
+    Public Property CategoryName As String Implements IManagedTicketCategory.Name
+    Public Property Description As String Implements IManagedTicketCategory.Description
+
+#Region "IFieldMappedDataObject"
+    Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IFieldMappedDataObject.GetValueFromFieldMap
+        Return GetValueFromFieldMapForType(fieldMap, FieldMapBase, context, doComparerOverride)
+    End Function
+
+    Public Function GetStaticFieldMapNames() As List(Of String) Implements IFieldMappedDataObject.GetStaticFieldMapNames
+        Return GetStaticFieldMapNamesForType(FieldMapBase)
+    End Function
+
+    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IFieldMappedDataObject.GetFieldMapInformation
+        Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
+    End Function
+#End Region
+
+End Class

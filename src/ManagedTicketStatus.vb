@@ -1,0 +1,77 @@
+Imports System.Xml
+''' <summary>
+''' Status lookup entry whose generic id and name map straight to Id and Name.
+''' </summary>
+Public Class ManagedTicketStatus
+    Inherits ManagedObject
+    Implements IManagedObject
+    Implements IManagedTicketStatus
+
+    ''' <summary>
+    ''' Prefix passed to every field-map helper below. All three lookups on this type resolve
+    ''' under it, so a change here moves them together.
+    ''' </summary>
+    Private Const FieldMapBase As String = "TicketStatus"
+
+    Public Sub New()
+
+    End Sub
+
+#Region "IManagedObject"
+
+    ''' <summary>
+    ''' Pass-through to Id; both names share one value.
+    ''' </summary>
+    Public Property MspObjectId As Integer Implements IManagedObject.MspObjectId
+        Get
+            Return Id
+        End Get
+        Set(ByVal value As Integer)
+            Id = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Pass-through to Name, so setting either renames the status.
+    ''' </summary>
+    Public Property MspObjectName As String Implements IManagedObject.MspObjectName
+        Get
+            Return Name
+        End Get
+        Set(ByVal value As String)
+            Name = value
+        End Set
+    End Property
+
+    Public Sub RetrieveFromXml(ByVal argXmlNode As XmlNode) Implements IManagedObject.RetrieveFromXml
+
+    End Sub
+
+    Public Sub StoreInXml(ByVal argXmlNode As XmlNode) Implements IManagedObject.StoreInXml
+
+    End Sub
+
+
+#End Region
+
+    Public Property Id As Integer Implements IManagedTicketStatus.Id
+    Public Property Name As String Implements IManagedTicketStatus.Name
+
+#Region "IFieldMappedDataObject"
+    ''' <summary>
+    ''' Delegates to the base class with this type's prefix; context defaults to Nothing.
+    ''' </summary>
+    Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IFieldMappedDataObject.GetValueFromFieldMap
+        Return GetValueFromFieldMapForType(fieldMap, FieldMapBase, context, doComparerOverride)
+    End Function
+
+    Public Function GetStaticFieldMapNames() As List(Of String) Implements IFieldMappedDataObject.GetStaticFieldMapNames
+        Return GetStaticFieldMapNamesForType(FieldMapBase)
+    End Function
+
+    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IFieldMappedDataObject.GetFieldMapInformation
+        Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
+    End Function
+#End Region
+
+End Class

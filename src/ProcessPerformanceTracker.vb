@@ -1,0 +1,6 @@
+''' <summary>
+''' Has no members, so it carries no state or behaviour of its own.
+''' </summary>
+Public Class ProcessPerformanceTracker
+
+End Class
