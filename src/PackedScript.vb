@@ -314,7 +314,7 @@ Public Class PackedScript
                             Case 16
                                 Return "Encrypt " & Me.ParamTwo
                             Case 17
-                                Return "Encrypt " & Me.ParamTwo
+                                Return "Decrypt " & Me.ParamTwo
                             Case 18
                                 Return "Pipe Encode " & Me.ParamTwo
                             Case 19
@@ -322,7 +322,7 @@ Public Class PackedScript
                             Case 20
                                 Return "Encrypt V2 " & Me.ParamTwo
                             Case 21
-                                Return "Encrypt V2 " & Me.ParamTwo
+                                Return "Decrypt V2 " & Me.ParamTwo
                             Case 22
                                 Return "Find by Delimeter " & Me.ParamTwo
                             Case Else
@@ -330,7 +330,7 @@ Public Class PackedScript
                         End Select
 
                     Case FunctionIdentifiers.MatchGoto
-                        Return String.Format("Math On {0}", Me.ParamOne)
+                        Return String.Format("Match On {0}", Me.ParamOne)
                     Case FunctionIdentifiers.ScriptExitWithError
                         Return ""
                     Case FunctionIdentifiers.GenerateRandomPassword
@@ -1351,7 +1351,7 @@ Public Class PackedScript
             ' is no key.
             If _cdKey.Length < 5 Then Return ""
             For x As Integer = 1 To 10
-                encKey.AppendLine(_cdKey)
+                encKey.Append(_cdKey).Append(vbCrLf)
             Next
             Return encKey.ToString
         End Get
@@ -1401,6 +1401,8 @@ Public Class PackedScript
     ''' <remarks></remarks>
     Private Sub EnsureDataSetsHaveCorrectColumns()
         ' script table columns
+        If _scriptTable Is Nothing Then _scriptTable = _sciptDataSet.Tables.Add(ScriptTableName)
+        If _scriptStepsTable Is Nothing Then _scriptStepsTable = _sciptDataSet.Tables.Add(ScriptStepsTableName)
         If Not _scriptTable.Columns.Contains(ScriptTableExtradDataFields) Then
             ' Adds any column missing from data sets read from stored XML, so the property and
             ' step readers can rely on every column. Rows that already exist get DBNull in an
@@ -1939,6 +1941,40 @@ Public Class PackedScript
         ' _isEncrypted, and the two states are compared at the end.
         prevEncrypt = Me._isEncrypted
         licenseNode = licenseDoc.DocumentElement.FirstChild
+        ReadLicenseNodes(licenseNode)
+
+        ' ScriptData goes through the same decoder, so _isEncrypted now reflects this column
+        ' rather than the license column.
+        columnBytes = CType(argRow.Item("ScriptData"), Byte())
+        columnXml = RevertScriptEncodedColumn(System.Text.Encoding.ASCII.GetString(columnBytes))
+        ' A fresh DataSet replaces the old one and the two table fields are rebound by name.
+        ' Stored XML must therefore use the table names "Scripts" and "ScriptSteps".
+        Me._sciptDataSet = New DataSet
+        Using xmlStream As New StringReader(columnXml)
+            Me._sciptDataSet.ReadXml(xmlStream)
+        End Using
+        Me._scriptTable = _sciptDataSet.Tables(PackedScript.ScriptTableName)
+        Me._scriptStepsTable = _sciptDataSet.Tables(PackedScript.ScriptStepsTableName)
+        ' add global/necessary columns to define
+        EnsureDataSetsHaveCorrectColumns()
+
+        ' Integrity rules: both columns share one encryption state, the license GUID equals the
+        ' row GUID, and the row GUID equals the GUID inside the script data. Script data without a
+        ' ScriptGuid column has that column added as DBNull. It reads back as "" and fails the
+        ' last test unless the row GUID is also empty.
+        If Not prevEncrypt = _isEncrypted Then
+            integrityGood = False
+        ElseIf Not LicenseScriptGuid = ScriptGuid Then
+            integrityGood = False
+        ElseIf Not ScriptGuid = InternalScriptGuid Then
+            integrityGood = False
+        Else
+            integrityGood = True
+        End If
+        Return integrityGood
+    End Function
+
+    Private Sub ReadLicenseNodes(ByVal licenseNode As XmlNode)
         ' Unknown child elements are skipped and absent ones keep their current values, so license
         ' XML with extra or fewer nodes still loads.
         While (Not licenseNode Is Nothing)
@@ -1973,37 +2009,7 @@ Public Class PackedScript
             End Select
             licenseNode = licenseNode.NextSibling
         End While
-
-        ' ScriptData goes through the same decoder, so _isEncrypted now reflects this column
-        ' rather than the license column.
-        columnBytes = CType(argRow.Item("ScriptData"), Byte())
-        columnXml = RevertScriptEncodedColumn(System.Text.Encoding.ASCII.GetString(columnBytes))
-        ' A fresh DataSet replaces the old one and the two table fields are rebound by name.
-        ' Stored XML must therefore use the table names "Scripts" and "ScriptSteps".
-        Me._sciptDataSet = New DataSet
-        Using xmlStream As New StringReader(columnXml)
-            Me._sciptDataSet.ReadXml(xmlStream)
-        End Using
-        Me._scriptTable = _sciptDataSet.Tables(PackedScript.ScriptTableName)
-        Me._scriptStepsTable = _sciptDataSet.Tables(PackedScript.ScriptStepsTableName)
-        ' add global/necessary columns to define
-        EnsureDataSetsHaveCorrectColumns()
-
-        ' Integrity rules: both columns share one encryption state, the license GUID equals the
-        ' row GUID, and the row GUID equals the GUID inside the script data. Script data without a
-        ' ScriptGuid column has that column added as DBNull. It reads back as "" and fails the
-        ' last test unless the row GUID is also empty.
-        If Not prevEncrypt = _isEncrypted Then
-            integrityGood = False
-        ElseIf Not LicenseScriptGuid = ScriptGuid Then
-            integrityGood = False
-        ElseIf Not ScriptGuid = InternalScriptGuid Then
-            integrityGood = False
-        Else
-            integrityGood = True
-        End If
-        Return integrityGood
-    End Function
+    End Sub
 
     Public Function GetScriptStepTable() As DataTable
         Return _scriptStepsTable
@@ -2082,6 +2088,9 @@ Public Class PackedScript
             Select Case dataNode.Name
                 Case "ld"
                     parsedData = StringUtilities.GunzipString(dataNode.InnerText)
+                    Dim licenseDoc As New XmlDocument()
+                    licenseDoc.LoadXml(parsedData)
+                    ReadLicenseNodes(licenseDoc.DocumentElement.FirstChild)
                 ' The "sd" case replaces the whole data set and discards anything written into the
                 ' Scripts row before it.
                 Case "sd"
@@ -2092,6 +2101,7 @@ Public Class PackedScript
                     End Using
                     Me._scriptTable = _sciptDataSet.Tables(PackedScript.ScriptTableName)
                     Me._scriptStepsTable = _sciptDataSet.Tables(PackedScript.ScriptStepsTableName)
+                    EnsureDataSetsHaveCorrectColumns()
                 Case "si"
                     Me.ScriptId = CInt(dataNode.InnerText)
                 Case "fi"
@@ -2179,13 +2189,13 @@ Public Class PackedScript
             s.ParamThree = stepRow.Item(Me.ScriptStepsTableParamThree).ToString
             s.ParamFour = stepRow.Item(Me.ScriptStepsTableParamFour).ToString
             s.ParamFive = stepRow.Item(Me.ScriptStepsTableParamFive).ToString
-            s.SortOrder = CInt(stepRow.Item(Me.ScriptStepsTableParamSort))
+            s.SortOrder = If(IsDBNull(stepRow.Item(Me.ScriptStepsTableParamSort)), 0, CInt(stepRow.Item(Me.ScriptStepsTableParamSort)))
             ' Any nonzero Continue value counts as True.
-            s.ContinueOnFailure = CBool(stepRow.Item(Me.ScriptStepsTableParamContinue))
-            s.OsLimit = CInt(stepRow.Item(Me.ScriptStepsTableParamOsLimit))
+            s.ContinueOnFailure = If(IsDBNull(stepRow.Item(Me.ScriptStepsTableParamContinue)), False, CBool(stepRow.Item(Me.ScriptStepsTableParamContinue)))
+            s.OsLimit = If(IsDBNull(stepRow.Item(Me.ScriptStepsTableParamOsLimit)), 0, CInt(stepRow.Item(Me.ScriptStepsTableParamOsLimit)))
             ' Indentation is read with CInt, which throws on DBNull. GetIndentationValue returns 0
             ' in that case.
-            s.IndentationCount = CInt(stepRow.Item(Me.ScriptStepsTableIndentation))
+            s.IndentationCount = GetIndentationValue(stepRow)
             outSteps.Add(s)
         Next
         Return outSteps

@@ -157,12 +157,12 @@ Public Class ScriptFunctionResult
   ''' encoded; the code and flag are written raw.
   ''' </summary>
   Public Function PipeSerialize() As String
-    Return String.Format("1|{0}|{1}|{2}|{3}", CInt(Me.ResultCode), StringUtilities.EvvaLinStringEncode(Me.ResultIdentier), StringUtilities.EvvaLinStringEncode(Me.ResultData), Me.FailStepOnProblem)
+    Return String.Format("1|{0}|{1}|{2}|{3}|{4}", CInt(Me.ResultCode), StringUtilities.EvvaLinStringEncode(Me.ResultIdentier), StringUtilities.EvvaLinStringEncode(Me.ResultData), Me.FailStepOnProblem, Me.AdvanceScript)
   End Function
 
   ''' <summary>
   ''' Unknown version tags and version-1 strings with fewer than five fields leave this object
-  ''' unchanged, without error. AdvanceScript is not among the fields.
+  ''' unchanged, without error. AdvanceScript is the optional sixth field.
   ''' </summary>
   Public Sub PipeDeserialize(serializedString As String)
     ' Every '|' starts a new field, so fields 2 and 3 line up only when the encoded text
@@ -178,6 +178,7 @@ Public Class ScriptFunctionResult
           Me.ResultIdentier = StringUtilities.EvvaLinStringDecode(Fields(2))
           Me.ResultData = StringUtilities.EvvaLinStringDecode(Fields(3))
           Me.FailStepOnProblem = CBool(Fields(4))
+          If Fields.Length >= 6 Then Me.AdvanceScript = CBool(Fields(5))
         End If
 
     End Select

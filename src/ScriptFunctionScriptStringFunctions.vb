@@ -169,6 +169,6 @@ Public Class ScriptFunctionScriptStringFunctions
     Public Overrides Function DescribeScriptParameters(ByVal host As IScriptProcessingUnitHost,
                                                        ByVal scriptInstance As IScriptInstance,
                                                        ByVal scriptParameters As ScriptParameters) As String
-        Return StandardDescribeParameters(scriptParameters, "ValueOne", "Operator", "ValueTwo", "Variable")
+        Return StandardDescribeParameters(scriptParameters, "Operator", "ValueOne", "ValueTwo", "ValueThree", "Variable")
     End Function
 End Class

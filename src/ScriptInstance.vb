@@ -358,6 +358,7 @@ Public Class ScriptInstance
         Catch ex As Exception
 
         End Try
+        OnInstanceRestoreFromArchive()
     End Sub
 
     Public Sub ResetInstance()
@@ -422,14 +423,14 @@ Public Class ScriptInstance
                                 SetScriptVariableValue(variableName, Uri.UnescapeDataString(segments(1).Trim()), Nothing)
                             End If
                         Catch ex As Exception
-                            ProcessingUnit.Host.LogErrorMessage("Script Engine: add global variable error to subscript: " + ex.Message)
+                            If ProcessingUnit IsNot Nothing Then ProcessingUnit.Host.LogErrorMessage("Script Engine: add global variable error to subscript: " + ex.Message)
                         End Try
                     End If
                 End If
             Next
 
         Catch ex As Exception
-            ProcessingUnit.Host.LogErrorMessage("Script Engine: Error Loading Global Variables")
+            If ProcessingUnit IsNot Nothing Then ProcessingUnit.Host.LogErrorMessage("Script Engine: Error Loading Global Variables")
         End Try
 
     End Sub
@@ -622,7 +623,7 @@ Public Class ScriptInstance
                         ' Dollar signs are doubled so they are inserted literally rather than read
                         ' as Regex group references. The key is used as a case-insensitive
                         ' pattern. A failing replace leaves the text unchanged for that key.
-                        originalString = System.Text.RegularExpressions.Regex.Replace(originalString, key, _internalVariableDictionary.Item(key).ToString().Replace("$", "$$"), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                        originalString = System.Text.RegularExpressions.Regex.Replace(originalString, System.Text.RegularExpressions.Regex.Escape(key), _internalVariableDictionary.Item(key).ToString().Replace("$", "$$"), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                     Catch ex As Exception
 
                     End Try
@@ -633,7 +634,7 @@ Public Class ScriptInstance
 
                 If clowercased.Contains(key) Then
                     Try
-                        originalString = System.Text.RegularExpressions.Regex.Replace(originalString, key, _scriptVariableDictionary.Item(key).ToString().Replace("$", "$$"), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                        originalString = System.Text.RegularExpressions.Regex.Replace(originalString, System.Text.RegularExpressions.Regex.Escape(key), _scriptVariableDictionary.Item(key).ToString().Replace("$", "$$"), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
 
                     Catch ex As Exception
 
@@ -676,7 +677,7 @@ Public Class ScriptInstance
         If CurrentFunctionType = PackedScript.FunctionTypes.InitialCheck Then
             Dim l = CurrentScript.GetScriptStepsForFunctionType(PackedScript.FunctionTypes.InitialCheck)
             ' The InitialCheck block always runs only its first step. An empty block throws here.
-            CurrentStepInformation = l(0)
+            CurrentStepInformation = If(l.Count > 0, l(0), New PackedScript.ScriptStep With {.FunctionType = PackedScript.FunctionTypes.InitialCheck, .FunctionId = PackedScript.FunctionIdentifiers.InitialIfTrue})
         Else
             ' A missing step list or an index past the end finishes the script. The default next
             ' step is index + 1, and jumps change NextStepIndex.
@@ -1108,7 +1109,7 @@ Public Class ScriptInstance
 
             Return True
         Catch ex As Exception
-            ProcessingUnit.Host.LogErrorMessage("Script Engine: Error reverting script information from XML:" + ex.Message)
+            If ProcessingUnit IsNot Nothing Then ProcessingUnit.Host.LogErrorMessage("Script Engine: Error reverting script information from XML:" + ex.Message)
         End Try
         Return False
     End Function
@@ -1358,7 +1359,7 @@ Public Class ScriptInstance
 
             Return True
         Catch ex As Exception
-            ProcessingUnit.Host.LogErrorMessage("Script Engine: Error reverting script information from XML:" + ex.Message)
+            If ProcessingUnit IsNot Nothing Then ProcessingUnit.Host.LogErrorMessage("Script Engine: Error reverting script information from XML:" + ex.Message)
         End Try
         Return False
     End Function

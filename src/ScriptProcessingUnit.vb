@@ -27,6 +27,7 @@ Public Class ScriptProcessingUnit
   Private _finishedInstances As List(Of ScriptInstance)
   Private _finishedInstancesLockObject As Object = New Object
   Private _isPaused As Boolean
+  Private Shared _lastThreadId As Integer = 0
 
   ''' <summary>
   ''' Loads the various Function Classes from the various assemblies
@@ -39,7 +40,7 @@ Public Class ScriptProcessingUnit
       ' functions must live in this assembly or the entry assembly.
       If ScriptFunctionBase.NumberFunctions = 0 Then
         Dim parentClass As Type = GetType(ScriptFunctionBase)
-        Dim myAssembly = Me.GetType.Assembly
+        Dim myAssembly = GetType(ScriptFunctionBase).Assembly
         For Each typ In myAssembly.GetTypes
           ' Only public, concrete subclasses are created. Activator.CreateInstance needs a
           ' parameterless constructor, and if one is missing the exception escapes the
@@ -120,9 +121,11 @@ Public Class ScriptProcessingUnit
   ''' <remarks></remarks>
   Private Sub AddNewScriptInstance(newInstance As ScriptInstance)
     newInstance.AddScriptLogMessage(String.Format("Script: S{0} - Starting at Server Time: {1} {2}", newInstance.CurrentScript.ScriptId, DateTime.Now.ToLongDateString, DateTime.Now.ToLongTimeString))
+    If newInstance.ScriptTheadId = 0 Then newInstance.ScriptTheadId = Interlocked.Increment(_lastThreadId)
     SyncLock _newInstanceLockObject
       _newInstances.Add(newInstance)
     End SyncLock
+    _eventStartTask.Set()
   End Sub
 
   ''' <summary>
@@ -237,8 +240,8 @@ Public Class ScriptProcessingUnit
       For Each si In _allRunningInstances
         Try
           ' One file per thread id, overwritten each time. Thread 12 writes
-          ' %temp%\ScriptInstance_12.xml.
-          Dim fileMame = String.Format("%temp%\ScriptInstance_{0}.xml", si.ScriptTheadId)
+          ' ScriptInstance_12.xml in the temp folder.
+          Dim fileMame = Path.Combine(Path.GetTempPath(), String.Format("ScriptInstance_{0}.xml", si.ScriptTheadId))
           fileMame = Environment.ExpandEnvironmentVariables(fileMame)
           Using sw As StreamWriter = New StreamWriter(Environment.ExpandEnvironmentVariables(fileMame), False)
             sw.WriteLine(si.SerializeInstanceInformation)
@@ -332,38 +335,38 @@ Public Class ScriptProcessingUnit
     End Try
 
     ' Do we need to change the logging state?
-    If si.CurrentScriptLoggingState = ScriptInstance.LoggingState.Undefined Then
+    If si.CurrentScriptLoggingState = ScriptInstance.ScriptLoggingState.NotSet Then
       ' If the current state hasn't been establish, either set it to the state of the enable function or set it to disabled
       If isLoggingEnabled Then
         ' If it the default is to have it enabled, set the state to on
-        si.SetLoggingEnum(ScriptInstance.LoggingState.On)
+        si.SetLoggingEnum(ScriptInstance.ScriptLoggingState.LoggingOn)
       Else
         ' Otherwise set it to off and log that it was disabled
-        si.SetLoggingEnum(ScriptInstance.LoggingState.Off)
+        si.SetLoggingEnum(ScriptInstance.ScriptLoggingState.LoggingOff)
         ' The disabled notice is written only on a change of state, not on every step.
         si.AddScriptLogMessage("Script step logging has been disabled. Please set @ScriptEngineEnableLogger@ = True in your script to enable function logging.")
         Exit Sub
       End If
-    ElseIf si.CurrentScriptLoggingState = ScriptInstance.LoggingState.Off Then
+    ElseIf si.CurrentScriptLoggingState = ScriptInstance.ScriptLoggingState.LoggingOff Then
       If isLoggingEnabled Then
         ' If enabled, turn it on
-        si.SetLoggingEnum(ScriptInstance.LoggingState.On)
+        si.SetLoggingEnum(ScriptInstance.ScriptLoggingState.LoggingOn)
         si.AddScriptLogMessage("Script logging has been enabled.")
       Else
         ' Otherwise skip logging for now
         Exit Sub
       End If
-    ElseIf si.CurrentScriptLoggingState = ScriptInstance.LoggingState.On Then ' The current state is LoggingState.On so turn it off if requested to disable
+    ElseIf si.CurrentScriptLoggingState = ScriptInstance.ScriptLoggingState.LoggingOn Then ' The current state is LoggingState.On so turn it off if requested to disable
       If Not isLoggingEnabled Then
         ' If switching off, set the state to off and log that it was disabled
-        si.SetLoggingEnum(ScriptInstance.LoggingState.Off)
+        si.SetLoggingEnum(ScriptInstance.ScriptLoggingState.LoggingOff)
         si.AddScriptLogMessage("Script step logging has been disabled. Please set @ScriptEngineEnableLogger@ = True in your script to enable function logging.")
         Exit Sub
       End If
     End If
 
     ' Do we need to skip this portion of the line (multi-sub steps print out as one log line)
-    If si.CurrentFunctionType = PackedScript.FunctionTypes.InitialCheck OrElse si.CurrentScriptState = ScriptInstance.ScriptStates.None Then
+    If si.CurrentFunctionType = PackedScript.FunctionTypes.InitialCheck OrElse si.CurrentScriptState = ScriptInstance.ScriptStates.NewStep Then
       ' A check or a freshly loaded step clears the flag and is logged. Later passes over the
       ' same step log once, then stay quiet until the flag is cleared.
       si.LoggedStepContinuation = False
@@ -415,7 +418,7 @@ Public Class ScriptProcessingUnit
     ' If the step is still running asyncronously, don't actually run the script itself.
     If si.AsyncScriptStepResult Is Nothing Then
       ThreadSubTask = "Checking if NewStep"
-      If si.CurrentScriptState = ScriptInstance.ScriptStates.None Then
+      If si.CurrentScriptState = ScriptInstance.ScriptStates.NewStep Then
         ' Do pre-processing checks
         ' Failure by default
         Dim retValue = False
@@ -462,8 +465,8 @@ Public Class ScriptProcessingUnit
       Dim sf As ScriptFunctionBase = ScriptFunctionBase.GetScriptFunction(si.CurrentStepInformation.FunctionId)
       ' If no function object exists, fail the script
       If sf Is Nothing Then
-        si.FailScript()
-        Return False
+        si.CurrentScriptStateMessage = String.Format("Unknown function id {0}", si.CurrentStepInformation.FunctionId)
+        Return si.FailScript()
       Else
         ' Build up the parameters
         Dim mySPs As New ScriptParameters
@@ -590,11 +593,17 @@ Public Class ScriptProcessingUnit
           ' Basically we just want to get the next function to run
           If Not currentScript.IsFinished Then
             ' On each actuation, the script returns whether it's worth running again or not
+            Try
             If ActuateScriptInstance(currentScript) Then
               ' If it's still active (i.e. waiting to finish, see if the system is shutting down, and if not requeue additional actuations)
               If Not ShuttingDown Then EnqueueInstance(currentScript, False)
               ' Now, we won't requeue it, only for now it's finished.
             End If
+            Catch ex As Exception
+              currentScript.CurrentScriptStateMessage = ex.Message
+              currentScript.CurrentScriptState = ScriptInstance.ScriptStates.FinishedFailed
+              If _myHost IsNot Nothing Then _myHost.LogErrorMessage("Script Engine: step error - " & ex.Message)
+            End Try
           End If
           ThreadTask = "Checking for finished instances"
           ' Now, if the script is finished, remove it from the list of running instances
@@ -628,7 +637,7 @@ Public Class ScriptProcessingUnit
     ' or waiting one, is still in the list.
     Do
       Thread.Sleep(50)
-    Loop While _allRunningInstances.Count <> 0
+    Loop While _allRunningInstances.Count <> 0 OrElse _newInstances.Count <> 0
   End Sub
 
   Public Overrides Sub DumpCustomInformationToStringBuilder(ByVal sb As System.Text.StringBuilder)

@@ -128,8 +128,7 @@ Public Class ScriptTimeRecorder
     End Property
 
     ''' <summary>
-    ''' Only this constructor creates TimeRecords. After the parameterless one it is Nothing, and
-    ''' both pipe methods throw until a list is assigned.
+    ''' Both constructors start TimeRecords as an empty list.
     ''' </summary>
     Public Sub New(ByVal T As String, ByVal o As Integer, ByVal s As String, ByVal c As String, ByVal r As String)
         TicketID = T
@@ -141,7 +140,7 @@ Public Class ScriptTimeRecorder
     End Sub
 
     Public Sub New()
-
+        TimeRecords = New List(Of ITimeRecord)()
     End Sub
 
     ''' <summary>

@@ -1,4 +1,3 @@
-Imports EvvaLinInterfaces
 
 Public Class ScriptUtilities
     Public Const CURRENT_INVENTORY_SOFTWARE_THRESHOLD As Integer = 1200
