@@ -32,13 +32,14 @@ Friend Module ScriptKit
         Return True
     End Function
 
-    Friend Function Start(host As ScriptHost, ps As PackedScript, ByRef unit As ScriptProcessingUnit, Optional vars As Dictionary(Of String, String) = Nothing) As ScriptInstance
+    Friend Function Start(host As ScriptHost, ps As PackedScript, ByRef unit As ScriptProcessingUnit, Optional vars As Dictionary(Of String, String) = Nothing, Optional setup As Action(Of ScriptInstance) = Nothing) As ScriptInstance
         If unit Is Nothing Then unit = New ScriptProcessingUnit(host)
         ' After the first unit, which fills the registry from VelbeNor only when it is empty.
         ScriptFunctionBase.RegisterScriptFunctionInstance(New CallSubscriptStep())
         ScriptFunctionBase.RegisterScriptFunctionInstance(New ThrowingStep())
         Dim si As New ScriptInstance(ps)
         If vars IsNot Nothing Then si.SetVariables(vars)
+        If setup IsNot Nothing Then setup(si)
         unit.AddScriptInstance(si)
         Return si
     End Function
