@@ -5,6 +5,7 @@ Public Module EvvaLinNotifications
     ''' ones.
     ''' </summary>
     Public Enum EvvaLinNotificationsCodes
+        OBS_NONE = 0
         LogicExit = 8000
         InvalidOperation = 8001
     End Enum

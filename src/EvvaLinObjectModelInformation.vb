@@ -22,6 +22,7 @@ Public Class EvvaLinObjectModelInformation
         TypeAssigned
         TypeEquality
         TypeRole
+        UnkownType
     End Enum
 
     ''' <summary>

@@ -12,7 +12,7 @@ Public Class ManagedComputerDriveInformation
     Private _drives As List(Of IManagedComputerInventoryDrive)
     Private _OwnerComputer As ManagedComputer
 
-    <UsageInformation(ManagedObject.UsageInformationAttribute.Usage.Invisible)>
+    <UsageInformation(UsageInformationAttribute.Usage.Invisible)>
     Public Property OwnerComputer As ManagedComputer
         Get
             Return _OwnerComputer
@@ -85,7 +85,7 @@ Public Class ManagedComputerDriveInformation
         End Get
     End Property
 
-    <UsageInformation(ManagedObject.UsageInformationAttribute.Usage.Invisible)>
+    <UsageInformation(UsageInformationAttribute.Usage.Invisible)>
     <ContextAccessFunctions(
        "Computers",
        "GetAllInventoryDrives", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Drives"
@@ -308,7 +308,7 @@ Public Class ManagedComputerDriveInformation
 
 #End Region
 #Region " Implement IContextAware "
-    Public Property MspObjectId As Integer Implements IContextAware.MspObjectId
+    Public Property MspObjectId As Integer Implements IManagedObject.MspObjectId
         Get
             ' Derived from the owner computer on every read. The setter discards its value, so
             ' assigning MspObjectId has no effect.
@@ -318,7 +318,7 @@ Public Class ManagedComputerDriveInformation
         End Set
     End Property
 
-    Public Property MspObjectName As String Implements IContextAware.MspObjectName
+    Public Property MspObjectName As String Implements IManagedObject.MspObjectName
         Get
             ' Read from the owner computer each time. Assignments to MspObjectName are
             ' ignored.
@@ -328,10 +328,10 @@ Public Class ManagedComputerDriveInformation
         End Set
     End Property
 
-    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IPersistToXml.RetrieveFromXml
+    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
     End Sub
 
-    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IPersistToXml.StoreInXml
+    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
     End Sub
 #End Region
 
@@ -383,7 +383,7 @@ Public Class ManagedComputerService
 
 #End Region
 #Region " Implement IContextAware "
-    Public Property MspObjectId As Integer Implements IContextAware.MspObjectId
+    Public Property MspObjectId As Integer Implements IManagedObject.MspObjectId
         Get
             Return 0
         End Get
@@ -391,7 +391,7 @@ Public Class ManagedComputerService
         End Set
     End Property
 
-    Public Property MspObjectName As String Implements IContextAware.MspObjectName
+    Public Property MspObjectName As String Implements IManagedObject.MspObjectName
         Get
             Return ""
         End Get
@@ -399,10 +399,10 @@ Public Class ManagedComputerService
         End Set
     End Property
 
-    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IPersistToXml.RetrieveFromXml
+    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
     End Sub
 
-    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IPersistToXml.StoreInXml
+    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
     End Sub
 #End Region
 
@@ -461,7 +461,7 @@ Public Class ManagedComputerMemorySlot
 
 #End Region
 #Region " Implement IContextAware "
-    Public Property MspObjectId As Integer Implements IContextAware.MspObjectId
+    Public Property MspObjectId As Integer Implements IManagedObject.MspObjectId
         Get
             Return 0
         End Get
@@ -469,7 +469,7 @@ Public Class ManagedComputerMemorySlot
         End Set
     End Property
 
-    Public Property MspObjectName As String Implements IContextAware.MspObjectName
+    Public Property MspObjectName As String Implements IManagedObject.MspObjectName
         Get
             Return ""
         End Get
@@ -477,10 +477,10 @@ Public Class ManagedComputerMemorySlot
         End Set
     End Property
 
-    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IPersistToXml.RetrieveFromXml
+    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
     End Sub
 
-    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IPersistToXml.StoreInXml
+    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
     End Sub
 #End Region
 
@@ -526,7 +526,7 @@ Public Class ManagedComputerPrinter
 
 #End Region
 #Region " Implement IContextAware "
-    Public Property MspObjectId As Integer Implements IContextAware.MspObjectId
+    Public Property MspObjectId As Integer Implements IManagedObject.MspObjectId
         Get
             Return 0
         End Get
@@ -534,7 +534,7 @@ Public Class ManagedComputerPrinter
         End Set
     End Property
 
-    Public Property MspObjectName As String Implements IContextAware.MspObjectName
+    Public Property MspObjectName As String Implements IManagedObject.MspObjectName
         Get
             Return ""
         End Get
@@ -542,10 +542,10 @@ Public Class ManagedComputerPrinter
         End Set
     End Property
 
-    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IPersistToXml.RetrieveFromXml
+    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
     End Sub
 
-    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IPersistToXml.StoreInXml
+    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
     End Sub
 #End Region
 
@@ -592,7 +592,7 @@ Public Class ManagedComputerProcess
 
 #End Region
 #Region " Implement IContextAware "
-    Public Property MspObjectId As Integer Implements IContextAware.MspObjectId
+    Public Property MspObjectId As Integer Implements IManagedObject.MspObjectId
         Get
             Return 0
         End Get
@@ -600,7 +600,7 @@ Public Class ManagedComputerProcess
         End Set
     End Property
 
-    Public Property MspObjectName As String Implements IContextAware.MspObjectName
+    Public Property MspObjectName As String Implements IManagedObject.MspObjectName
         Get
             Return ""
         End Get
@@ -608,10 +608,10 @@ Public Class ManagedComputerProcess
         End Set
     End Property
 
-    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IPersistToXml.RetrieveFromXml
+    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
     End Sub
 
-    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IPersistToXml.StoreInXml
+    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
     End Sub
 #End Region
 
@@ -634,7 +634,7 @@ Public Class ManagedComputerMemorySlotInformation
         OwnerComputer = mc
     End Sub
 
-    <UsageInformation(ManagedObject.UsageInformationAttribute.Usage.Invisible)>
+    <UsageInformation(UsageInformationAttribute.Usage.Invisible)>
     Public Property OwnerComputer As ManagedComputer
         Get
             Return _OwnerComputer
@@ -644,7 +644,7 @@ Public Class ManagedComputerMemorySlotInformation
         End Set
     End Property
 
-    <UsageInformation(ManagedObject.UsageInformationAttribute.Usage.Invisible)>
+    <UsageInformation(UsageInformationAttribute.Usage.Invisible)>
     <ContextAccessFunctions(
       "Computers",
       "GetAllInventoryMemorySlots", ContextAccessFunctions.ContextCallData.ManagedObjectId, ""
@@ -754,7 +754,7 @@ Public Class ManagedComputerMemorySlotInformation
 
 #End Region
 #Region " Implement IContextAware "
-    Public Property MspObjectId As Integer Implements IContextAware.MspObjectId
+    Public Property MspObjectId As Integer Implements IManagedObject.MspObjectId
         Get
             ' Taken from the owner computer, so this throws if the class was built with
             ' Nothing. The setter ignores its value.
@@ -764,7 +764,7 @@ Public Class ManagedComputerMemorySlotInformation
         End Set
     End Property
 
-    Public Property MspObjectName As String Implements IContextAware.MspObjectName
+    Public Property MspObjectName As String Implements IManagedObject.MspObjectName
         Get
             Return OwnerComputer.Name
         End Get
@@ -772,10 +772,10 @@ Public Class ManagedComputerMemorySlotInformation
         End Set
     End Property
 
-    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IPersistToXml.RetrieveFromXml
+    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
     End Sub
 
-    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IPersistToXml.StoreInXml
+    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
     End Sub
 #End Region
 

@@ -7,4 +7,6 @@ Public Interface IManagedLocationRepository
     ''' </summary>
     Function GetAllClientLocations(argClientId As Integer) As List(Of IManagedLocation)
 
+    Function GetObjectModelLookupInformation(Optional doRefresh As Boolean = False) As Dictionary(Of String, EvvaLinObjectModelInformation)
+
 End Interface

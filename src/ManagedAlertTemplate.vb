@@ -83,18 +83,18 @@ Public Class ManagedAlertTemplate
 
   End Sub
 
-  Public Function GetValueFromFieldMap(ByVal fieldMap As String, Optional context As Interfaces.EvvaLinObjectModel.IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IManagedAlertTemplate.GetValueFromFieldMap
+  Public Function GetValueFromFieldMap(ByVal fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IManagedAlertTemplate.GetValueFromFieldMap
     Return GetValueFromFieldMapForType(fieldMap, FieldMapBase, context, doComparerOverride)
   End Function
   ''' <summary>
   ''' returns field map elements this object type can handle.
   ''' </summary>
 
-  Public Function GetStaticFieldMapNames() As List(Of String)
+  Public Function GetStaticFieldMapNames() As List(Of String) Implements IManagedAlertTemplate.GetStaticFieldMapNames
     Return GetStaticFieldMapNamesForType(FieldMapBase)
   End Function
 
-  Public Function GetFieldMapInformation(fieldMap As String, dataContext As Interfaces.EvvaLinObjectModel.IContext) As Interfaces.EvvaLinObjectModel.IFieldMapInformation Implements Interfaces.EvvaLinObjectModel.IEvvaLinObjectModel.GetFieldMapInformation
+  Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IManagedObject.GetFieldMapInformation
     Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
   End Function
 

@@ -9,8 +9,8 @@ Imports System.Xml
 ''' </summary>
 Public Class ManagedClient
     Inherits ManagedObject
-    Implements Interfaces.Common.IManagedObject
-    Implements Interfaces.Common.IManagedClient
+    Implements IManagedObject
+    Implements IManagedClient
 
     ''' <summary>
     ''' Type key passed to every field-map helper below; changing it changes which field-map names
@@ -49,7 +49,7 @@ Public Class ManagedClient
     ''' Element names here must match those tested in RetrieveFromXml, or a renamed field will not
     ''' survive a save and reload.
     ''' </summary>
-    Public Sub StoreInXml(argXmlNode As System.Xml.XmlNode)
+    Public Sub StoreInXml(argXmlNode As System.Xml.XmlNode) Implements IManagedObject.StoreInXml
         XmlHelper.ConditionalAddNameProperty(argXmlNode, "ClientId", ClientId)
         XmlHelper.ConditionalAddNameProperty(argXmlNode, "ExternalId", ExternalId)
         XmlHelper.ConditionalAddNameProperty(argXmlNode, "Guid", Guid)
@@ -79,7 +79,7 @@ Public Class ManagedClient
     ''' are skipped, and a missing element leaves its property unchanged. If an element repeats, the
     ''' last one wins.
     ''' </summary>
-    Public Sub RetrieveFromXml(argXmlNode As System.Xml.XmlNode)
+    Public Sub RetrieveFromXml(argXmlNode As System.Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
         Dim XmlNode As XmlNode = argXmlNode.FirstChild
         Do Until XmlNode Is Nothing
             ' Integer and Date properties take InnerText through implicit Visual Basic conversion,
@@ -114,18 +114,18 @@ Public Class ManagedClient
     ''' <summary>
     ''' The result is whatever the base helper returns for this field map under the "Client" prefix.
     ''' </summary>
-    Public Function GetValueFromFieldMap(fieldMap As String, Optional context As Interfaces.Common.IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object
+    Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IManagedObject.GetValueFromFieldMap
         Return GetValueFromFieldMapForType(fieldMap, FieldMapBase, context, doComparerOverride)
     End Function
 
     ''' <summary>
     ''' Lists the field-map names known for the "Client" prefix.
     ''' </summary>
-    Public Function GetStaticFieldMapNames() As List(Of String)
+    Public Function GetStaticFieldMapNames() As List(Of String) Implements IManagedObject.GetStaticFieldMapNames
         Return GetStaticFieldMapNamesForType(FieldMapBase)
     End Function
 
-    Public Function GetFieldMapInformation(fieldMap As String, dataContext As Interfaces.Mediator.IContext) As Interfaces.ScheduleEngine.IFieldMapInformation Implements Interfaces.Common.IManagedClient.GetFieldMapInformation
+    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IManagedClient.GetFieldMapInformation
         ' Passes Me so the returned information describes this client instance.
         Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
     End Function

@@ -624,7 +624,7 @@ Partial Public Class ManagedComputer
         End Set
     End Property
     <UsageInformationAttribute(UsageInformationAttribute.Usage.Invisible)>
-    <ContextAccessFunctions("Computers", "GetAllDetectedRoles", ContextAccessFunctions.ContextCallData.ManagedObjectId)>
+    <ContextAccessFunctions("Computers", "GetAllDetectedRoles", ContextAccessFunctions.ContextCallData.ManagedObjectId, "")>
     Public Property DetectedRoles() As IList(Of IManagedDetectedRole) Implements IManagedComputer.DetectedRoles
         Get
             Return _DetecedRoles
@@ -827,7 +827,7 @@ Partial Public Class ManagedComputer
     ''' skipped. A missing element leaves the current value in place, and a repeated element
     ''' overwrites the earlier one. Matching on element names is case-sensitive.
     ''' </summary>
-    Public Sub RetrieveFromXml(ByVal argXmlNode As XmlNode)
+    Public Sub RetrieveFromXml(ByVal argXmlNode As XmlNode) Implements IManagedComputer.RetrieveFromXml
         Dim propertyXmlNode As XmlNode = argXmlNode.FirstChild
         While (Not propertyXmlNode Is Nothing)
             If propertyXmlNode.Name = "ComputerId" Then
@@ -861,7 +861,7 @@ Partial Public Class ManagedComputer
     ''' This writes the same six fields that RetrieveFromXml reads. Adding a field to one method
     ''' without the other breaks the round trip.
     ''' </summary>
-    Public Sub StoreInXml(ByVal argXmlNode As XmlNode)
+    Public Sub StoreInXml(ByVal argXmlNode As XmlNode) Implements IManagedComputer.StoreInXml
         XmlHelper.ConditionalAddNameProperty(argXmlNode, "ComputerId", ComputerId)
         XmlHelper.ConditionalAddNameProperty(argXmlNode, "ClientId", ClientId)
         XmlHelper.ConditionalAddNameProperty(argXmlNode, "LocationId", LocationId)
@@ -877,7 +877,7 @@ Partial Public Class ManagedComputer
     ''' </summary>
     Const FieldMapBase As String = "Computer"
     Const FieldMapComputerEdf As String = FieldMapBase & ".Edf."
-    Public Function GetValueFromFieldMap(fieldMap As String, Optional ByVal context As IContext = Nothing, Optional ByVal doComparerOverride As Boolean = False) As Object
+    Public Function GetValueFromFieldMap(fieldMap As String, Optional ByVal context As IContext = Nothing, Optional ByVal doComparerOverride As Boolean = False) As Object Implements IManagedComputer.GetValueFromFieldMap
         ' Extra fields are addressed as "Computer.Edf." followed by the field GUID.
         ' "Computer.Edf.xyz" looks up GUID "xyz". Any other field map goes to the generic lookup
         ' for the "Computer" type.

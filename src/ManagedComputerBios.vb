@@ -7,7 +7,7 @@ Imports Interfaces
 ''' </summary>
 Public Class ManagedComputerBios
 	Inherits ManagedObject
-	Implements Interfaces.IManagedComputerInventoryBios
+	Implements IManagedComputerInventoryBios
 
 #Region "Class Data"
 
@@ -59,7 +59,7 @@ Public Class ManagedComputerBios
 #End Region
 
 #Region "Class Properites"
-	Public Property BiosVendor As String Implements Interfaces.IManagedComputerInventoryBios.BiosVendor
+	Public Property BiosVendor As String Implements IManagedComputerInventoryBios.BiosVendor
 		Get
 			Return _biosVendor
 		End Get
@@ -68,7 +68,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property BiosVersion As String Implements Interfaces.IManagedComputerInventoryBios.BiosVersion
+	Public Property BiosVersion As String Implements IManagedComputerInventoryBios.BiosVersion
 		Get
 			Return _biosVersion
 		End Get
@@ -77,7 +77,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property BiosDate As String Implements Interfaces.IManagedComputerInventoryBios.BiosDate
+	Public Property BiosDate As String Implements IManagedComputerInventoryBios.BiosDate
 		Get
 			Return _biosDate
 		End Get
@@ -86,7 +86,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property BiosSize As Integer? Implements Interfaces.IManagedComputerInventoryBios.BiosSize
+	Public Property BiosSize As Integer? Implements IManagedComputerInventoryBios.BiosSize
 		Get
 			Return _biosSize
 		End Get
@@ -95,7 +95,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property SysBiosVersion As Decimal? Implements Interfaces.IManagedComputerInventoryBios.SysBiosVersion
+	Public Property SysBiosVersion As Decimal? Implements IManagedComputerInventoryBios.SysBiosVersion
 		Get
 			Return _sysBiosVersion
 		End Get
@@ -104,7 +104,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property EmbCtlVersion As Decimal? Implements Interfaces.IManagedComputerInventoryBios.EmbCtlVersion
+	Public Property EmbCtlVersion As Decimal? Implements IManagedComputerInventoryBios.EmbCtlVersion
 		Get
 			Return _embCtlVersion
 		End Get
@@ -113,7 +113,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property SmbiosVersion As Decimal? Implements Interfaces.IManagedComputerInventoryBios.SmbiosVersion
+	Public Property SmbiosVersion As Decimal? Implements IManagedComputerInventoryBios.SmbiosVersion
 		Get
 			Return _smbiosVersion
 		End Get
@@ -122,7 +122,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property DmiVersion As Integer? Implements Interfaces.IManagedComputerInventoryBios.DmiVersion
+	Public Property DmiVersion As Integer? Implements IManagedComputerInventoryBios.DmiVersion
 		Get
 			Return _dmiVersion
 		End Get
@@ -131,7 +131,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property ACPISupport As Boolean? Implements Interfaces.IManagedComputerInventoryBios.ACPISupport
+	Public Property ACPISupport As Boolean? Implements IManagedComputerInventoryBios.ACPISupport
 		Get
 			Return _acpiSupport
 		End Get
@@ -140,7 +140,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property APMSupport As Boolean? Implements Interfaces.IManagedComputerInventoryBios.APMSupport
+	Public Property APMSupport As Boolean? Implements IManagedComputerInventoryBios.APMSupport
 		Get
 			Return _apmSupport
 		End Get
@@ -149,7 +149,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property AGPSupport As Boolean? Implements Interfaces.IManagedComputerInventoryBios.AGPSupport
+	Public Property AGPSupport As Boolean? Implements IManagedComputerInventoryBios.AGPSupport
 		Get
 			Return _agpSupport
 		End Get
@@ -158,7 +158,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property PCMCIASupport As Boolean? Implements Interfaces.IManagedComputerInventoryBios.PCMCIASupport
+	Public Property PCMCIASupport As Boolean? Implements IManagedComputerInventoryBios.PCMCIASupport
 		Get
 			Return _pcmciaSupport
 		End Get
@@ -167,7 +167,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property SmartBattery As Boolean? Implements Interfaces.IManagedComputerInventoryBios.SmartBattery
+	Public Property SmartBattery As Boolean? Implements IManagedComputerInventoryBios.SmartBattery
 		Get
 			Return _smartBattery
 		End Get
@@ -176,7 +176,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property UEFISupport As Boolean? Implements Interfaces.IManagedComputerInventoryBios.UEFISupport
+	Public Property UEFISupport As Boolean? Implements IManagedComputerInventoryBios.UEFISupport
 		Get
 			Return _uefiSupport
 		End Get
@@ -185,7 +185,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property USBLegacySupport As Boolean? Implements Interfaces.IManagedComputerInventoryBios.USBLegacySupport
+	Public Property USBLegacySupport As Boolean? Implements IManagedComputerInventoryBios.USBLegacySupport
 		Get
 			Return _usbLegacySupport
 		End Get
@@ -194,7 +194,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property PCISupport As Boolean? Implements Interfaces.IManagedComputerInventoryBios.PCISupport
+	Public Property PCISupport As Boolean? Implements IManagedComputerInventoryBios.PCISupport
 		Get
 			Return _pciSupport
 		End Get
@@ -203,7 +203,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property VLVESASupport As Boolean? Implements Interfaces.IManagedComputerInventoryBios.VLVESASupport
+	Public Property VLVESASupport As Boolean? Implements IManagedComputerInventoryBios.VLVESASupport
 		Get
 			Return _vlvesaSupport
 		End Get
@@ -212,7 +212,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property ESCDSupport As Boolean? Implements Interfaces.IManagedComputerInventoryBios.ESCDSupport
+	Public Property ESCDSupport As Boolean? Implements IManagedComputerInventoryBios.ESCDSupport
 		Get
 			Return _escdSupport
 		End Get
@@ -221,7 +221,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property NetBootSupport As Boolean? Implements Interfaces.IManagedComputerInventoryBios.NetBootSupport
+	Public Property NetBootSupport As Boolean? Implements IManagedComputerInventoryBios.NetBootSupport
 		Get
 			Return _netBootSupport
 		End Get
@@ -230,7 +230,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property I2OBootSupport As Boolean? Implements Interfaces.IManagedComputerInventoryBios.I2OBootSupport
+	Public Property I2OBootSupport As Boolean? Implements IManagedComputerInventoryBios.I2OBootSupport
 		Get
 			Return _i2oBootSupport
 		End Get
@@ -239,7 +239,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property IsVirtual As Boolean? Implements Interfaces.IManagedComputerInventoryBios.IsVirtual
+	Public Property IsVirtual As Boolean? Implements IManagedComputerInventoryBios.IsVirtual
 		Get
 			Return _isVirtual
 		End Get
@@ -248,7 +248,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property BiosCharacteristics As Long? Implements Interfaces.IManagedComputerInventoryBios.BiosCharacteristics
+	Public Property BiosCharacteristics As Long? Implements IManagedComputerInventoryBios.BiosCharacteristics
 		Get
 			Return _biosCharacteristics
 		End Get
@@ -257,7 +257,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property PowerOnReason As Integer? Implements Interfaces.IManagedComputerInventoryBios.PowerOnReason
+	Public Property PowerOnReason As Integer? Implements IManagedComputerInventoryBios.PowerOnReason
 		Get
 			Return _powerOnReason
 		End Get
@@ -266,7 +266,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property IsPortable As Boolean? Implements Interfaces.IManagedComputerInventoryBios.IsPortable
+	Public Property IsPortable As Boolean? Implements IManagedComputerInventoryBios.IsPortable
 		Get
 			Return _isPortable
 		End Get
@@ -275,7 +275,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property VmHost As String Implements Interfaces.IManagedComputerInventoryBios.VmHost
+	Public Property VmHost As String Implements IManagedComputerInventoryBios.VmHost
 		Get
 			Return _vmHost
 		End Get
@@ -284,7 +284,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property VmName As String Implements Interfaces.IManagedComputerInventoryBios.VmName
+	Public Property VmName As String Implements IManagedComputerInventoryBios.VmName
 		Get
 			Return _vmName
 		End Get
@@ -293,7 +293,7 @@ Public Class ManagedComputerBios
 		End Set
 	End Property
 
-	Public Property VmType As String Implements Interfaces.IManagedComputerInventoryBios.VmType
+	Public Property VmType As String Implements IManagedComputerInventoryBios.VmType
 		Get
 			Return _vmType
 		End Get
@@ -305,7 +305,7 @@ Public Class ManagedComputerBios
 	''' <summary>
 	''' Nothing until assigned. No other setter in this class touches it when a value changes.
 	''' </summary>
-	Public Property DateUpdated As DateTime? Implements Interfaces.IManagedComputerInventoryBios.DateUpdated
+	Public Property DateUpdated As DateTime? Implements IManagedComputerInventoryBios.DateUpdated
 		Get
 			Return _dateUpdated
 		End Get
@@ -322,15 +322,15 @@ Public Class ManagedComputerBios
 	''' Resolves fieldMap through the base-class helper with this type's base name; context and
 	''' doComparerOverride are passed on unchanged.
 	''' </summary>
-	Public Function GetValueFromFieldMap(fieldMap As String, Optional context As Interfaces.IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IManagedObject.GetValueFromFieldMap
+	Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IManagedObject.GetValueFromFieldMap
 		Return GetValueFromFieldMapForType(fieldMap, FieldMapBase, context, doComparerOverride)
 	End Function
 
-	Public Function GetStaticFieldMapNames() As System.Collections.Generic.List(Of String) Implements Interfaces.IManagedObject.GetStaticFieldMapNames
+	Public Function GetStaticFieldMapNames() As System.Collections.Generic.List(Of String) Implements IManagedObject.GetStaticFieldMapNames
 		Return GetStaticFieldMapNamesForType(FieldMapBase)
 	End Function
 
-	Public Function GetFieldMapInformation(fieldMap As String, dataContext As Interfaces.IContext) As Interfaces.IFieldMapInformation Implements Interfaces.IManagedObject.GetFieldMapInformation
+	Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IManagedObject.GetFieldMapInformation
 		Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
 	End Function
 

@@ -73,7 +73,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
-	Public Property AssetTag As String Implements Interfaces.IManagedComputerInventoryChassis.AssetTag
+	Public Property AssetTag As String Implements IManagedComputerInventoryChassis.AssetTag
 		Get
 			Return _assetTag
 		End Get
@@ -82,7 +82,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
-	Public Property ChassisLock As Integer? Implements Interfaces.IManagedComputerInventoryChassis.ChassisLock
+	Public Property ChassisLock As Integer? Implements IManagedComputerInventoryChassis.ChassisLock
 		Get
 			Return _chassisLock
 		End Get
@@ -96,7 +96,7 @@ Public Class ManagedComputerChassis
 	''' the two in step when the call changes.
 	''' </summary>
 	<ContextAccessFunctions("Computers", "GetAllInventoryChassis", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Chassis")>
-	Public Property ChassisType As String Implements Interfaces.IManagedComputerInventoryChassis.ChassisType
+	Public Property ChassisType As String Implements IManagedComputerInventoryChassis.ChassisType
 		Get
 			Return _chassisType
 		End Get
@@ -119,7 +119,7 @@ Public Class ManagedComputerChassis
 	''' Independent of OwnerComputer.ComputerId. MspObjectId reads the owner's id, not this one,
 	''' so the two can differ.
 	''' </summary>
-	Public Property ComputerId As Integer Implements Interfaces.IManagedComputerInventoryChassis.ComputerId
+	Public Property ComputerId As Integer Implements IManagedComputerInventoryChassis.ComputerId
 		Get
 			Return _computerId
 		End Get
@@ -128,7 +128,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
-	Public Property DateUpdated As DateTime? Implements Interfaces.IManagedComputerInventoryChassis.DateUpdated
+	Public Property DateUpdated As DateTime? Implements IManagedComputerInventoryChassis.DateUpdated
 		Get
 			Return _dateUpdated
 		End Get
@@ -137,7 +137,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
-	Public Property Family As String Implements Interfaces.IManagedComputerInventoryChassis.Family
+	Public Property Family As String Implements IManagedComputerInventoryChassis.Family
 		Get
 			Return _family
 		End Get
@@ -146,7 +146,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
-	Public Property HeightUnits As Integer? Implements Interfaces.IManagedComputerInventoryChassis.HeightUnits
+	Public Property HeightUnits As Integer? Implements IManagedComputerInventoryChassis.HeightUnits
 		Get
 			Return _heightUnits
 		End Get
@@ -155,7 +155,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
-	Public Property Manufacturer As String Implements Interfaces.IManagedComputerInventoryChassis.Manufacturer
+	Public Property Manufacturer As String Implements IManagedComputerInventoryChassis.Manufacturer
 		Get
 			Return _manufacturer
 		End Get
@@ -164,7 +164,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
-	Public Property MbManufacturer As String Implements Interfaces.IManagedComputerInventoryChassis.MbManufacturer
+	Public Property MbManufacturer As String Implements IManagedComputerInventoryChassis.MbManufacturer
 		Get
 			Return _mbManufacturer
 		End Get
@@ -173,7 +173,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
-	Public Property MbProduct As String Implements Interfaces.IManagedComputerInventoryChassis.MbProduct
+	Public Property MbProduct As String Implements IManagedComputerInventoryChassis.MbProduct
 		Get
 			Return _mbProduct
 		End Get
@@ -182,7 +182,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
-	Public Property MbSerialNumber As String Implements Interfaces.IManagedComputerInventoryChassis.MbSerialNumber
+	Public Property MbSerialNumber As String Implements IManagedComputerInventoryChassis.MbSerialNumber
 		Get
 			Return _mbSerialNumber
 		End Get
@@ -191,7 +191,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
-	Public Property MbVersion As String Implements Interfaces.IManagedComputerInventoryChassis.MbVersion
+	Public Property MbVersion As String Implements IManagedComputerInventoryChassis.MbVersion
 		Get
 			Return _mbVersion
 		End Get
@@ -200,7 +200,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
-	Public Property PowerSupplyBootState As Integer? Implements Interfaces.IManagedComputerInventoryChassis.PowerSupplyBootState
+	Public Property PowerSupplyBootState As Integer? Implements IManagedComputerInventoryChassis.PowerSupplyBootState
 		Get
 			Return _powerSupplyBootState
 		End Get
@@ -209,7 +209,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
-	Public Property ProductName As String Implements Interfaces.IManagedComputerInventoryChassis.ProductName
+	Public Property ProductName As String Implements IManagedComputerInventoryChassis.ProductName
 		Get
 			Return _productName
 		End Get
@@ -218,7 +218,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
-	Public Property SerialNumber As String Implements Interfaces.IManagedComputerInventoryChassis.SerialNumber
+	Public Property SerialNumber As String Implements IManagedComputerInventoryChassis.SerialNumber
 		Get
 			Return _serialNumber
 		End Get
@@ -227,7 +227,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
-	Public Property SkuNumber As String Implements Interfaces.IManagedComputerInventoryChassis.SkuNumber
+	Public Property SkuNumber As String Implements IManagedComputerInventoryChassis.SkuNumber
 		Get
 			Return _skuNumber
 		End Get
@@ -236,7 +236,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
-	Public Property SystemBootState As Integer? Implements Interfaces.IManagedComputerInventoryChassis.SystemBootState
+	Public Property SystemBootState As Integer? Implements IManagedComputerInventoryChassis.SystemBootState
 		Get
 			Return _systemBootState
 		End Get
@@ -245,7 +245,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
-	Public Property ThermalBootState As Integer? Implements Interfaces.IManagedComputerInventoryChassis.ThermalBootState
+	Public Property ThermalBootState As Integer? Implements IManagedComputerInventoryChassis.ThermalBootState
 		Get
 			Return _thermalBootState
 		End Get
@@ -254,7 +254,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
-	Public Property Uuid As String Implements Interfaces.IManagedComputerInventoryChassis.Uuid
+	Public Property Uuid As String Implements IManagedComputerInventoryChassis.Uuid
 		Get
 			Return _uuid
 		End Get
@@ -263,7 +263,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
-	Public Property Version As String Implements Interfaces.IManagedComputerInventoryChassis.Version
+	Public Property Version As String Implements IManagedComputerInventoryChassis.Version
 		Get
 			Return _version
 		End Get
@@ -276,15 +276,15 @@ Public Class ManagedComputerChassis
 #End Region
 
 #Region "Field Maps"
-	Public Function GetValueFromFieldMap(fieldMap As String, Optional context As Interfaces.IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IManagedObject.GetValueFromFieldMap
+	Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IManagedObject.GetValueFromFieldMap
 		Return GetValueFromFieldMapForType(fieldMap, FieldMapBase, context, doComparerOverride)
 	End Function
 
-	Public Function GetStaticFieldMapNames() As System.Collections.Generic.List(Of String) Implements Interfaces.IManagedObject.GetStaticFieldMapNames
+	Public Function GetStaticFieldMapNames() As System.Collections.Generic.List(Of String) Implements IManagedObject.GetStaticFieldMapNames
 		Return GetStaticFieldMapNamesForType(FieldMapBase)
 	End Function
 
-	Public Function GetFieldMapInformation(fieldMap As String, dataContext As Interfaces.IContext) As Interfaces.IFieldMapInformation Implements Interfaces.IManagedObject.GetFieldMapInformation
+	Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IManagedObject.GetFieldMapInformation
 		Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
 	End Function
 

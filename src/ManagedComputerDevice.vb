@@ -6,7 +6,7 @@ Imports Interfaces
 ''' </summary>
 Public Class ManagedComputerDevice
 	Inherits ManagedObject
-	Implements Interfaces.IManagedComptuerDevice
+	Implements IManagedComptuerDevice
 
 #Region "Class Data"
 
@@ -112,15 +112,15 @@ Public Class ManagedComputerDevice
 #End Region
 
 #Region "Field Maps"
-	Public Function GetValueFromFieldMap(fieldMap As String, Optional context As Interfaces.IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IManagedObject.GetValueFromFieldMap
+	Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IManagedObject.GetValueFromFieldMap
 		Return GetValueFromFieldMapForType(fieldMap, FieldMapBase, context, doComparerOverride)
 	End Function
 
-	Public Function GetStaticFieldMapNames() As System.Collections.Generic.List(Of String) Implements Interfaces.IManagedObject.GetStaticFieldMapNames
+	Public Function GetStaticFieldMapNames() As System.Collections.Generic.List(Of String) Implements IManagedObject.GetStaticFieldMapNames
 		Return GetStaticFieldMapNamesForType(FieldMapBase)
 	End Function
 
-	Public Function GetFieldMapInformation(fieldMap As String, dataContext As Interfaces.IContext) As Interfaces.IFieldMapInformation Implements Interfaces.IManagedObject.GetFieldMapInformation
+	Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IManagedObject.GetFieldMapInformation
 		Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
 	End Function
 

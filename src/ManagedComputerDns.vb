@@ -6,7 +6,7 @@ Imports Interfaces
 ''' </summary>
 Public Class ManagedComputerDns
 	Inherits ManagedObject
-	Implements Interfaces.IManagedComputerInventoryDns
+	Implements IManagedComputerInventoryDns
 
 #Region "Class Data"
 
@@ -29,7 +29,7 @@ Public Class ManagedComputerDns
 
 #Region "Class Properites"
 
-	Public Property Hostname As String Implements Interfaces.IManagedComputerInventoryDns.Hostname
+	Public Property Hostname As String Implements IManagedComputerInventoryDns.Hostname
 		Get
 			Return _hostname
 		End Get
@@ -38,7 +38,7 @@ Public Class ManagedComputerDns
 		End Set
 	End Property
 
-	Public Property SearchServerOrder As List(Of String) Implements Interfaces.IManagedComputerInventoryDns.SearchServerOrder
+	Public Property SearchServerOrder As List(Of String) Implements IManagedComputerInventoryDns.SearchServerOrder
 		Get
 			Return _searchServerOrder
 		End Get
@@ -47,7 +47,7 @@ Public Class ManagedComputerDns
 		End Set
 	End Property
 
-	Public Property Suffix As String Implements Interfaces.IManagedComputerInventoryDns.Suffix
+	Public Property Suffix As String Implements IManagedComputerInventoryDns.Suffix
 		Get
 			Return _suffix
 		End Get
@@ -60,15 +60,15 @@ Public Class ManagedComputerDns
 #End Region
 
 #Region "Field Maps"
-	Public Function GetValueFromFieldMap(fieldMap As String, Optional context As Interfaces.IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IManagedObject.GetValueFromFieldMap
+	Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IManagedObject.GetValueFromFieldMap
 		Return GetValueFromFieldMapForType(fieldMap, FieldMapBase, context, doComparerOverride)
 	End Function
 
-	Public Function GetStaticFieldMapNames() As System.Collections.Generic.List(Of String) Implements Interfaces.IManagedObject.GetStaticFieldMapNames
+	Public Function GetStaticFieldMapNames() As System.Collections.Generic.List(Of String) Implements IManagedObject.GetStaticFieldMapNames
 		Return GetStaticFieldMapNamesForType(FieldMapBase)
 	End Function
 
-	Public Function GetFieldMapInformation(fieldMap As String, dataContext As Interfaces.IContext) As Interfaces.IFieldMapInformation Implements Interfaces.IManagedObject.GetFieldMapInformation
+	Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IManagedObject.GetFieldMapInformation
 		Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
 	End Function
 

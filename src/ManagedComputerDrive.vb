@@ -47,16 +47,16 @@ Public Class ManagedComputerDrive
     ''' passed through unchanged.
     ''' </summary>
     Public Overloads Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object _
-           Implements IExportableDataModelSource.GetValueFromFieldMap
+           Implements IManagedObject.GetValueFromFieldMap
 
         Return GetValueFromFieldMapForType(fieldMap, FieldMapBase, context, doComparerOverride)
     End Function
 
-    Public Function GetStaticFieldMapNames() As List(Of String) Implements IExportableDataModelSource.GetStaticFieldMapNames
+    Public Function GetStaticFieldMapNames() As List(Of String) Implements IManagedObject.GetStaticFieldMapNames
         Return GetStaticFieldMapNamesForType(FieldMapBase)
     End Function
 
-    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IExportableDataModelSource.GetFieldMapInformation
+    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IManagedObject.GetFieldMapInformation
         Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
     End Function
 
@@ -91,11 +91,11 @@ Public Class ManagedComputerDrive
 
 #End Region
 
-    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IXmlSerializable.RetrieveFromXml
+    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
 
     End Sub
 
-    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IXmlSerializable.StoreInXml
+    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
 
     End Sub
 

@@ -33,7 +33,7 @@ Public Class ManagedComputerNetworkCard
     Public Function GetStaticFieldMapNames() As List(Of String) Implements IManagedObject.GetStaticFieldMapNames
         Return GetStaticFieldMapNamesForType(FieldMapBase)
     End Function
-    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IFieldMapSource.GetFieldMapInformation
+    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IManagedObject.GetFieldMapInformation
         Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
     End Function
 
@@ -41,7 +41,7 @@ Public Class ManagedComputerNetworkCard
     ''' <summary>
     ''' Always reads 0 and the setter discards the value, so no card carries its own identity.
     ''' </summary>
-    Public Property MspObjectId As Integer Implements IMspObject.MspObjectId
+    Public Property MspObjectId As Integer Implements IManagedObject.MspObjectId
         Get
             Return Nothing
         End Get
@@ -49,7 +49,7 @@ Public Class ManagedComputerNetworkCard
 
         End Set
     End Property
-    Public Property MspObjectName As String Implements IMspObject.MspObjectName
+    Public Property MspObjectName As String Implements IManagedObject.MspObjectName
         Get
             Return ""
         End Get
@@ -60,10 +60,10 @@ Public Class ManagedComputerNetworkCard
     ''' <summary>
     ''' Nothing is read or written here, so an XML round trip keeps none of the card's properties.
     ''' </summary>
-    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IMspObject.RetrieveFromXml
+    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
         ' Do nothing
     End Sub
-    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IMspObject.StoreInXml
+    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
         ' Do nothing
     End Sub
 #End Region

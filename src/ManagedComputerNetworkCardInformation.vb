@@ -25,7 +25,7 @@ Public Class ManagedComputerNetworkCardInformation
  End Sub
 
  <ContextAccessFunctions("Computers", "GetAllInventoryNetworkCards", ContextAccessFunctions.ContextCallData.ManagedObjectId, "NetworkCards")>
- Public ReadOnly Property NetworkActiveCount As Integer?
+ Public ReadOnly Property NetworkActiveCount As Integer? Implements IManagedComputerNetworkCardInformation.NetworkActiveCount
   Get
 
    If NetworkCards Is Nothing Then
@@ -49,7 +49,7 @@ Public Class ManagedComputerNetworkCardInformation
 
  <UsageInformation(UsageInformationAttribute.Usage.Invisible)>
  <ContextAccessFunctions("Computers", "GetAllInventoryNetworkCards", ContextAccessFunctions.ContextCallData.ManagedObjectId, "")>
- Public Property NetworkCards As IList(Of IManagedComputerNetworkCard)
+ Public Property NetworkCards As IList(Of IManagedComputerNetworkCard) Implements IManagedComputerNetworkCardInformation.NetworkCards
   Get
    Return _NetworkCards
   End Get
@@ -60,7 +60,7 @@ Public Class ManagedComputerNetworkCardInformation
  Private _NetworkCards As IList(Of IManagedComputerNetworkCard)
 
  <ContextAccessFunctions("Computers", "GetAllInventoryNetworkCards", ContextAccessFunctions.ContextCallData.ManagedObjectId, "NetworkCards")>
- Public ReadOnly Property NetworkCount As Integer?
+ Public ReadOnly Property NetworkCount As Integer? Implements IManagedComputerNetworkCardInformation.NetworkCount
   Get
    If NetworkCards Is Nothing Then
     Return Nothing
@@ -83,7 +83,7 @@ Public Class ManagedComputerNetworkCardInformation
  End Property
 
  <ContextAccessFunctions("Computers", "GetAllInventoryNetworkCards", ContextAccessFunctions.ContextCallData.ManagedObjectId, "NetworkCards")>
- Public ReadOnly Property NetworkWifiCount As Integer?
+ Public ReadOnly Property NetworkWifiCount As Integer? Implements IManagedComputerNetworkCardInformation.NetworkWifiCount
   Get
    If NetworkCards Is Nothing Then
     Return Nothing
@@ -105,7 +105,7 @@ Public Class ManagedComputerNetworkCardInformation
  End Property
 
  <ContextAccessFunctions("Computers", "GetAllInventoryNetworkCards", ContextAccessFunctions.ContextCallData.ManagedObjectId, "NetworkCards")>
- Public ReadOnly Property NetworkWiredCount As Integer?
+ Public ReadOnly Property NetworkWiredCount As Integer? Implements IManagedComputerNetworkCardInformation.NetworkWiredCount
   Get
    If NetworkCards Is Nothing Then
     Return Nothing
@@ -133,16 +133,16 @@ Public Class ManagedComputerNetworkCardInformation
 
  Public Function GetValueFromFieldMap(fieldMap As String,
                                      Optional ByVal context As IContext = Nothing,
-                                     Optional ByVal doComparerOverride As Boolean = False) As Object
+                                     Optional ByVal doComparerOverride As Boolean = False) As Object Implements IManagedObject.GetValueFromFieldMap
   Return MyBase.GetValueFromFieldMapForType(fieldMap, ManagedComputerNetworkCardInformation.FieldMapBase, context, doComparerOverride)
  End Function
 
- Public Shadows Function GetStaticFieldMapNames() As List(Of String)
+ Public Shadows Function GetStaticFieldMapNames() As List(Of String) Implements IManagedObject.GetStaticFieldMapNames
   Return MyBase.GetStaticFieldMapNamesForType(ManagedComputerNetworkCardInformation.FieldMapBase)
  End Function
 
  Public Shadows Function GetFieldMapInformation(fieldMap As String,
-                                                dataContext As IContext) As IFieldMapInformation
+                                                dataContext As IContext) As IFieldMapInformation Implements IManagedObject.GetFieldMapInformation
   Return MyBase.GetFieldMapInformationForType(fieldMap, dataContext,
                                               ManagedComputerNetworkCardInformation.FieldMapBase,
                                               Me)

@@ -13,14 +13,14 @@ Public Class ManagedComputerProcessor
     ''' Integer is not nullable, so "= Nothing" starts it at 0 rather than at a missing value;
     ''' ProcessorHandle behaves the same.
     ''' </summary>
-    Public Property ComputerId() As Integer = Nothing Implements ComputerMan.IComputerProcessor.ComputerId
+    Public Property ComputerId() As Integer = Nothing Implements IManagedComputerInventoryProcessor.ComputerId
     ''' <summary>
     ''' Left Nothing when unknown; ProcessorCores on the information object counts a Nothing here as
     ''' 0 cores.
     ''' </summary>
-    Public Property Cores() As Integer? = Nothing Implements ComputerMan.IComputerProcessor.Cores, IManagedComputerInventoryProcessor.Cores
-    Public Property DateUpdated() As Date? = Nothing Implements ComputerMan.IComputerProcessor.DateUpdated
-    Public Property Family() As String = Nothing Implements ComputerMan.IComputerProcessor.Family
+    Public Property Cores() As Integer? = Nothing Implements IManagedComputerInventoryProcessor.Cores
+    Public Property DateUpdated() As Date? = Nothing Implements IManagedComputerInventoryProcessor.DateUpdated
+    Public Property Family() As String = Nothing Implements IManagedComputerInventoryProcessor.Family
     ''' <summary>
     ''' Always reads Nothing and ignores assignments, so a caller cannot tell an unknown value from
     ''' an unset one.
@@ -34,16 +34,16 @@ Public Class ManagedComputerProcessor
         End Get
     End Property
 
-    Public Property HasPowerControl() As Boolean? = Nothing Implements ComputerMan.IComputerProcessor.HasPowerControl
-    Public Property Is64Bit() As Boolean? = Nothing Implements ComputerMan.IComputerProcessor.Is64Bit
-    Public Property IsDep() As Boolean? = Nothing Implements ComputerMan.IComputerProcessor.IsDep
-    Public Property IsEnabled() As Boolean? = Nothing Implements ComputerMan.IComputerProcessor.IsEnabled
-    Public Property IsVirtual() As Boolean? = Nothing Implements ComputerMan.IComputerProcessor.IsVirtual
+    Public Property HasPowerControl() As Boolean? = Nothing Implements IManagedComputerInventoryProcessor.HasPowerControl
+    Public Property Is64Bit() As Boolean? = Nothing Implements IManagedComputerInventoryProcessor.Is64Bit
+    Public Property IsDep() As Boolean? = Nothing Implements IManagedComputerInventoryProcessor.IsDep
+    Public Property IsEnabled() As Boolean? = Nothing Implements IManagedComputerInventoryProcessor.IsEnabled
+    Public Property IsVirtual() As Boolean? = Nothing Implements IManagedComputerInventoryProcessor.IsVirtual
     ''' <summary>
     ''' Like HadHardwareThreading, every read gives Nothing whatever was assigned; only L2Cache and
     ''' L3Cache hold values.
     ''' </summary>
-    Public Property L1Cache() As Integer? Implements ComputerMan.IComputerProcessor.L1Cache, IManagedComputerInventoryProcessor.L1Cache
+    Public Property L1Cache() As Integer? Implements IManagedComputerInventoryProcessor.L1Cache
         Set(value As Integer?)
             ' Do nothing
         End Set
@@ -51,20 +51,20 @@ Public Class ManagedComputerProcessor
             Return Nothing
         End Get
     End Property
-    Public Property L2Cache() As Integer? = Nothing Implements ComputerMan.IComputerProcessor.L2Cache
-    Public Property L3Cache() As Integer? = Nothing Implements ComputerMan.IComputerProcessor.L3Cache
-    Public Property Manufacturer() As String = Nothing Implements ComputerMan.IComputerProcessor.Manufacturer
-    Public Property Name() As String = Nothing Implements ComputerMan.IComputerProcessor.Name
-    Public Property PartNumber() As String = Nothing Implements ComputerMan.IComputerProcessor.PartNumber
-    Public Property ProcessorHandle() As Integer = Nothing Implements ComputerMan.IComputerProcessor.ProcessorHandle
-    Public Property SerialNumber() As String = Nothing Implements ComputerMan.IComputerProcessor.SerialNumber
-    Public Property Socket() As String = Nothing Implements ComputerMan.IComputerProcessor.Socket
+    Public Property L2Cache() As Integer? = Nothing Implements IManagedComputerInventoryProcessor.L2Cache
+    Public Property L3Cache() As Integer? = Nothing Implements IManagedComputerInventoryProcessor.L3Cache
+    Public Property Manufacturer() As String = Nothing Implements IManagedComputerInventoryProcessor.Manufacturer
+    Public Property Name() As String = Nothing Implements IManagedComputerInventoryProcessor.Name
+    Public Property PartNumber() As String = Nothing Implements IManagedComputerInventoryProcessor.PartNumber
+    Public Property ProcessorHandle() As Integer = Nothing Implements IManagedComputerInventoryProcessor.ProcessorHandle
+    Public Property SerialNumber() As String = Nothing Implements IManagedComputerInventoryProcessor.SerialNumber
+    Public Property Socket() As String = Nothing Implements IManagedComputerInventoryProcessor.Socket
     ''' <summary>
     ''' ProcessorSpeed reports only the first processor's Speed, so a Nothing here makes that
     ''' summary Nothing too.
     ''' </summary>
-    Public Property Speed() As Integer? = Nothing Implements ComputerMan.IComputerProcessor.Speed, IManagedComputerInventoryProcessor.Speed
-    Public Property Threads() As Integer? = Nothing Implements ComputerMan.IComputerProcessor.Threads
+    Public Property Speed() As Integer? = Nothing Implements IManagedComputerInventoryProcessor.Speed
+    Public Property Threads() As Integer? = Nothing Implements IManagedComputerInventoryProcessor.Threads
 
     ' SQL Mapping File Methods
     Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IManagedObject.GetValueFromFieldMap
@@ -73,7 +73,7 @@ Public Class ManagedComputerProcessor
     Public Function GetStaticFieldMapNames() As List(Of String) Implements IManagedObject.GetStaticFieldMapNames
         Return GetStaticFieldMapNamesForType(FieldMapBase)
     End Function
-    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IFieldMapSource.GetFieldMapInformation
+    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IManagedObject.GetFieldMapInformation
         Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
     End Function
 
@@ -81,7 +81,7 @@ Public Class ManagedComputerProcessor
     ''' <summary>
     ''' Always reads 0 and discards assignments.
     ''' </summary>
-    Public Property MspObjectId As Integer Implements IMspObject.MspObjectId
+    Public Property MspObjectId As Integer Implements IManagedObject.MspObjectId
         Get
             Return Nothing
         End Get
@@ -89,7 +89,7 @@ Public Class ManagedComputerProcessor
 
         End Set
     End Property
-    Public Property MspObjectName As String Implements IMspObject.MspObjectName
+    Public Property MspObjectName As String Implements IManagedObject.MspObjectName
         Get
             Return ""
         End Get
@@ -100,10 +100,10 @@ Public Class ManagedComputerProcessor
     ''' <summary>
     ''' No XML is read or written, so these properties do not survive an XML round trip.
     ''' </summary>
-    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IMspObject.RetrieveFromXml
+    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
         ' Do nothing
     End Sub
-    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IMspObject.StoreInXml
+    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
         ' Do nothing
     End Sub
 #End Region

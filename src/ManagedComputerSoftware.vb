@@ -31,7 +31,7 @@ Public Class ManagedComputerSoftware
     Public Function GetStaticFieldMapNames() As List(Of String) Implements IManagedObject.GetStaticFieldMapNames
         Return GetStaticFieldMapNamesForType(FieldMapBase)
     End Function
-    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IFieldMapSource.GetFieldMapInformation
+    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IManagedObject.GetFieldMapInformation
         Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
     End Function
 
@@ -39,7 +39,7 @@ Public Class ManagedComputerSoftware
     ''' <summary>
     ''' Always reads 0 and discards assignments; the XML methods below also keep nothing.
     ''' </summary>
-    Public Property MspObjectId As Integer Implements IMspObject.MspObjectId
+    Public Property MspObjectId As Integer Implements IManagedObject.MspObjectId
         Get
             Return Nothing
         End Get
@@ -47,7 +47,7 @@ Public Class ManagedComputerSoftware
 
         End Set
     End Property
-    Public Property MspObjectName As String Implements IMspObject.MspObjectName
+    Public Property MspObjectName As String Implements IManagedObject.MspObjectName
         Get
             Return ""
         End Get
@@ -55,10 +55,10 @@ Public Class ManagedComputerSoftware
 
         End Set
     End Property
-    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IMspObject.RetrieveFromXml
+    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
         ' Do nothing
     End Sub
-    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IMspObject.StoreInXml
+    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
         ' Do nothing
     End Sub
 #End Region

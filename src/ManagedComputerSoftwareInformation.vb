@@ -15,12 +15,12 @@ Public Class ManagedComputerSoftwareInformation
     Public Property MspObjectId As Integer Implements IManagedObject.MspObjectId
     Public Property MspObjectName As String Implements IManagedObject.MspObjectName
 
-    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IMspObject.RetrieveFromXml
+    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
     End Sub
-    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IMspObject.StoreInXml
+    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
     End Sub
 
-    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IFieldMapSource.GetFieldMapInformation
+    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IManagedObject.GetFieldMapInformation
         Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
     End Function
 

@@ -14,7 +14,7 @@ Public Class ManagedComputerVideoCard
     ''' Serves DateUpdated for both interfaces. It is not nullable, so an unset value reads as the
     ''' default Date.
     ''' </summary>
-    Public Property DateUpdated() As Date Implements ComputerMan.IComputerVideoCard.DateUpdated, IManagedComputerVideoCard.DateUpdated
+    Public Property DateUpdated() As Date Implements IManagedComputerVideoCard.DateUpdated
     ''' <summary>
     ''' Held as text, but VideoCardMemorySize converts it with CLng, so it must hold a whole number
     ''' whenever that total is read.
@@ -32,7 +32,7 @@ Public Class ManagedComputerVideoCard
     Public Function GetStaticFieldMapNames() As List(Of String) Implements IManagedObject.GetStaticFieldMapNames
         Return GetStaticFieldMapNamesForType(FieldMapBase)
     End Function
-    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IFieldMapSource.GetFieldMapInformation
+    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IManagedObject.GetFieldMapInformation
         Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
     End Function
 
@@ -40,7 +40,7 @@ Public Class ManagedComputerVideoCard
     ''' <summary>
     ''' Always reads 0 and discards assignments; the XML methods below also store nothing.
     ''' </summary>
-    Public Property MspObjectId As Integer Implements IMspObject.MspObjectId
+    Public Property MspObjectId As Integer Implements IManagedObject.MspObjectId
         Get
             Return Nothing
         End Get
@@ -48,7 +48,7 @@ Public Class ManagedComputerVideoCard
 
         End Set
     End Property
-    Public Property MspObjectName As String Implements IMspObject.MspObjectName
+    Public Property MspObjectName As String Implements IManagedObject.MspObjectName
         Get
             Return ""
         End Get
@@ -56,10 +56,10 @@ Public Class ManagedComputerVideoCard
 
         End Set
     End Property
-    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IMspObject.RetrieveFromXml
+    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
         ' Do nothing
     End Sub
-    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IMspObject.StoreInXml
+    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
         ' Do nothing
     End Sub
 #End Region

@@ -36,15 +36,15 @@ Public Class ManagedExtraFieldData
     ''' </summary>
     Private Const FieldMapBase As String = "ExtraFieldData"
 
-    Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IFieldMap.GetValueFromFieldMap
+    Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IManagedObject.GetValueFromFieldMap
         Return GetValueFromFieldMapForType(fieldMap, FieldMapBase, context, doComparerOverride)
     End Function
 
-    Public Function GetStaticFieldMapNames() As List(Of String) Implements IFieldMap.GetStaticFieldMapNames
+    Public Function GetStaticFieldMapNames() As List(Of String) Implements IManagedObject.GetStaticFieldMapNames
         Return GetStaticFieldMapNamesForType(FieldMapBase)
     End Function
 
-    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IFieldMap.GetFieldMapInformation
+    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IManagedObject.GetFieldMapInformation
         Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
     End Function
 
@@ -54,7 +54,7 @@ Public Class ManagedExtraFieldData
     ''' This type has no id of its own for IMspObject. The getter always returns 0 and the
     ''' setter discards the value.
     ''' </summary>
-    Public Property MspObjectId As Integer Implements IMspObject.MspObjectId
+    Public Property MspObjectId As Integer Implements IManagedObject.MspObjectId
         Get
             Return 0
         End Get
@@ -66,7 +66,7 @@ Public Class ManagedExtraFieldData
     ''' The name is always an empty string and assignments are ignored. Code that keys objects
     ''' by MspObjectName cannot tell two of these apart.
     ''' </summary>
-    Public Property MspObjectName As String Implements IMspObject.MspObjectName
+    Public Property MspObjectName As String Implements IManagedObject.MspObjectName
         Get
             Return ""
         End Get
@@ -74,10 +74,10 @@ Public Class ManagedExtraFieldData
         End Set
     End Property
 
-    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IMspObject.RetrieveFromXml
+    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
     End Sub
 
-    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IMspObject.StoreInXml
+    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
     End Sub
 
 #End Region

@@ -62,7 +62,7 @@ Public Class ManagedGroup
     ''' <summary>
     ''' The IMspObject id is GroupId itself, so setting either property changes both.
     ''' </summary>
-    Public Property MspObjectId As Integer Implements IMspObject.MspObjectId
+    Public Property MspObjectId As Integer Implements IManagedObject.MspObjectId
         Get
             Return GroupId
         End Get
@@ -75,7 +75,7 @@ Public Class ManagedGroup
     ''' The IMspObject name maps to FullName, not Name. Setting MspObjectName overwrites
     ''' FullName and leaves Name as it was.
     ''' </summary>
-    Public Property MspObjectName As String Implements IMspObject.MspObjectName
+    Public Property MspObjectName As String Implements IManagedObject.MspObjectName
         Get
             Return FullName
         End Get
@@ -84,10 +84,10 @@ Public Class ManagedGroup
         End Set
     End Property
 
-    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IMspObject.RetrieveFromXml
+    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
     End Sub
 
-    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IMspObject.StoreInXml
+    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
     End Sub
 
 #Region "IFieldMap Functions"
@@ -102,15 +102,15 @@ Public Class ManagedGroup
     ''' The context and doComparerOverride arguments are passed through unchanged. When the
     ''' caller omits them, they are Nothing and False.
     ''' </summary>
-    Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IFieldMap.GetValueFromFieldMap
+    Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IManagedObject.GetValueFromFieldMap
         Return GetValueFromFieldMapForType(fieldMap, FieldMapBase, context, doComparerOverride)
     End Function
 
-    Public Function GetStaticFieldMapNames() As List(Of String) Implements IFieldMap.GetStaticFieldMapNames
+    Public Function GetStaticFieldMapNames() As List(Of String) Implements IManagedObject.GetStaticFieldMapNames
         Return GetStaticFieldMapNamesForType(FieldMapBase)
     End Function
 
-    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IFieldMap.GetFieldMapInformation
+    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IManagedObject.GetFieldMapInformation
         ' Me is passed along with the prefix, so the information is built for this instance
         ' and not only for the type.
         Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)

@@ -68,7 +68,7 @@ Public Class ManagedMobileDevice
     ''' <summary>
     ''' The IMspObject id is MobileId, so setting either property changes both.
     ''' </summary>
-    Public Property MspObjectId As Integer Implements IMspObject.MspObjectId
+    Public Property MspObjectId As Integer Implements IManagedObject.MspObjectId
         Get
             Return MobileId
         End Get
@@ -81,7 +81,7 @@ Public Class ManagedMobileDevice
     ''' The IMspObject name is DeviceName, not ModelName. Setting MspObjectName overwrites
     ''' DeviceName.
     ''' </summary>
-    Public Property MspObjectName As String Implements IMspObject.MspObjectName
+    Public Property MspObjectName As String Implements IManagedObject.MspObjectName
         Get
             Return DeviceName
         End Get
@@ -96,23 +96,23 @@ Public Class ManagedMobileDevice
     ''' </summary>
     Private Const FieldMapBase As String = "MobileDevice"
 
-    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IMspObject.StoreInXml
+    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
 
     End Sub
 
-    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IMspObject.RetrieveFromXml
+    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
 
     End Sub
 
-    Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IFieldMap.GetValueFromFieldMap
+    Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IManagedObject.GetValueFromFieldMap
         Return GetValueFromFieldMapForType(fieldMap, FieldMapBase, context, doComparerOverride)
     End Function
 
-    Public Function GetStaticFieldMapNames() As System.Collections.Generic.List(Of String) Implements IFieldMap.GetStaticFieldMapNames
+    Public Function GetStaticFieldMapNames() As System.Collections.Generic.List(Of String) Implements IManagedObject.GetStaticFieldMapNames
         Return GetStaticFieldMapNamesForType(FieldMapBase)
     End Function
 
-    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As Interfaces.IFieldMapInformation Implements IFieldMap.GetFieldMapInformation
+    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IManagedObject.GetFieldMapInformation
         Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
     End Function
 #End Region

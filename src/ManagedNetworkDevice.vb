@@ -52,7 +52,7 @@ Public Class ManagedNetworkDevice
     ''' <summary>
     ''' The IMspObject id is DeviceId, so setting either property changes both.
     ''' </summary>
-    Public Property MspObjectId As Integer Implements IMspObject.MspObjectId
+    Public Property MspObjectId As Integer Implements IManagedObject.MspObjectId
         Get
             Return DeviceId
         End Get
@@ -64,7 +64,7 @@ Public Class ManagedNetworkDevice
     ''' <summary>
     ''' The IMspObject name is Name, and both properties read and write the same value.
     ''' </summary>
-    Public Property MspObjectName As String Implements IMspObject.MspObjectName
+    Public Property MspObjectName As String Implements IManagedObject.MspObjectName
         Get
             Return Name
         End Get
@@ -73,10 +73,10 @@ Public Class ManagedNetworkDevice
         End Set
     End Property
 
-    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IMspObject.RetrieveFromXml
+    Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
     End Sub
 
-    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IMspObject.StoreInXml
+    Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
     End Sub
 
 #Region "IFieldMap Functions"
@@ -87,15 +87,15 @@ Public Class ManagedNetworkDevice
     ''' </summary>
     Private Const FieldMapBase As String = "NetworkDevice"
 
-    Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IFieldMap.GetValueFromFieldMap
+    Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IManagedObject.GetValueFromFieldMap
         Return GetValueFromFieldMapForType(fieldMap, FieldMapBase, context, doComparerOverride)
     End Function
 
-    Public Function GetStaticFieldMapNames() As List(Of String) Implements IFieldMap.GetStaticFieldMapNames
+    Public Function GetStaticFieldMapNames() As List(Of String) Implements IManagedObject.GetStaticFieldMapNames
         Return GetStaticFieldMapNamesForType(FieldMapBase)
     End Function
 
-    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IFieldMap.GetFieldMapInformation
+    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IManagedObject.GetFieldMapInformation
         Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
     End Function
 

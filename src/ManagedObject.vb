@@ -158,7 +158,7 @@ Public Class ManagedObject
         ' Populate list
         If (ao IsNot Nothing) Then
             Select Case ao.MyOptionType
-                Case AvailableOptionsAttribute.OptionType.Enumeration, AvailableOptionsAttribute.OptionType.List
+                Case AvailableOptionsAttribute.OptionType.SimpleList, AvailableOptionsAttribute.OptionType.KeyList
                     For Each op In ao.AvailableOptions
                         ret.AvaialbleOptions.Add(op)
                     Next

@@ -87,7 +87,7 @@ Public Class ManagedRetiredAsset
     ''' The distinct-name id is ComputerId, not ID, so setting MspObjectId overwrites ComputerId
     ''' and leaves ID unchanged.
     ''' </summary>
-    Public Property MspObjectId() As Integer Implements IMspDistinctName.MspObjectId
+    Public Property MspObjectId() As Integer Implements IManagedObject.MspObjectId
         Get
             Return ComputerId
         End Get
@@ -96,7 +96,7 @@ Public Class ManagedRetiredAsset
         End Set
     End Property
 
-    Public Property MspObjectName() As String Implements IMspDistinctName.MspObjectName
+    Public Property MspObjectName() As String Implements IManagedObject.MspObjectName
         Get
             ' Never returns Nothing; a missing Name reads as an empty string here, while the
             ' Name property itself still holds Nothing.
@@ -122,7 +122,7 @@ Public Class ManagedRetiredAsset
     ''' matching element keeps its current value, and if a name appears twice the later element
     ''' wins. argXmlNode must not be Nothing.
     ''' </summary>
-    Public Sub RetrieveFromXml(argXmlNode As XmlNode) Implements IStorableXml.RetrieveFromXml
+    Public Sub RetrieveFromXml(argXmlNode As XmlNode) Implements IManagedObject.RetrieveFromXml
         Dim XmlNodeLookup As XmlNode = argXmlNode.FirstChild
 
         ' Child order does not matter, because every child is checked against every name.
@@ -272,7 +272,7 @@ Public Class ManagedRetiredAsset
     ''' not come back on reload. Whether an element is written at all is left to
     ''' ConditionalAddNameProperty.
     ''' </summary>
-    Public Sub StoreInXml(argXmlNode As XmlNode) Implements IStorable.StoreInXml
+    Public Sub StoreInXml(argXmlNode As XmlNode) Implements IManagedObject.StoreInXml
         XmlHelper.ConditionalAddNameProperty(argXmlNode, "AssetDate", AssetDate)
         XmlHelper.ConditionalAddNameProperty(argXmlNode, "AssetTag", AssetTag)
         XmlHelper.ConditionalAddNameProperty(argXmlNode, "BiosFlash", BiosFlash)
@@ -311,14 +311,14 @@ Public Class ManagedRetiredAsset
     ''' Looks up one report field for this asset under the RetiredAsset prefix. The optional
     ''' context and comparer flag are passed through unchanged.
     ''' </summary>
-    Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IReportDataParent.GetValueFromFieldMap
+    Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IManagedObject.GetValueFromFieldMap
         Return GetValueFromFieldMapForType(fieldMap, FieldMapBase, context, doComparerOverride)
     End Function
 
     ''' <summary>
     ''' Lists the report field names available for the RetiredAsset prefix.
     ''' </summary>
-    Public Function GetStaticFieldMapNames() As List(Of String) Implements IReportDataParent.GetStaticFieldMapNames
+    Public Function GetStaticFieldMapNames() As List(Of String) Implements IManagedObject.GetStaticFieldMapNames
         Return GetStaticFieldMapNamesForType(FieldMapBase)
     End Function
 
@@ -326,7 +326,7 @@ Public Class ManagedRetiredAsset
     ''' Passes Me so the field-map lookup runs against this instance under the RetiredAsset
     ''' prefix.
     ''' </summary>
-    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IReportGetFieldMapInformation.GetFieldMapInformation
+    Public Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IManagedObject.GetFieldMapInformation
         Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
     End Function
 #End Region

@@ -15,7 +15,7 @@ Public Class ManagedSqlAlertTemplateRepository
     ''' Returns Nothing when no row matches; otherwise the first row is used. The ID comes from the
     ''' argument, so it is set before loading.
     ''' </summary>
-    Public Function GetByAlertActionId(alertActionId As Integer) As IManagedAlertTemplate Implements Interfaces.IManagedAlertTemplateRepository.GetByAlertActionId
+    Public Function GetByAlertActionId(alertActionId As Integer) As IManagedAlertTemplate Implements IManagedAlertTemplateRepository.GetByAlertActionId
         Dim sqlHelp As New SqlHelper("AlertTemplate")
         Dim alertTemplate As New ManagedAlertTemplate
         alertTemplate.AlertActionID = alertActionId
@@ -35,11 +35,11 @@ Public Class ManagedSqlAlertTemplateRepository
         End Using
         Return alertTemplate
     End Function
-    Public Function Create(entity As IManagedAlertTemplate) As Integer Implements Interfaces.IManagedAlertTemplateRepository.Create
+    Public Function Create(entity As IManagedAlertTemplate) As Integer Implements IManagedAlertTemplateRepository.Create
 
     End Function
 
-    Public Function Delete(entity As IManagedAlertTemplate) As Integer Implements Interfaces.IManagedRepository(Of Interfaces.IManagedAlertTemplate).Delete
+    Public Function Delete(entity As IManagedAlertTemplate) As Integer Implements IManagedRepository(Of IManagedAlertTemplate).Delete
 
     End Function
 
@@ -47,7 +47,7 @@ Public Class ManagedSqlAlertTemplateRepository
     ''' Returns an empty list when the table has no rows. AlertActionId, Name and Comment are
     ''' assigned straight from each row.
     ''' </summary>
-    Public Function GetAll() As IList(Of IManagedAlertTemplate) Implements Interfaces.IManagedAlertTemplateRepository.GetAll
+    Public Function GetAll() As IList(Of IManagedAlertTemplate) Implements IManagedAlertTemplateRepository.GetAll
         Dim alertTemplateList As New List(Of IManagedAlertTemplate)
         Dim q As String = SqlHelper.BuildSelectStatement("AlertTemplate", "", New String() {"AlertActionId", "Name", "Comment"})
 
@@ -66,7 +66,7 @@ Public Class ManagedSqlAlertTemplateRepository
         Return alertTemplateList
     End Function
 
-    Public Function Update(entity As IManagedAlertTemplate) As Integer Implements Interfaces.IManagedAlertTemplateRepository.Update
+    Public Function Update(entity As IManagedAlertTemplate) As Integer Implements IManagedAlertTemplateRepository.Update
 
     End Function
 

@@ -19,7 +19,7 @@ Friend Class ManagedSqlClientRepository
     ''' the registered column list has no ClientID and the row reader leaves absent columns
     ''' untouched.
     ''' </summary>
-    Public Function GetByClientId(argClientID As Integer) As IManagedClient Implements Interfaces.IManagedClientRepository.GetByClientId
+    Public Function GetByClientId(argClientID As Integer) As IManagedClient Implements IManagedClientRepository.GetByClientId
         Dim tabletohelp As New SqlHelper("Clients")
         Dim client = New ManagedClient
         client.ClientId = argClientID
@@ -38,7 +38,7 @@ Friend Class ManagedSqlClientRepository
     ''' Permissions must be assigned before the column list is built, or the insert would carry the
     ''' caller's value instead of the fresh one. The caller's object receives the new identifier.
     ''' </summary>
-    Public Function Create(argClient As IManagedClient) As Integer Implements Interfaces.IManagedClientRepository.Create
+    Public Function Create(argClient As IManagedClient) As Integer Implements IManagedClientRepository.Create
         Dim tabletohelp As New SqlHelper("Clients")
         argClient.Permissions = _context.Permissions.Create()
         AddQuickSetData(tabletohelp, argClient)
@@ -47,7 +47,7 @@ Friend Class ManagedSqlClientRepository
         Return argClient.ClientId
     End Function
 
-    Public Function Delete(entity As IManagedClient) As Integer Implements Interfaces.IManagedRepository(Of Interfaces.IManagedClient).Delete
+    Public Function Delete(entity As IManagedClient) As Integer Implements IManagedRepository(Of IManagedClient).Delete
         Dim tabletohelp As New SqlHelper("Clients")
         tabletohelp.AddQuickWhereData("ClientID", entity.ClientId, SqlHelper.ColumnTypes.SqlInteger)
         Return _sqlRepository.ExecuteInsertGetIdentifier(tabletohelp.BuildQuickDeleteSqlStatment(False))
@@ -57,7 +57,7 @@ Friend Class ManagedSqlClientRepository
     ''' Returns an empty list when no rows come back. Permissions is not in the select list, so it
     ''' is not loaded here.
     ''' </summary>
-    Public Function GetAll() As IList(Of IManagedClient) Implements Interfaces.IManagedClientRepository.GetAll
+    Public Function GetAll() As IList(Of IManagedClient) Implements IManagedClientRepository.GetAll
         Dim retList As List(Of IManagedClient) = New List(Of IManagedClient)
         Dim q As String = SqlHelper.BuildSelectStatement("Clients", "", New String() {"ClientID", "ExternalID", "GUID",
                                                          "Name", "FirstName", "LastName", "Company", "Address1", "Address2", "City",
@@ -78,7 +78,7 @@ Friend Class ManagedSqlClientRepository
     ''' <summary>
     ''' Sends every column from the shared list, not only the changed ones.
     ''' </summary>
-    Public Function Update(entity As IManagedClient) As Integer Implements Interfaces.IManagedClientRepository.Update
+    Public Function Update(entity As IManagedClient) As Integer Implements IManagedClientRepository.Update
         Dim tabletohelp As New SqlHelper("Clients")
         tabletohelp.AddQuickWhereData("ClientID", entity.ClientId, SqlHelper.ColumnTypes.SqlInteger)
         AddQuickSetData(tabletohelp, entity)

@@ -162,7 +162,7 @@ Partial Public Class ManagedSqlComputerRepository
     ''' Inserts a Computers row from the AddQuickSetData columns. The new identity is written back
     ''' into argComputer.ComputerId and is also returned.
     ''' </summary>
-    Public Function Create(argComputer As IManagedComputer) As Integer Implements IManagedBaseRepository(Of IManagedComputer).Create
+    Public Function Create(argComputer As IManagedComputer) As Integer Implements IManagedRepository(Of IManagedComputer).Create
         Dim helper As New SqlHelper("Computers")
 
         AddQuickSetData(helper, argComputer)
@@ -176,7 +176,7 @@ Partial Public Class ManagedSqlComputerRepository
     ''' Deletes only the Computers row that matches ComputerId. This method issues no statement
     ''' against the inventory tables.
     ''' </summary>
-    Public Function Delete(entity As IManagedComputer) As Integer Implements IManagedBaseRepository(Of IManagedComputer).Delete
+    Public Function Delete(entity As IManagedComputer) As Integer Implements IManagedRepository(Of IManagedComputer).Delete
 
         Dim deleteHelper As New SqlHelper("Computers")
         deleteHelper.AddQuickWhereData("ComputerId", entity.ComputerId, SqlHelper.ColumnTypes.SqlInteger)
@@ -209,7 +209,7 @@ Partial Public Class ManagedSqlComputerRepository
     ''' <summary>
     ''' Returns every computer, with no filter. Each result row becomes one ManagedComputer.
     ''' </summary>
-    Public Function GetAll() As IList(Of IManagedComputer) Implements IManagedBaseRepository(Of IManagedComputer).GetAll
+    Public Function GetAll() As IList(Of IManagedComputer) Implements IManagedRepository(Of IManagedComputer).GetAll
         Dim sqlStatement As String
         Dim computerList As IList(Of IManagedComputer) = New List(Of IManagedComputer)
 
@@ -235,7 +235,7 @@ Partial Public Class ManagedSqlComputerRepository
     ''' <summary>
     ''' Rewrites every AddQuickSetData column on the row whose ComputerId matches entity.ComputerId.
     ''' </summary>
-    Public Function Update(entity As IManagedComputer) As Integer Implements IManagedBaseRepository(Of IManagedComputer).Update
+    Public Function Update(entity As IManagedComputer) As Integer Implements IManagedRepository(Of IManagedComputer).Update
         Dim helper As New SqlHelper("Computers")
         helper.AddQuickWhereData("ComputerId", entity.ComputerId, SqlHelper.ColumnTypes.SqlInteger)
 
@@ -2908,7 +2908,7 @@ Partial Public Class ManagedSqlComputerRepository
     ''' Same as Create, but through the async repository. It throws when the instance was built
     ''' without one.
     ''' </summary>
-    Public Async Function CreateAsync(argComputer As IManagedComputer) As Task(Of Integer) Implements IManagedBaseRepositoryAsync(Of IManagedComputer).CreateAsync
+    Public Async Function CreateAsync(argComputer As IManagedComputer) As Task(Of Integer) Implements IManagedRepositoryAsync(Of IManagedComputer).CreateAsync
         If _sqlRepositoryAsync Is Nothing Then
             Throw New Exception("ManagedSqlComputerRepository must be constructed with an IManagedSqlRepostoryAsync parameter to use this method.")
         End If
@@ -2926,7 +2926,7 @@ Partial Public Class ManagedSqlComputerRepository
     ''' Same as Update, but through the async repository. It throws when the instance was built
     ''' without one.
     ''' </summary>
-    Public Async Function UpdateAsync(entity As IManagedComputer) As Task(Of Integer) Implements IManagedBaseRepositoryAsync(Of IManagedComputer).UpdateAsync
+    Public Async Function UpdateAsync(entity As IManagedComputer) As Task(Of Integer) Implements IManagedRepositoryAsync(Of IManagedComputer).UpdateAsync
         If _sqlRepositoryAsync Is Nothing Then
             Throw New Exception("ManagedSqlComputerRepository must be constructed with an IManagedSqlRepostoryAsync parameter to use this method.")
         End If
@@ -2943,7 +2943,7 @@ Partial Public Class ManagedSqlComputerRepository
     ''' Same as Delete, but through the async repository. It throws when the instance was built
     ''' without one.
     ''' </summary>
-    Public Async Function DeleteAsync(entity As IManagedComputer) As Task(Of Integer) Implements IManagedBaseRepositoryAsync(Of IManagedComputer).DeleteAsync
+    Public Async Function DeleteAsync(entity As IManagedComputer) As Task(Of Integer) Implements IManagedRepositoryAsync(Of IManagedComputer).DeleteAsync
         If _sqlRepositoryAsync Is Nothing Then
             Throw New Exception("ManagedSqlComputerRepository must be constructed with an IManagedSqlRepostoryAsync parameter to use this method.")
         End If
@@ -2957,7 +2957,7 @@ Partial Public Class ManagedSqlComputerRepository
     ''' <summary>
     ''' Async form of GetAll that uses the same shared select and row mapping.
     ''' </summary>
-    Public Async Function GetAllAsync() As Task(Of IList(Of IManagedComputer)) Implements IManagedBaseRepositoryAsync(Of IManagedComputer).GetAllAsync
+    Public Async Function GetAllAsync() As Task(Of IList(Of IManagedComputer)) Implements IManagedRepositoryAsync(Of IManagedComputer).GetAllAsync
         If _sqlRepositoryAsync Is Nothing Then
             Throw New Exception("ManagedSqlComputerRepository must be constructed with an IManagedSqlRepostoryAsync parameter to use this method.")
         End If

@@ -41,7 +41,7 @@ Public Class ManagedSqlGroupRepository
     ''' Returns whatever ExecuteInsertGetIdentifier yields for the insert. A Nothing entity adds no
     ''' columns, because PopulateHelperFromGroup exits early.
     ''' </summary>
-    Public Function Create(entity As IManagedGroup) As Integer Implements ICreate(Of IManagedGroup).Create
+    Public Function Create(entity As IManagedGroup) As Integer Implements IManagedRepository(Of IManagedGroup).Create
         Dim helper As New SqlHelper("mastergroups")
         PopulateHelperFromGroup(helper, entity)
         Return _db.ExecuteInsertGetIdentifier(helper.BuildQuickInsertSqlStatment(False, False))
@@ -50,7 +50,7 @@ Public Class ManagedSqlGroupRepository
     ''' <summary>
     ''' entity must not be Nothing, since its GroupId is read without a check.
     ''' </summary>
-    Public Function Delete(entity As IManagedGroup) As Integer Implements IDelete(Of IManagedGroup).Delete
+    Public Function Delete(entity As IManagedGroup) As Integer Implements IManagedRepository(Of IManagedGroup).Delete
         Dim helper As New SqlHelper("mastergroups")
         helper.AddQuickWhereData("GroupId", entity.GroupId, SqlHelper.ColumnTypes.SqlText)
         Return _db.ExecuteInsertGetIdentifier(helper.BuildQuickDeleteSqlStatment(False))
@@ -75,7 +75,7 @@ Public Class ManagedSqlGroupRepository
         Return result
     End Function
 
-    Public Function Update(entity As IManagedGroup) As Integer Implements IUpdate(Of IManagedGroup).Update
+    Public Function Update(entity As IManagedGroup) As Integer Implements IManagedRepository(Of IManagedGroup).Update
         Dim helper As New SqlHelper("mastergroups")
         PopulateHelperFromGroup(helper, entity)
         Return _db.ExecuteInsertGetIdentifier(helper.BuildQuickUpdateSqlStatment(False))

@@ -15,7 +15,7 @@ Public Class ManagedSqlInternalMonitorRepository
     End Sub
 
 
-    Public Function Create(entity As IManagedInternalMonitor) As Integer Implements ICreate(Of IManagedInternalMonitor).Create
+    Public Function Create(entity As IManagedInternalMonitor) As Integer Implements IManagedRepository(Of IManagedInternalMonitor).Create
         Dim helper As New SqlHelper("agents")
         PopulateSqlHelperFromMonitor(helper, entity)
 
@@ -26,7 +26,7 @@ Public Class ManagedSqlInternalMonitorRepository
     ''' <summary>
     ''' entity must not be Nothing. Only AgentId is used to pick the row.
     ''' </summary>
-    Public Function Delete(entity As IManagedInternalMonitor) As Integer Implements IDelete(Of IManagedInternalMonitor).Delete
+    Public Function Delete(entity As IManagedInternalMonitor) As Integer Implements IManagedRepository(Of IManagedInternalMonitor).Delete
         Dim helper As New SqlHelper("agents")
         helper.AddQuickWhereData("AgentId", entity.AgentId, SqlHelper.ColumnTypes.SqlText)
 
@@ -59,7 +59,7 @@ Public Class ManagedSqlInternalMonitorRepository
     End Function
 
 
-    Public Function Update(entity As IManagedInternalMonitor) As Integer Implements IUpdate(Of IManagedInternalMonitor).Update
+    Public Function Update(entity As IManagedInternalMonitor) As Integer Implements IManagedRepository(Of IManagedInternalMonitor).Update
         Dim helper As New SqlHelper("agents")
         PopulateSqlHelperFromMonitor(helper, entity)
 

@@ -20,7 +20,7 @@ Public Class ManagedSqlLocationRepository
     ''' Returns every location whose ClientId equals argClientId. The list is empty when none match
     ''' or no data comes back.
     ''' </summary>
-    Public Function GetAllClientLocations(argClientId As Integer) As List(Of IManagedLocation)
+    Public Function GetAllClientLocations(argClientId As Integer) As List(Of IManagedLocation) Implements IManagedLocationRepository.GetAllClientLocations
         Dim result As New List(Of IManagedLocation)
         Dim helper As New SqlHelper("locations")
         AddLocationSelectColumns(helper)
@@ -60,14 +60,14 @@ Public Class ManagedSqlLocationRepository
     End Function
 
 
-    Public Function Create(entity As IManagedLocation) As Integer Implements ICreate(Of IManagedLocation).Create
+    Public Function Create(entity As IManagedLocation) As Integer Implements IManagedRepository(Of IManagedLocation).Create
         Dim helper As New SqlHelper("locations")
         AddLocationToHelper(entity, helper)
 
         Return _db.ExecuteInsertGetIdentifier(helper.BuildQuickInsertSqlStatment(False, False))
     End Function
 
-    Public Function Delete(entity As IManagedLocation) As Integer Implements IDelete(Of IManagedLocation).Delete
+    Public Function Delete(entity As IManagedLocation) As Integer Implements IManagedRepository(Of IManagedLocation).Delete
         ' A Nothing entity returns -9999 without any database call.
         If entity Is Nothing Then Return -9999
         Dim helper As New SqlHelper("Locations")
@@ -94,7 +94,7 @@ Public Class ManagedSqlLocationRepository
         Return result
     End Function
 
-    Public Function Update(entity As IManagedLocation) As Integer Implements IUpdate(Of IManagedLocation).Update
+    Public Function Update(entity As IManagedLocation) As Integer Implements IManagedRepository(Of IManagedLocation).Update
         Dim helper As New SqlHelper("locations")
         AddLocationToHelper(entity, helper)
 

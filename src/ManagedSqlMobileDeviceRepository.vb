@@ -25,17 +25,17 @@ Public Class ManagedSqlMobileDeviceRepository
     Private _mobileObjectModelLookup As Dictionary(Of String, EvvaLinObjectModelInformation) = Nothing
 
 
-    Public Function Create(entity As IManagedMobileDevice) As Integer Implements IManagedEntity(Of IManagedMobileDevice).Create
+    Public Function Create(entity As IManagedMobileDevice) As Integer Implements IManagedRepository(Of IManagedMobileDevice).Create
         'Can't just create a mobile if it has no real data at all.
         Return -1
     End Function
 
-    Public Function Delete(entity As IManagedMobileDevice) As Integer Implements IManagedEntity(Of IManagedMobileDevice).Delete
+    Public Function Delete(entity As IManagedMobileDevice) As Integer Implements IManagedRepository(Of IManagedMobileDevice).Delete
         'We don't delete devices, the push service does a clean-up when it needs room or gives a sign of the device being gone in the Data Push.
         Return -1
     End Function
 
-    Public Function GetAll() As IList(Of IManagedMobileDevice) Implements IManagedEntity(Of IManagedMobileDevice).GetAll
+    Public Function GetAll() As IList(Of IManagedMobileDevice) Implements IManagedRepository(Of IManagedMobileDevice).GetAll
         Dim retrievedMobileDevices As IList(Of IManagedMobileDevice) = New List(Of IManagedMobileDevice)
 
         Using dataset = _sqlRepository.RetrieveDataSet(SELECT_SQL)
@@ -49,7 +49,7 @@ Public Class ManagedSqlMobileDeviceRepository
         Return retrievedMobileDevices
     End Function
 
-    Public Function Update(entity As IManagedMobileDevice) As Integer Implements IManagedEntity(Of IManagedMobileDevice).Update
+    Public Function Update(entity As IManagedMobileDevice) As Integer Implements IManagedRepository(Of IManagedMobileDevice).Update
         ' Nothing returns -1 without touching the database, the same value that Create and
         ' Delete return.
         If entity Is Nothing Then
@@ -307,7 +307,7 @@ Public Class ManagedSqlMobileDeviceRepository
         Return ""
     End Function
 
-    Public Function GetObjectModelLookupInformation(Optional doRefresh As Boolean = False) As Dictionary(Of String, EvvaLinObjectModelInformation) Implements IManagedEntityRepository.GetObjectModelLookupInformation
+    Public Function GetObjectModelLookupInformation(Optional doRefresh As Boolean = False) As Dictionary(Of String, EvvaLinObjectModelInformation) Implements IManagedMobileDeviceRepository.GetObjectModelLookupInformation
         Dim clientRepoLookupInfo As Dictionary(Of String, EvvaLinObjectModelInformation) = Nothing
         Dim locationRepoLookupInfo As Dictionary(Of String, EvvaLinObjectModelInformation) = Nothing
         ' The lookup is built once and cached. It is rebuilt when missing, when empty, or when

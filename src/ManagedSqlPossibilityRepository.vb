@@ -208,7 +208,7 @@ Public Class ManagedSqlPossibilityRepository
         Return ManagedPossibility
     End Function
 
-    Public Function GetByProductIdTargetAndName(ByVal argProductId As Integer, ByVal argTargetType As Integer, argTargetId As Integer, argPossibilityName As String) As IManagedPossibility
+    Public Function GetByProductIdTargetAndName(ByVal argProductId As Integer, ByVal argTargetType As Integer, argTargetId As Integer, argPossibilityName As String) As IManagedPossibility Implements IManagedPossibilityRepository.GetByProductIdTargetAndName
         Dim sql As String
         Dim helper As New SqlHelper("Possibilities")
         Dim ManagedPossibility As New ManagedPossibility
@@ -262,7 +262,7 @@ Public Class ManagedSqlPossibilityRepository
     ''' returned is mapped. The column set and the mapping here must stay in step with
     ''' GetByProductIdTargetAndName.
     ''' </summary>
-    Public Function GetByProductIdAndTarget(ByVal argProductId As Integer, ByVal argTargetType As Integer, argTargetId As Integer) As IManagedPossibility
+    Public Function GetByProductIdAndTarget(ByVal argProductId As Integer, ByVal argTargetType As Integer, argTargetId As Integer) As IManagedPossibility Implements IManagedPossibilityRepository.GetByProductIdAndTarget
         Dim sql As String
         Dim helper As New SqlHelper("Possibilities")
         Dim ManagedPossibility As New ManagedPossibility

@@ -60,7 +60,7 @@ Public Class ManagedSqlProductRepository
         Return products
     End Function
 
-    Public Function Create(argProduct As IManagedProduct) As Integer Implements ICreatable(Of IManagedProduct).Create
+    Public Function Create(argProduct As IManagedProduct) As Integer Implements IManagedRepository(Of IManagedProduct).Create
         Dim helper As New SqlHelper("VendorProducts")
 
         AddQuickSetData(helper, argProduct)
@@ -71,7 +71,7 @@ Public Class ManagedSqlProductRepository
         Return argProduct.ProductId
     End Function
 
-    Public Function Update(argProduct As IManagedProduct) As Integer Implements IUpdatable(Of IManagedProduct).Update
+    Public Function Update(argProduct As IManagedProduct) As Integer Implements IManagedRepository(Of IManagedProduct).Update
         Dim helper As New SqlHelper("VendorProducts")
         helper.AddQuickWhereData("ProductId", argProduct.ProductId, SqlHelper.ColumnTypes.SqlInteger)
         AddQuickSetData(helper, argProduct)
@@ -79,7 +79,7 @@ Public Class ManagedSqlProductRepository
         Return _sqlRepository.ExecuteInsertGetIdentifier(helper.BuildQuickUpdateSqlStatment(False))
     End Function
 
-    Public Function Delete(argProduct As IManagedProduct) As Integer Implements IDeletable(Of IManagedProduct).Delete
+    Public Function Delete(argProduct As IManagedProduct) As Integer Implements IManagedRepository(Of IManagedProduct).Delete
         Dim helper As New SqlHelper("VendorProducts")
         helper.AddQuickWhereData("ProductId", argProduct.ProductId, SqlHelper.ColumnTypes.SqlInteger)
 

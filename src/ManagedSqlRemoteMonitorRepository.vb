@@ -36,14 +36,14 @@ Public Class ManagedSqlRemoteMonitorRepository
         Return ret
     End Function
 
-    Public Function Create(entity As IManagedRemoteMonitor) As Integer Implements ICreatable(Of IManagedRemoteMonitor).Create
+    Public Function Create(entity As IManagedRemoteMonitor) As Integer Implements IManagedRepository(Of IManagedRemoteMonitor).Create
         Dim helper As New SqlHelper("groupagents")
         PopulateHelperFromMonitor(helper, entity)
 
         Return _db.ExecuteInsertGetIdentifier(helper.BuildQuickInsertSqlStatment(False, False))
     End Function
 
-    Public Function Delete(entity As IManagedRemoteMonitor) As Integer Implements IDeletable(Of IManagedRemoteMonitor).Delete
+    Public Function Delete(entity As IManagedRemoteMonitor) As Integer Implements IManagedRepository(Of IManagedRemoteMonitor).Delete
         Dim helper As New SqlHelper("groupagents")
         ' Every row with this AgentId is removed, whatever its group.
         helper.AddQuickWhereData("AgentId", entity.AgentId, SqlHelper.ColumnTypes.SqlText)
@@ -69,7 +69,7 @@ Public Class ManagedSqlRemoteMonitorRepository
         Return ret
     End Function
 
-    Public Function Update(entity As IManagedRemoteMonitor) As Integer Implements IUpdatable(Of IManagedRemoteMonitor).Update
+    Public Function Update(entity As IManagedRemoteMonitor) As Integer Implements IManagedRepository(Of IManagedRemoteMonitor).Update
         Dim helper As New SqlHelper("groupagents")
         PopulateHelperFromMonitor(helper, entity)
 

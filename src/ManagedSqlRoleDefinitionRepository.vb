@@ -15,7 +15,7 @@ Public Class ManagedSqlRoleDefinitionRepository
     ''' Key is RoleDetectionGuid and value is RoleName, in RoleName order. Returns an empty list
     ''' when there are no roles. Duplicate keys are kept.
     ''' </summary>
-    Public Function GetOptionListByGuid() As IList(Of KeyValuePair(Of String, String)) Implements Interfaces.IManagedRoleDefinitionRepository.GetOptionListByGuid
+    Public Function GetOptionListByGuid() As IList(Of KeyValuePair(Of String, String)) Implements IManagedRoleDefinitionRepository.GetOptionListByGuid
         Dim q As String = "SELECT RoleName,RoleDetectionGuid FROM(roledefinitions)ORDER BY RoleName"
         Dim output As New List(Of KeyValuePair(Of String, String))
         Using ds As DataSet = _sqlRepository.RetrieveDataSet(q)
@@ -31,7 +31,7 @@ Public Class ManagedSqlRoleDefinitionRepository
     ''' <summary>
     ''' Same as GetOptionListByGuid, but keyed by RoleDefinitionId as text.
     ''' </summary>
-    Public Function GetOptionListById() As IList(Of KeyValuePair(Of String, String)) Implements Interfaces.IManagedRoleDefinitionRepository.GetOptionListById
+    Public Function GetOptionListById() As IList(Of KeyValuePair(Of String, String)) Implements IManagedRoleDefinitionRepository.GetOptionListById
         Dim q As String = "SELECT RoleName,RoleDefinitionId FROM(roledefinitions)ORDER BY RoleName"
         Dim output As New List(Of KeyValuePair(Of String, String))
         Using ds As DataSet = _sqlRepository.RetrieveDataSet(q)

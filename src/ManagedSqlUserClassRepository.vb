@@ -15,7 +15,7 @@ Public Class ManagedSqlUserClassRepository
         _context = context
     End Sub
 
-    Public Function Create(entity As IManagedUserClass) As Integer Implements IBaseRepository(Of IManagedUserClass).Create
+    Public Function Create(entity As IManagedUserClass) As Integer Implements IManagedRepository(Of IManagedUserClass).Create
         Dim helper = New SqlHelper("UserClasses")
         helper.AddQuickSetData("Name", entity.UserClassName, SqlHelper.ColumnTypes.SqlText)
         ' This column pairing must match GetUserClassFromRow: Permissions is low, PermissionsHigh
@@ -25,7 +25,7 @@ Public Class ManagedSqlUserClassRepository
         Return _db.ExecuteInsertGetIdentifier(helper.BuildQuickInsertSqlStatment(False, False))
     End Function
 
-    Public Function Delete(entity As IManagedUserClass) As Integer Implements IBaseRepository(Of IManagedUserClass).Delete
+    Public Function Delete(entity As IManagedUserClass) As Integer Implements IManagedRepository(Of IManagedUserClass).Delete
         ' Nothing deletes nothing, returns 0 and skips the users cleanup.
         If entity Is Nothing Then Return 0
         Dim helper = New SqlHelper("UserClasses")
@@ -47,7 +47,7 @@ Public Class ManagedSqlUserClassRepository
 
     End Function
 
-    Public Function GetAll() As IList(Of IManagedUserClass) Implements IBaseRepository(Of IManagedUserClass).GetAll
+    Public Function GetAll() As IList(Of IManagedUserClass) Implements IManagedRepository(Of IManagedUserClass).GetAll
         Dim retval As New List(Of IManagedUserClass)
 
 
@@ -70,7 +70,7 @@ Public Class ManagedSqlUserClassRepository
         Return retval
     End Function
 
-    Public Function Update(entity As IManagedUserClass) As Integer Implements IBaseRepository(Of IManagedUserClass).Update
+    Public Function Update(entity As IManagedUserClass) As Integer Implements IManagedRepository(Of IManagedUserClass).Update
         Dim helper = New SqlHelper("UserClasses")
         helper.AddQuickSetData("Name", entity.UserClassName, SqlHelper.ColumnTypes.SqlText)
         helper.AddQuickSetData("PermissionsHigh", entity.UserClassPermissionHigh, SqlHelper.ColumnTypes.SqlText)
@@ -88,7 +88,7 @@ Public Class ManagedSqlUserClassRepository
     ''' <summary>
     ''' userID is matched against ClassID.
     ''' </summary>
-    Public Function GetUserClass(userID As Integer) As IManagedUserClass
+    Public Function GetUserClass(userID As Integer) As IManagedUserClass Implements IManagedUserClassRepository.GetUserClass
         Dim retval As IManagedUserClass = Nothing
 
         Dim helper = New SqlHelper("UserClasses")

@@ -45,7 +45,7 @@ Public Class ManagedSqlUserRepository
         Return retVal
     End Function
 
-    Public Function Create(entity As IManagedUser) As Integer Implements IBaseRepository(Of IManagedUser).Create
+    Public Function Create(entity As IManagedUser) As Integer Implements IManagedRepository(Of IManagedUser).Create
         Dim helper As New SqlHelper("users")
 
         AddUserToHelper(entity, helper)
@@ -53,7 +53,7 @@ Public Class ManagedSqlUserRepository
         Return _db.ExecuteInsertGetIdentifier(helper.BuildQuickInsertSqlStatment(False, False))
     End Function
 
-    Public Function Delete(entity As IManagedUser) As Integer Implements IBaseRepository(Of IManagedUser).Delete
+    Public Function Delete(entity As IManagedUser) As Integer Implements IManagedRepository(Of IManagedUser).Delete
         ' Nothing returns -9999 without touching the database, unlike the class repository's 0.
         If entity Is Nothing Then Return -9999
 
@@ -63,7 +63,7 @@ Public Class ManagedSqlUserRepository
 
     End Function
 
-    Public Function GetAll() As IList(Of IManagedUser) Implements IBaseRepository(Of IManagedUser).GetAll
+    Public Function GetAll() As IList(Of IManagedUser) Implements IManagedRepository(Of IManagedUser).GetAll
         Dim retVal As New List(Of IManagedUser)
 
         Dim helper As New SqlHelper("users")
@@ -83,7 +83,7 @@ Public Class ManagedSqlUserRepository
 
     End Function
 
-    Public Function Update(entity As IManagedUser) As Integer Implements IBaseRepository(Of IManagedUser).Update
+    Public Function Update(entity As IManagedUser) As Integer Implements IManagedRepository(Of IManagedUser).Update
         Dim helper As New SqlHelper("users")
 
         AddUserToHelper(entity, helper)

@@ -36,7 +36,7 @@ Public Class ManagedSqlVendorRepository
         argVendor.VendorGuid = argRow.Item("VendorGuid").ToString
     End Sub
 
-    Public Function GetAll() As IList(Of IManagedVendor) Implements IBaseRepository(Of IManagedVendor).GetAll
+    Public Function GetAll() As IList(Of IManagedVendor) Implements IManagedRepository(Of IManagedVendor).GetAll
         Dim retval As New List(Of IManagedVendor)
         ' VendorId is selected explicitly because GetSettableDataFromDataRow does not read it. The
         ' loop below fills it.
@@ -56,7 +56,7 @@ Public Class ManagedSqlVendorRepository
         Return retval
     End Function
 
-    Public Function Create(argVendor As IManagedVendor) As Integer Implements IBaseRepository(Of IManagedVendor).Create
+    Public Function Create(argVendor As IManagedVendor) As Integer Implements IManagedRepository(Of IManagedVendor).Create
         Dim helper As SqlHelper = New SqlHelper("Vendors")
 
         'VendorID is auto increment and Controlled by Sql
@@ -69,7 +69,7 @@ Public Class ManagedSqlVendorRepository
         Return argVendor.VendorId
     End Function
 
-    Public Function Update(argVendor As IManagedVendor) As Integer Implements IBaseRepository(Of IManagedVendor).Update
+    Public Function Update(argVendor As IManagedVendor) As Integer Implements IManagedRepository(Of IManagedVendor).Update
         Dim helper As New SqlHelper("Vendors")
 
         'Where clause VendorId = Vendor's VendorId
@@ -86,7 +86,7 @@ Public Class ManagedSqlVendorRepository
     ''' There is no Nothing check here. A Nothing vendor throws NullReferenceException, unlike in
     ''' the user repositories.
     ''' </summary>
-    Public Function Delete(argVendor As IManagedVendor) As Integer Implements IBaseRepository(Of IManagedVendor).Delete
+    Public Function Delete(argVendor As IManagedVendor) As Integer Implements IManagedRepository(Of IManagedVendor).Delete
         Dim helper As SqlHelper = New SqlHelper("Vendors")
 
         'Where clause VendorId = Vendor's VendorId

@@ -87,15 +87,15 @@ Public Class ManagedUser
  ''' <param name="fieldMap"></param>
  ''' <param name="context"></param>
  ''' <returns></returns>
- Public Function GetValueFromFieldMap(fieldMap As String, Optional ByVal context As IContext = Nothing, Optional ByVal doComparerOverride As Boolean = False) As Object Implements IFieldMappable.GetValueFromFieldMap
+ Public Function GetValueFromFieldMap(fieldMap As String, Optional ByVal context As IContext = Nothing, Optional ByVal doComparerOverride As Boolean = False) As Object Implements IManagedObject.GetValueFromFieldMap
   Return MyBase.GetValueFromFieldMapForType(fieldMap, FieldMapBase, context, doComparerOverride)
  End Function
 
- Public Shadows Function GetStaticFieldMapNames() As List(Of String) Implements IFieldMappable.GetStaticFieldMapNames
+ Public Shadows Function GetStaticFieldMapNames() As List(Of String) Implements IManagedObject.GetStaticFieldMapNames
   Return MyBase.GetStaticFieldMapNamesForType(FieldMapBase)
  End Function
 
- Public Shadows Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IFieldMappable.GetFieldMapInformation
+ Public Shadows Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IManagedObject.GetFieldMapInformation
   Return MyBase.GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
  End Function
 

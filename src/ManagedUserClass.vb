@@ -23,7 +23,7 @@ Public Class ManagedUserClass
  ''' Returns the high 64 bits of the permission.
  ''' </summary>
  ''' <returns></returns>
- Public ReadOnly Property UserClassPermissionHigh As UInt64
+ Public ReadOnly Property UserClassPermissionHigh As UInt64 Implements IManagedUserClass.UserClassPermissionHigh
   Get
    Dim Result As UInt64
    ' ToByteArray is little-endian and minimal, so fewer than 9 bytes means nothing lies above bit
@@ -47,7 +47,7 @@ Public Class ManagedUserClass
  ''' Returns the low 64 bits of the permission.
  ''' </summary>
  ''' <returns></returns>
- Public ReadOnly Property UserClassPermissionLow As UInt64
+ Public ReadOnly Property UserClassPermissionLow As UInt64 Implements IManagedUserClass.UserClassPermissionLow
   Get
    Dim Result As UInt64
    ' Bytes beyond the value's length stay zero. For example, 300 gives bytes 2C 01, which read
@@ -97,17 +97,17 @@ Public Class ManagedUserClass
 
  End Sub
 
- Public Shadows Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IFieldMappable.GetFieldMapInformation
+ Public Shadows Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IManagedObject.GetFieldMapInformation
   Return MyBase.GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
  End Function
 #End Region
 
 #Region "IFieldMapOrgainzer"
- Public Shadows Function GetStaticFieldMapNames() As System.Collections.Generic.List(Of String) Implements IFieldMappable.GetStaticFieldMapNames
+ Public Shadows Function GetStaticFieldMapNames() As System.Collections.Generic.List(Of String) Implements IManagedObject.GetStaticFieldMapNames
   Return MyBase.GetStaticFieldMapNamesForType(FieldMapBase)
  End Function
 
- Public Function GetValueFromFieldMap(fieldMap As String, Optional ByVal context As IContext = Nothing, Optional ByVal doComparerOverride As Boolean = False) As Object Implements IFieldMappable.GetValueFromFieldMap
+ Public Function GetValueFromFieldMap(fieldMap As String, Optional ByVal context As IContext = Nothing, Optional ByVal doComparerOverride As Boolean = False) As Object Implements IManagedObject.GetValueFromFieldMap
   Return MyBase.GetValueFromFieldMapForType(fieldMap, FieldMapBase, context, doComparerOverride)
  End Function
 #End Region

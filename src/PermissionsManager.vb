@@ -8,7 +8,7 @@ Imports EvvaLin.Framework.BusinessObjects.Common
 ''' lookup.
 ''' </summary>
 Public Class PermissionsManager
-    Private _User As Interfaces.Security.IManagedUser
+    Private _User As IManagedUser
 
     ''' <summary>
     ''' Each value is a bit position, not a mask: SystemAccess tests 2 ^ value against
@@ -212,11 +212,11 @@ Public Class PermissionsManager
     ''' <summary>
     ''' The User to work with. Contains UserID and seed values used for encryption.
     ''' </summary>
-    Public Property User() As Interfaces.Security.IManagedUser
+    Public Property User() As IManagedUser
         Get
             Return _User
         End Get
-        Set(ByVal value As Interfaces.Security.IManagedUser)
+        Set(ByVal value As IManagedUser)
             _User = value
         End Set
     End Property
@@ -534,12 +534,12 @@ Public Class PermissionsManager
         End Get
     End Property
 
-    Private _PermissionRepository As Interfaces.Permissions.IPermissionRepository
-    Public Property PermissionRepository() As Interfaces.Permissions.IPermissionRepository
+    Private _PermissionRepository As IPermissionRepository
+    Public Property PermissionRepository() As IPermissionRepository
         Get
             Return _PermissionRepository
         End Get
-        Set(ByVal value As Interfaces.Permissions.IPermissionRepository)
+        Set(ByVal value As IPermissionRepository)
             _PermissionRepository = value
         End Set
     End Property
@@ -561,7 +561,7 @@ Public Class PermissionsManager
     ''' <summary>
     ''' Sets up a new instance of a user's permissions, all settings within will be dependent on the repository provided.
     ''' </summary>
-    Public Sub New(ID As Integer, repository As Interfaces.Permissions.IPermissionRepository)
+    Public Sub New(ID As Integer, repository As IPermissionRepository)
         MyBase.New()
         Me.PermissionRepository = repository
         'Don't bother checking users login status here, should probably be done in the configuration of the module.
@@ -571,7 +571,7 @@ Public Class PermissionsManager
     ''' <summary>
     ''' Sets up a new instance of a user's permissions, all settings will be dependent on the repository provided.
     ''' </summary>
-    Public Sub New(UserName As String, repository As Interfaces.Permissions.IPermissionRepository)
+    Public Sub New(UserName As String, repository As IPermissionRepository)
         MyBase.New()
         Me.PermissionRepository = repository
         'Don't bother checking users login status here, should probably be done in the configuration of the module.
@@ -587,7 +587,7 @@ Public Class PermissionsManager
         MyBase.New()
     End Sub
 
-    Private Sub BuildUserPermission(User As Interfaces.Security.IManagedUser)
+    Private Sub BuildUserPermission(User As IManagedUser)
         ' Me is needed because the parameter shadows the property. User must be set before
         ' TicketBasedSecurity reads its flags below.
         Me.User = User

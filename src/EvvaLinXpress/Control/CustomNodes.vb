@@ -546,7 +546,7 @@ Namespace EvvaLinXpress.Control
     ''' The function name is the enum member's name, so renaming that member changes the name used
     ''' in criteria.
     ''' </summary>
-    Private FunctionName As String = Interfaces.EvvaLinObjectModel.EvvaLinObjectModelInformation.DataTypeComparersEnum.IsTrue.ToString()
+    Private FunctionName As String = EvvaLinObjectModelInformation.DataTypeComparersEnum.IsTrue.ToString()
     Public Function IsValidOperandCount(count As Integer) As Boolean Implements DevExpress.Data.Filtering.ICustomFunctionOperatorBrowsable.IsValidOperandCount
       Return count = 1
     End Function

@@ -1,0 +1,3 @@
+Public Interface IManagedInternalMonitorRepository
+    Inherits IManagedRepository(Of IManagedInternalMonitor)
+End Interface

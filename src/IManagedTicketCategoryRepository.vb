@@ -1,0 +1,3 @@
+Public Interface IManagedTicketCategoryRepository
+    Inherits IManagedRepository(Of IManagedTicketCategory)
+End Interface

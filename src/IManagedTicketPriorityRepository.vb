@@ -1,0 +1,3 @@
+Public Interface IManagedTicketPriorityRepository
+    Inherits IManagedRepository(Of IManagedTicketPriority)
+End Interface

@@ -1,0 +1,3 @@
+Public Interface IManagedTicketStatusRepository
+    Inherits IManagedRepository(Of IManagedTicketStatus)
+End Interface
