@@ -907,9 +907,10 @@ Partial Public Class ManagedComputer
         If fieldMap.StartsWith(FieldMapComputerEdf) Then
             ' Extra field values are matched as plain strings, so only Equals and NotEquals are
             ' offered here. Other comparers go through the generic per-type information.
-            Return New FieldMapInformation With {
-                .ApproriateComparerList = {EvvaLinComparer.Comparers.Equals, EvvaLinComparer.Comparers.NotEquals}
-            }
+            Dim info As New FieldMapInformation
+            info.ApproriateComparerList.Add(EvvaLinComparer.Comparers.Equals)
+            info.ApproriateComparerList.Add(EvvaLinComparer.Comparers.NotEquals)
+            Return info
         Else
             Return GetFieldMapInformationForType(fieldMap, dataContext, FieldMapBase, Me)
         End If

@@ -318,7 +318,7 @@ Public Module PatchUtilities
             Return False
         End If
 
-        If definitionBasics.PreInstruction.InstructionType <> SoftwareDefinition.DefinitionBasics.AdvancedInstructionTypes.None Then
+        If definitionBasics.PreInstruction.InstructionType <> SoftwareDefinition.DefinitionBasics.AdvancedInstructionTypes.DoNothing Then
             If RunAdvancedInstruction(definitionBasics.PreInstruction, patchingHost, spu, progressLog, varList) = False Then
                 progressLog.AppendLine(String.Format("Pre-Command advanced execution failed - exiting"))
                 Return False
@@ -350,7 +350,7 @@ Public Module PatchUtilities
             End If
         End If
 
-        If definitionBasics.PostInstruction.InstructionType <> SoftwareDefinition.DefinitionBasics.AdvancedInstructionTypes.None Then
+        If definitionBasics.PostInstruction.InstructionType <> SoftwareDefinition.DefinitionBasics.AdvancedInstructionTypes.DoNothing Then
             ' RuntimeVariables lives on the definition, so it is cleared each run to drop a
             ' previous run's install location. The location is added only when a search matched.
             definitionBasics.PostInstruction.RuntimeVariables.Clear()

@@ -8,7 +8,7 @@ Public Class ScriptFunctionInitialIfTrue
     Inherits ScriptFunctionBase
 
     Public Sub New()
-        MyBase.New(ScriptFunctionIds.InitialIfTrue)
+        MyBase.New(PackedScript.FunctionIdentifiers.InitialIfTrue)
     End Sub
 
     Public Overrides Function ExecuteScriptFunction(host As IScriptProcessingUnitHost, scriptInstance As IScriptInstance, parameters As ScriptParameters, token As String) As ScriptFunctionResult
@@ -34,7 +34,7 @@ Public Class ScriptFunctionInitialIfVariableCheck 'An 'If' flag in a script.
     Inherits ScriptFunctionBase
 
     Public Sub New()
-        MyBase.New(ScriptFunctionIds.InitialIfVariableCheck)
+        MyBase.New(PackedScript.FunctionIdentifiers.InitialVariableCheck)
     End Sub
 
     Public Overrides Function ExecuteScriptFunction(host As IScriptProcessingUnitHost, scriptInstance As IScriptInstance, parameters As ScriptParameters, token As String) As ScriptFunctionResult
@@ -105,7 +105,7 @@ Public Class ScriptFunctionLogMessage
     Inherits ScriptFunctionBase
 
     Public Sub New()
-        MyBase.New(ScriptFunctionIds.LogMessage)
+        MyBase.New(PackedScript.FunctionIdentifiers.ScriptLogMessage)
     End Sub
 
     Public Overrides Function ExecuteScriptFunction(host As IScriptProcessingUnitHost, scriptInstance As IScriptInstance, parameters As ScriptParameters, token As String) As ScriptFunctionResult
@@ -131,7 +131,7 @@ Public Class ScriptFunctionGenerateRandomPassword
     Inherits ScriptFunctionBase
 
     Public Sub New()
-        MyBase.New(ScriptFunctionIds.GenerateRandomPassword)
+        MyBase.New(PackedScript.FunctionIdentifiers.GenerateRandomPassword)
     End Sub
 
     Public Overrides Function DescribeScriptParameters(host As IScriptProcessingUnitHost, scriptInstance As IScriptInstance, scriptParameters As ScriptParameters) As String
@@ -176,7 +176,7 @@ Public Class ScriptFunctionExitWithError
     Inherits ScriptFunctionBase
 
     Public Sub New()
-        MyBase.New(ScriptFunctionIds.Fail)
+        MyBase.New(PackedScript.FunctionIdentifiers.ScriptExitWithError)
     End Sub
 
     Public Overrides Function ExecuteScriptFunction(host As IScriptProcessingUnitHost, scriptInstance As IScriptInstance, parameters As ScriptParameters, token As String) As ScriptFunctionResult

@@ -332,38 +332,38 @@ Public Class ScriptProcessingUnit
     End Try
 
     ' Do we need to change the logging state?
-    If si.CurrentScriptLoggingState = ScriptInstance.LoggingState.Undefined Then
+    If si.CurrentScriptLoggingState = ScriptInstance.ScriptLoggingState.NotSet Then
       ' If the current state hasn't been establish, either set it to the state of the enable function or set it to disabled
       If isLoggingEnabled Then
         ' If it the default is to have it enabled, set the state to on
-        si.SetLoggingEnum(ScriptInstance.LoggingState.On)
+        si.SetLoggingEnum(ScriptInstance.ScriptLoggingState.LoggingOn)
       Else
         ' Otherwise set it to off and log that it was disabled
-        si.SetLoggingEnum(ScriptInstance.LoggingState.Off)
+        si.SetLoggingEnum(ScriptInstance.ScriptLoggingState.LoggingOff)
         ' The disabled notice is written only on a change of state, not on every step.
         si.AddScriptLogMessage("Script step logging has been disabled. Please set @ScriptEngineEnableLogger@ = True in your script to enable function logging.")
         Exit Sub
       End If
-    ElseIf si.CurrentScriptLoggingState = ScriptInstance.LoggingState.Off Then
+    ElseIf si.CurrentScriptLoggingState = ScriptInstance.ScriptLoggingState.LoggingOff Then
       If isLoggingEnabled Then
         ' If enabled, turn it on
-        si.SetLoggingEnum(ScriptInstance.LoggingState.On)
+        si.SetLoggingEnum(ScriptInstance.ScriptLoggingState.LoggingOn)
         si.AddScriptLogMessage("Script logging has been enabled.")
       Else
         ' Otherwise skip logging for now
         Exit Sub
       End If
-    ElseIf si.CurrentScriptLoggingState = ScriptInstance.LoggingState.On Then ' The current state is LoggingState.On so turn it off if requested to disable
+    ElseIf si.CurrentScriptLoggingState = ScriptInstance.ScriptLoggingState.LoggingOn Then ' The current state is LoggingState.On so turn it off if requested to disable
       If Not isLoggingEnabled Then
         ' If switching off, set the state to off and log that it was disabled
-        si.SetLoggingEnum(ScriptInstance.LoggingState.Off)
+        si.SetLoggingEnum(ScriptInstance.ScriptLoggingState.LoggingOff)
         si.AddScriptLogMessage("Script step logging has been disabled. Please set @ScriptEngineEnableLogger@ = True in your script to enable function logging.")
         Exit Sub
       End If
     End If
 
     ' Do we need to skip this portion of the line (multi-sub steps print out as one log line)
-    If si.CurrentFunctionType = PackedScript.FunctionTypes.InitialCheck OrElse si.CurrentScriptState = ScriptInstance.ScriptStates.None Then
+    If si.CurrentFunctionType = PackedScript.FunctionTypes.InitialCheck OrElse si.CurrentScriptState = ScriptInstance.ScriptStates.NewStep Then
       ' A check or a freshly loaded step clears the flag and is logged. Later passes over the
       ' same step log once, then stay quiet until the flag is cleared.
       si.LoggedStepContinuation = False
@@ -415,7 +415,7 @@ Public Class ScriptProcessingUnit
     ' If the step is still running asyncronously, don't actually run the script itself.
     If si.AsyncScriptStepResult Is Nothing Then
       ThreadSubTask = "Checking if NewStep"
-      If si.CurrentScriptState = ScriptInstance.ScriptStates.None Then
+      If si.CurrentScriptState = ScriptInstance.ScriptStates.NewStep Then
         ' Do pre-processing checks
         ' Failure by default
         Dim retValue = False
