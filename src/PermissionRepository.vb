@@ -211,7 +211,7 @@ Public Class PermissionRepository
     Public Function GetUserGroupParents(UserID As Integer) As String Implements IPermissionRepository.GetUserGroupParents
         ' The Parents values of every matching group are appended with no separator, so the caller
         ' gets one continuous string. MySQL cuts GROUP_CONCAT output at group_concat_max_len.
-        Dim SQL As String = "Select GROUP_CONCAT(Parents separator '') FROM MasterGroups Where GroupID IN (SELECT Secondary From `Users` WHERE UserID = @userid);"
+        Dim SQL As String = "Select GROUP_CONCAT(Parents separator '') FROM MasterGroups Where FIND_IN_SET(GroupID, (SELECT Secondary From `Users` WHERE UserID = @userid));"
         Dim Query = New ParameterizedQuery With {.Query = SQL}
 
         Dim Params As New List(Of QueryParameter)
@@ -226,7 +226,7 @@ Public Class PermissionRepository
 
     Public Function GetUserGroupChildren(UserID As Integer) As String Implements IPermissionRepository.GetUserGroupChildren
         ' Same joining rule as GetUserGroupParents, applied to Children.
-        Dim SQL As String = "Select GROUP_CONCAT(Children separator '') FROM MasterGroups Where GroupID IN (SELECT Secondary From `Users` WHERE UserID = @userid);"
+        Dim SQL As String = "Select GROUP_CONCAT(Children separator '') FROM MasterGroups Where FIND_IN_SET(GroupID, (SELECT Secondary From `Users` WHERE UserID = @userid));"
         Dim Query = New ParameterizedQuery With {.Query = SQL}
 
         Dim Params As New List(Of QueryParameter)
@@ -359,6 +359,7 @@ Public Class PermissionRepository
     End Sub
 
     Public Sub AssignUserClassPluginPermmission(userClasses As Dictionary(Of Integer, IManagedUserClass)) Implements IPermissionRepository.AssignUserClassPluginPermmission
+        If userClasses.Count = 0 Then Exit Sub
         ' The IN list is built from the integer keys, so it holds only numeric IDs.
         Dim SQL As String = $"SELECT ClassID, PluginGUID, Permissions FROM userclasspluginpermissions WHERE ClassID IN ({String.Join(",", userClasses.Keys.ToList())})"
         Dim Query = New ParameterizedQuery With {.Query = SQL}

@@ -45,13 +45,14 @@ Namespace Configuration.Repositories
                 "UPDATE config SET ReplicationDb=@r; " &
                 "INSERT INTO `vue_properties` (`name`, `value`) VALUES ('Enabled', @ven) ON DUPLICATE KEY UPDATE `value` = @ven;"
 
+            If config.Heartbeat Is Nothing Then config.Heartbeat = New Models.HeartbeatSettings With {.DatabaseUpdateIntervalSeconds = Models.HeartbeatSettings.HeartbeatIntervalDefaultSeconds}
             Dim parameters As IList(Of IQueryParameter) = New List(Of IQueryParameter)
             parameters.Add(New QueryParameter("@hbui", config.Heartbeat.DatabaseUpdateIntervalSeconds.ToString))
             ' Flags are stored as "1" or "0", forms that Get reads back.
             parameters.Add(New QueryParameter("@hbff", If(config.Heartbeat.ForceFasTalk, "1", "0")))
             parameters.Add(New QueryParameter("@hbfk", If(config.Heartbeat.ForceScriptKeepAlive, "1", "0")))
             ' Stored as JSON; Get deserializes it with the same helper.
-            parameters.Add(New QueryParameter("@r", JSONHelper.ToJSON(config.Replication)))
+            parameters.Add(New QueryParameter("@r", JSONHelper.ToJSON(If(config.Replication, New Models.ReplicationSettings))))
             parameters.Add(New QueryParameter("@ven", If(config.VisioneersUserExpereienceEnabled, "1", "0")))
 
             Using conn = getConnection()

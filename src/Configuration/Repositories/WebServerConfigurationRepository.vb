@@ -50,7 +50,7 @@ Public Class WebServerConfigurationRepository
 			New EvvaLin.Interfaces.QueryParameter("@ShowDefaultDeployment", If(config.ShowDefaultDeployment, "1", "0")),
 			New EvvaLin.Interfaces.QueryParameter("@ConfigurationId", config.Id.ToString()),
 			New EvvaLin.Interfaces.QueryParameter("@ServerID", config.ServerId.ToString()),
-			New EvvaLin.Interfaces.QueryParameter("@FriendlyName", config.FriendlyName.ToString()),
+			New EvvaLin.Interfaces.QueryParameter("@FriendlyName", If(config.FriendlyName, "")),
 			New EvvaLin.Interfaces.QueryParameter("@EnableBlacklistEmptyMACSignup", If(config.EnableBlacklistEmptyMACSignup, "1", "0"))
 		}
 
