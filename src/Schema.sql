@@ -236,6 +236,89 @@ CREATE TABLE AlertTemplate (
 -- == issue 8: scripts ==
 
 -- == issue 11: permissions and configuration ==
+CREATE TABLE usersec (
+  UserID INT NOT NULL,
+  ClientID INT NOT NULL DEFAULT 0,
+  ComputerID INT NOT NULL DEFAULT 0,
+  Permission BIGINT NOT NULL DEFAULT 0,
+  PRIMARY KEY (UserID, ClientID, ComputerID)
+);
+
+ALTER TABLE mastergroups ADD Parents TEXT NULL, ADD Children TEXT NULL;
+
+CREATE TABLE userclasspluginpermissions (
+  PluginGUID CHAR(36) NOT NULL,
+  ClassID INT NOT NULL,
+  Permissions BIGINT NOT NULL DEFAULT 0,
+  UNIQUE KEY (PluginGUID, ClassID)
+);
+
+CREATE TABLE plugins (
+  GUID CHAR(36) NOT NULL PRIMARY KEY,
+  Name VARCHAR(255) NOT NULL DEFAULT '',
+  Enable TINYINT(1) NOT NULL DEFAULT 0
+);
+
+CREATE TABLE advancedconfig (
+  ConfigID INT NOT NULL PRIMARY KEY,
+  HeartbeatDbUpdateInterval INT NOT NULL DEFAULT 30,
+  HeartbeatForceFasTalk TINYINT(1) NOT NULL DEFAULT 0,
+  HeartbeatForceScriptKeepAlive TINYINT(1) NOT NULL DEFAULT 0
+);
+INSERT INTO advancedconfig (ConfigID) VALUES (1);
+
+CREATE TABLE config (
+  ReplicationDb TEXT NULL
+);
+INSERT INTO config (ReplicationDb) VALUES (NULL);
+
+CREATE TABLE vue_properties (
+  name VARCHAR(100) NOT NULL PRIMARY KEY,
+  value TEXT NULL
+);
+
+CREATE TABLE dbaseagentcontrol (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  command INT NOT NULL DEFAULT 0,
+  parameters TEXT NULL
+);
+
+CREATE TABLE lt_servers (
+  ServerID INT NOT NULL PRIMARY KEY,
+  FriendlyName VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE lt_web_servers_config (
+  ConfigurationId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ServerID INT NOT NULL,
+  LogAllRequestTimeTake TINYINT(1) NOT NULL DEFAULT 0,
+  LogLoginErrors TINYINT(1) NOT NULL DEFAULT 0,
+  EnableASPDebug TINYINT(1) NOT NULL DEFAULT 0,
+  EnableMobileDebug TINYINT(1) NOT NULL DEFAULT 0,
+  EnableVerboseDebug TINYINT(1) NOT NULL DEFAULT 0,
+  LogAllSQL TINYINT(1) NOT NULL DEFAULT 0,
+  EnableMaxLogSize TINYINT(1) NOT NULL DEFAULT 0,
+  MaxLogSize INT NOT NULL DEFAULT 0,
+  EnableMACSignUp TINYINT(1) NOT NULL DEFAULT 0,
+  MACSignUpTimeLimit INT NOT NULL DEFAULT 0,
+  MACSignUpBlackList TEXT NULL,
+  LocationToIPMapping TINYINT(1) NOT NULL DEFAULT 0,
+  ResignUpAgentsWithBadPassword TINYINT(1) NOT NULL DEFAULT 0,
+  UninstallMissingAgents TINYINT(1) NOT NULL DEFAULT 0,
+  AutoDeleteOnUninstall TINYINT(1) NOT NULL DEFAULT 0,
+  AllowNativeLinuxAgents TINYINT(1) NOT NULL DEFAULT 0,
+  ShowDefaultDeployment TINYINT(1) NOT NULL DEFAULT 0,
+  EnableBlacklistEmptyMACSignup TINYINT(1) NOT NULL DEFAULT 0,
+  UNIQUE KEY (ServerID)
+);
+
+-- The user's access groups (users.Secondary, a comma list), read by PermissionsManager.
+DELIMITER //
+CREATE PROCEDURE sp_UpdateUserSec(IN argUserID INT)
+BEGIN
+  SELECT Secondary FROM users WHERE UserID = argUserID;
+END //
+DELIMITER ;
 
 -- == routines ==
 -- Functions and procedures go here, each between DELIMITER // and DELIMITER ; (the mariadb
