@@ -638,7 +638,6 @@ Public Class MetricsEngine
                 store = GetNetworkDataStore(deviceId, emp.TemplateGuid)
                 template.ConvertCollectedDataToRecords(emp.TargetKey, allGatherResults, store)
                 EngineHost.SaveNetworkDeviceCollectedData(deviceId, emp, store, template)
-                EngineHost.SaveNetworkDeviceCollectedData(deviceId, emp, store, template)
 
                 template.UpdateMetricObjectModelValues(emp.TargetKey, emp.ConfigurationMetdata, store)
             End If

@@ -83,7 +83,7 @@ Namespace Common.Metrics.Templates.ComputerTemplates
 
         Public ReadOnly Property TargetType As IMetricTemplate.TemplateTargetTypes Implements IMetricTemplate.TargetType
             Get
-                Return IMetricTemplate.TemplateTargetTypes.Computer
+                Return IMetricTemplate.TemplateTargetTypes.Network
             End Get
         End Property
 

@@ -266,22 +266,26 @@ Namespace Common.Metrics.Templates.ComputerTemplates
         End Sub
 
         Public Function GetAvailableCharts(ByVal dataStore As Interfaces.Consumers.Metrics.IMetricDataStore, ByVal includeSpecficCharts As Boolean) As List(Of Interfaces.Consumers.Metrics.IMetricAvailableChart) Implements Interfaces.Consumers.Metrics.IMetricTemplate.GetAvailableCharts
-            Dim returnCharts As List(Of Interfaces.Consumers.Metrics.IMetricAvailableChart) = New List(Of Interfaces.Consumers.Metrics.IMetricAvailableChart) From {
+            Dim returnCharts As List(Of Interfaces.Consumers.Metrics.IMetricAvailableChart) = New List(Of Interfaces.Consumers.Metrics.IMetricAvailableChart)
+            ' One pair of charts per pinged target; the key after the colon selects its records.
+            For Each record As Interfaces.Consumers.Metrics.IMetricVirtualRecord In dataStore.GetMostRecentVirtualRecords()
+            returnCharts.AddRange({
                 New Interfaces.Classes.Metrics.MetricAvailableChart With {
                     .ChartCategory = CHART_CATEGORY_PING,
                     .ChartName = "Ping History",
                     .IsDefault = True,
                     .ChartGroupName = CHART_CATEGORY_PING,
-                    .ChartKey = CHART_KEY_PING_HISTORY
+                    .ChartKey = CHART_KEY_PING_HISTORY & ":" & record.RecordKey
                     },
                 New Interfaces.Classes.Metrics.MetricAvailableChart With {
                     .ChartCategory = CHART_CATEGORY_PING,
                     .ChartName = "Connectivity History",
                     .IsDefault = True,
                     .ChartGroupName = CHART_CATEGORY_PING,
-                    .ChartKey = CHART_KEY_CONNECTIVITY_HISTORY
+                    .ChartKey = CHART_KEY_CONNECTIVITY_HISTORY & ":" & record.RecordKey
                     }
-            }
+            })
+            Next
             Return returnCharts
         End Function
 
@@ -357,7 +361,7 @@ Namespace Common.Metrics.Templates.ComputerTemplates
 
         ''' <summary>
         ''' Reduces the four stored times of one sample to average, max, min and jitter. A time of
-        ''' zero or less counts as a failed ping and is left out of every figure. Returns Nothing
+        ''' zero or less counts as a failed ping and is left out of every figure. Returns all zeros
         ''' when no ping has a positive time. Example: 10, 0, 14, 12 uses 10, 12 and 14, giving max
         ''' 14, average 36 \ 3 = 12 and min 10.
         ''' </summary>
@@ -384,7 +388,7 @@ Namespace Common.Metrics.Templates.ComputerTemplates
 
 
             If pingValues.Count = 0 Then
-                Return Nothing
+                Return returnValue
             End If
 
             ' The sort puts the smallest time at index 0 and the largest at the end. The max, min

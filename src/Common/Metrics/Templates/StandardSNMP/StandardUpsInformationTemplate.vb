@@ -81,7 +81,7 @@ Namespace Common.Metrics.Templates.StandardSNMP
             End Get
         End Property
 
-        Public ReadOnly Property ShortName As String Implements IMetricTemplate.ShortName
+        Public ReadOnly Property ShortName As String Implements IMetricTemplate.TemplateShortName
             Get
                 ' ShortName is the prefix of every object model key this template publishes, such
                 ' as "UPSInformation.Voltage".
@@ -116,6 +116,12 @@ Namespace Common.Metrics.Templates.StandardSNMP
         Public ReadOnly Property CustomFields As String Implements IMetricTemplate.CustomFields
             Get
                 Return String.Empty
+            End Get
+        End Property
+
+        Public ReadOnly Property StorageTableName As String Implements IMetricTemplate.StorageTableName
+            Get
+                Return "UPSInformation"
             End Get
         End Property
 
