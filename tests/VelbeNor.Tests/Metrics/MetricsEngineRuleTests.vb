@@ -1,0 +1,77 @@
+Imports EvvaLin.Interfaces.Consumers.Metrics
+Imports VelbeNor.Common.Metrics.Templates.ComputerTemplates
+Imports VelbeNor.Hosts.Metrics
+
+Namespace Metrics
+
+    ''' <summary>The engine's policy and scheduling rules that the jobs rest on.</summary>
+    Public Class MetricsEngineRuleTests
+
+        Private Shared Function PingPolicy(key As String, interval As Integer, Optional address As String = "127.0.0.1") As MetricPolicy
+            Return Policy(New PingMetricTemplate, 1, ComputerId, key, "{""Remote Address"": """ & address & """}", interval)
+        End Function
+
+        Private Shared Function PingOnlyEngine(host As MetricsEngineHost, ParamArray policies() As MetricPolicy) As MetricsEngine
+            Dim engine As New MetricsEngine With {.EngineHost = host, .ComputerId = ComputerId}
+            engine.InitializeMetricsEngine()
+            host.ComputerPolicies.AddRange(policies)
+            host.NetworkDevicePolicies.Clear()
+            Return engine
+        End Function
+
+        <Fact>
+        Public Sub ResyncKeepsIdentityAndReRegistersChangedConfiguration()
+            Dim host As New MetricsEngineHost
+            Dim engine = PingOnlyEngine(host, PingPolicy("lo", 300))
+            engine.CalculateComputerMetricPolicies()
+            Dim emp = host.RegisteredPolicies.Single()
+
+            host.ComputerPolicies(0) = PingPolicy("lo", 60, "localhost")
+            engine.CalculateComputerMetricPolicies()
+            Assert.Same(emp, engine.GetComputerEffectiveMetricClone().Single())
+            Assert.Equal({60, 1}, {emp.SampleIntervalInSeconds, emp.EffectiveMetricId})
+            Assert.Contains("localhost", emp.ConfigurationMetdata)
+            Assert.True(emp.IsSynchronized)
+
+            ' A host without an answer leaves policies and effective policies as they were.
+            host.ComputerPolicies = Nothing
+            engine.CalculateComputerMetricPolicies()
+            Assert.Single(engine.GetComputerMetricPolicyListClone())
+            Assert.Single(engine.GetComputerEffectiveMetricClone())
+        End Sub
+
+        <Fact>
+        Public Sub DuplicatePoliciesMergeAtTheShorterIntervalAndUnknownTemplatesAreSkipped()
+            Dim host As New MetricsEngineHost
+            Dim unknown = PingPolicy("x", 60)
+            unknown.TemplateGuid = Guid.NewGuid()
+            Dim engine = PingOnlyEngine(host, PingPolicy("lo", 300), PingPolicy("lo", 60), unknown)
+            engine.CalculateComputerMetricPolicies()
+            Assert.Equal(60, engine.GetComputerEffectiveMetricClone().Single().SampleIntervalInSeconds)
+        End Sub
+
+        <Fact>
+        Public Sub PassesCollectOnlyDueAndSynchronizedPolicies()
+            Dim host As New MetricsEngineHost
+            Dim engine = PingOnlyEngine(host, PingPolicy("hourly", 3600), PingPolicy("always", 0))
+            engine.DoMetricEngineProcessing()
+            engine.DoMetricEngineProcessing()
+            Assert.Equal({"hourly", "always", "always"}, host.SavedRows("Ping").Select(Function(r) r("RecordKey")))
+
+            Dim unregistered = EffectiveMetricPolicy.CreateFromMetricPolicy(PingPolicy("new", 0), "new")
+            engine.PerformComputerDeviceCollections(ComputerId, New List(Of EffectiveMetricPolicy) From {unregistered})
+            Assert.Empty(engine.GetComputerDataStore(PingMetricTemplate.MyGuid).GetRecentRecords("new", 1))
+        End Sub
+
+        <Fact>
+        Public Sub PrinterWithoutSupplyRowsGetsNoEffectivePolicy()
+            Dim host As New MetricsEngineHost
+            Dim engine = NewEngine(host)
+            host.NetworkDevicePolicies.Add(Policy(New Common.Metrics.Templates.StandardSNMP.StandardPrinterInkLevels, 5, 99))
+            engine.CalculateNetworkDeviceEffectiveMetrics()
+            Assert.DoesNotContain(engine.GetNetworkDeviceEffectiveMetricClone(), Function(e) e.TargetId = 99)
+            Assert.Equal(2, engine.GetNetworkDeviceEffectiveMetricClone().Where(Function(e) e.TargetId = PrinterId).Count())
+        End Sub
+    End Class
+
+End Namespace
