@@ -446,7 +446,8 @@ Public Class MetricsEngine
         End Sub
 
         ''' <summary>
-        ''' A policy aligned with the clock always gets False here. Otherwise the result is True
+        ''' A policy aligned with the clock gets True once per clock slot of its interval (every
+        ''' 300 seconds at :00, :05, ...). Otherwise the result is True
         ''' once the elapsed UTC seconds reach the interval. With an interval of 300 and the
         ''' last collection at 10:00:00, it becomes True from 10:05:00 on.
         ''' </summary>
@@ -456,6 +457,9 @@ Public Class MetricsEngine
             If Not emp.IsCollectionAlignedWithClock Then
                 shouldCollect = (DateTime.UtcNow - LastCollection).TotalSeconds >= emp.SampleIntervalInSeconds
 
+            Else
+                Dim slotTicks As Long = Math.Max(1, emp.SampleIntervalInSeconds) * TimeSpan.TicksPerSecond
+                shouldCollect = DateTime.UtcNow.Ticks \ slotTicks > LastCollection.Ticks \ slotTicks
             End If
             Return shouldCollect
         End Function
@@ -510,6 +514,9 @@ Public Class MetricsEngine
             If s > emp.SampleIntervalInSeconds Then
                 Return True
             End If
+        Else
+            Dim slotTicks As Long = Math.Max(1, emp.SampleIntervalInSeconds) * TimeSpan.TicksPerSecond
+            shouldCollect = checkTime.ToUniversalTime.Ticks \ slotTicks > mtt.LastCollection.Ticks \ slotTicks
         End If
 
         Return shouldCollect
@@ -633,6 +640,7 @@ Public Class MetricsEngine
         End If
 
         For Each emp As EffectiveMetricPolicy In effectiveMetricPolicyList
+            Try
             template = GetMetricTemplate(emp.TemplateGuid)
             If template IsNot Nothing Then
                 store = GetNetworkDataStore(deviceId, emp.TemplateGuid)
@@ -641,6 +649,9 @@ Public Class MetricsEngine
 
                 template.UpdateMetricObjectModelValues(emp.TargetKey, emp.ConfigurationMetdata, store)
             End If
+            Catch ex As Exception
+                SafeLogDebugMessage($"Metric Engine Error Processing Post Collection: {ex.Message}")
+            End Try
         Next
 
         ' Summary values are updated once per distinct template, after every policy of that

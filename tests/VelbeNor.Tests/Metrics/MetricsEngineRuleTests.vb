@@ -53,14 +53,26 @@ Namespace Metrics
         <Fact>
         Public Sub PassesCollectOnlyDueAndSynchronizedPolicies()
             Dim host As New MetricsEngineHost
-            Dim engine = PingOnlyEngine(host, PingPolicy("hourly", 3600), PingPolicy("always", 0))
+            Dim aligned = PingPolicy("aligned", 3600)
+            aligned.IsCollectionAlignedWithClock = True
+            Dim engine = PingOnlyEngine(host, PingPolicy("hourly", 3600), PingPolicy("always", 0), aligned)
             engine.DoMetricEngineProcessing()
             engine.DoMetricEngineProcessing()
-            Assert.Equal({"hourly", "always", "always"}, host.SavedRows("Ping").Select(Function(r) r("RecordKey")))
+            Assert.Equal({"hourly", "always", "aligned", "always"}, host.SavedRows("Ping").Select(Function(r) r("RecordKey")))
 
             Dim unregistered = EffectiveMetricPolicy.CreateFromMetricPolicy(PingPolicy("new", 0), "new")
             engine.PerformComputerDeviceCollections(ComputerId, New List(Of EffectiveMetricPolicy) From {unregistered})
             Assert.Empty(engine.GetComputerDataStore(PingMetricTemplate.MyGuid).GetRecentRecords("new", 1))
+        End Sub
+
+        <Fact>
+        Public Sub OneFailingTemplateLeavesTheDevicesOtherTemplatesCollected()
+            Dim host As New MetricsEngineHost
+            Dim engine = NewEngine(host)
+            host.ComputerPolicies.Clear()
+            host.Snmp.SetValue(UpsId, ".1.3.6.1.2.1.33.1.2.1.0", "n/a")
+            engine.DoMetricEngineProcessing()
+            Assert.Equal("ups-01", Om(engine.GetNetworkDataStore(UpsId, New Common.Metrics.Templates.StandardSNMP.SystemInformation().TemplateGuid), "SystemInformation.Name"))
         End Sub
 
         <Fact>
