@@ -234,6 +234,28 @@ CREATE TABLE AlertTemplate (
 -- == issue 6: search ==
 
 -- == issue 8: scripts ==
+-- A script per row (PackedScript). LicenseData and ScriptData hold the gzipped, for a licensed
+-- script also encrypted, XML as ASCII text, read back as bytes; the INSERT leaves ScriptId out
+-- for a new script.
+CREATE TABLE LT_Scripts (
+  ScriptId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  FolderId INT NOT NULL DEFAULT 0,
+  ScriptName VARCHAR(255) NULL,
+  ScriptNotes TEXT NULL,
+  Permission TEXT NULL,
+  EditPermission TEXT NULL,
+  ComputerScript TINYINT(1) NOT NULL DEFAULT 0,
+  LocationScript TINYINT(1) NOT NULL DEFAULT 0,
+  MaintenanceScript TINYINT(1) NOT NULL DEFAULT 0,
+  FunctionScript TINYINT(1) NOT NULL DEFAULT 0,
+  LicenseData BLOB NOT NULL,
+  ScriptData LONGBLOB NOT NULL,
+  ScriptVersion INT NOT NULL DEFAULT 1,
+  ScriptGuid VARCHAR(64) NULL,
+  ScriptFlags INT NOT NULL DEFAULT 0,
+  Parameters TEXT NULL
+);
+
 
 -- == issue 11: permissions and configuration ==
 CREATE TABLE usersec (
