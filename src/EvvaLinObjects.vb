@@ -72,7 +72,7 @@ Public Class ManagedComputerDriveInformation
                     ' Only the first character of Letter is compared, so "C:" and "C:\" both
                     ' match an OSSystemDrive of "C". An empty Letter makes Substring throw,
                     ' and so does a Nothing Letter.
-                    If (drive.Letter.Substring(0, 1) <> OwnerComputer.OSSystemDrive) Then
+                    If (drive.Letter.Substring(0, 1) <> Left(OwnerComputer.OSSystemDrive, 1)) Then
                         ' Internal drives split into system and non-system by letter, so
                         ' DataSize plus SystemSize always equals InternalSize.
                         If (drive.Internal) Then
@@ -241,7 +241,7 @@ Public Class ManagedComputerDriveInformation
                 If Not drive.Missing Then
                     ' The same first-character rule as DataSize decides which drives count as
                     ' the system drive. It throws the same way on an empty or Nothing Letter.
-                    If drive.Letter.Substring(0, 1) = OwnerComputer.OSSystemDrive Then
+                    If drive.Letter.Substring(0, 1) = Left(OwnerComputer.OSSystemDrive, 1) Then
                         ' An external drive whose letter matches the system drive is left out
                         ' of SystemSize.
                         If (drive.Internal) Then
@@ -265,7 +265,7 @@ Public Class ManagedComputerDriveInformation
             ' Other drives sharing that letter are not examined after that.
             For Each drive In Drives
                 If Not drive.Missing Then
-                    If drive.Letter.Substring(0, 1) = OwnerComputer.OSSystemDrive Then
+                    If drive.Letter.Substring(0, 1) = Left(OwnerComputer.OSSystemDrive, 1) Then
                         If (drive.SSD) Then
                             Return True
                         End If

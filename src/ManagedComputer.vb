@@ -606,6 +606,7 @@ Partial Public Class ManagedComputer
         End Set
     End Property
     <UsageInformationAttribute(UsageInformationAttribute.Usage.Invisible)>
+    <ContextAccessFunctions("Computers", "GetAllInventoryProcesses", ContextAccessFunctions.ContextCallData.ManagedObjectId, "")>
     Public Property Processes As IList(Of IManagedComputerInventoryProcess) Implements IManagedComputer.Processes
         Get
             Return _Processes
@@ -642,7 +643,7 @@ Partial Public Class ManagedComputer
             _ExtraFieldData = value
         End Set
     End Property
-    <ContextAccessFunctions("Computers", "GetAllDetectedRoles", ContextAccessFunctions.ContextCallData.ManagedObjectId, "DetecedRoles")>
+    <ContextAccessFunctions("Computers", "GetAllDetectedRoles", ContextAccessFunctions.ContextCallData.ManagedObjectId, "DetectedRoles")>
     <EvvaLinComparer(EvvaLinComparer.Comparers.Contains, EvvaLinComparer.Comparers.NotContains),
       AvailableOptions(AvailableOptionsAttribute.OptionType.ContextCall, AvailableOptionsAttribute.OptionLimitation.LimitToList, "RoleDefinitions", "GetOptionListByGuid"),
      ComparerConversion("GetDetectedRolesAsGuidString")>
@@ -888,6 +889,7 @@ Partial Public Class ManagedComputer
             If ExtraFieldData Is Nothing AndAlso context IsNot Nothing Then
                 ExtraFieldData = context.Computers.GetExtraFieldData(ComputerId)
             End If
+            If ExtraFieldData Is Nothing Then Return ""
             ' The first entry whose GUID equals the requested one as an exact, case-sensitive
             ' string wins. Later duplicates are never reached.
             For Each myExtraFieldData As IManagedExtraFieldData In ExtraFieldData
@@ -1042,9 +1044,9 @@ Partial Public Class ManagedComputer
     Public ReadOnly Property IsProbe As Boolean Implements IManagedComputer.IsProbe
         Get
             If Flags IsNot Nothing Then
-                ' Only bit &H400 (1024) of Flags is tested, and other bits do not matter. Flags of
-                ' 3072 (both &H400 and &H800) counts as a probe and as virtual.
-                Return (Flags.Value And &H400) = &H400
+                ' Only bit &H80 (128) of Flags is tested, and other bits do not matter. Flags of
+                ' 2176 (both &H80 and &H800) counts as a probe and as virtual.
+                Return (Flags.Value And &H80) = &H80
             Else
                 Return False
             End If

@@ -48,6 +48,7 @@ Public Class ManagedComputerVideoCardInformation
         End Get
     End Property
     <UsageInformation(UsageInformationAttribute.Usage.Invisible)> _
+    <ContextAccessFunctions("Computers", "GetAllInventoryVideoCards", ContextAccessFunctions.ContextCallData.ManagedObjectId, "")>
     Public Property VideoCards As IList(Of IManagedComputerVideoCard) Implements IManagedComputerVideoCardInformation.VideoCards
 
     ' SQL Mapping File Methods

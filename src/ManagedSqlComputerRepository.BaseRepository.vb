@@ -63,7 +63,7 @@ Partial Public Class ManagedSqlComputerRepository
         argHelper.AddQuickSetData("ContactID", argComputer.ContactId, SqlHelper.ColumnTypes.SqlText)
         argHelper.AddQuickSetData("WarrantyEnd", argComputer.WarrantyEnd, SqlHelper.ColumnTypes.SqlText)
         argHelper.AddQuickSetData("Domain", argComputer.Domain, SqlHelper.ColumnTypes.SqlText)
-        argHelper.AddQuickSetData("DNSInfo", argComputer.Dns, SqlHelper.ColumnTypes.SqlText)
+        argHelper.AddQuickSetData("DNSInfo", If(argComputer.Dns Is Nothing OrElse argComputer.Dns.Count = 0, Nothing, String.Format("{0}:{1}:{2}", argComputer.Dns(0).Hostname, argComputer.Dns(0).Suffix, String.Join(";", If(argComputer.Dns(0).SearchServerOrder, New List(Of String))))), SqlHelper.ColumnTypes.SqlText)
     End Sub
 
     ''' <summary>
@@ -197,7 +197,7 @@ Partial Public Class ManagedSqlComputerRepository
         Return "Select Computers.ComputerId,Computers.Name,Flags,TotalMemory,ClientId,LocationId,BiosName,BiosFlash,BiosVer,BiosMFG," +
             " AssetDate, MAC,LastUsername,LocalAddress,RouterAddress,OS,Computers.Version,Processors,Comment,ContactId,WarrantyEnd," +
             " VirusScanner,VirusDefs,VirusAP,LastContact,LastInventory,DateAdded,ServiceVersion," +
-            " VirusScanners.Name as `VirusScannerName`, Computers.Domain, Computers.DNSInfo,ib.BiosDate, ib.SMBiosVersion, ib.UEFISupport," +
+            " VirusScanners.Name as `VirusScannerName`, Computers.Domain, Computers.DNSInfo, Computers.AssetTag,ib.BiosDate, ib.SMBiosVersion, ib.UEFISupport," +
             " ib.Portable, ib.VirtualMachine as `BiosVirtualMachine`," +
             " ios.SystemDrive,ios.MajorVersion, ios.MinorVersion, ios.Name, ios.ServicePack" +
             " From Computers" +
@@ -339,7 +339,7 @@ Partial Public Class ManagedSqlComputerRepository
         If argColumnName.ToLower.StartsWith("edf.") Then
             ' The name goes inside a quoted LIKE pattern, so backslashes and single quotes are
             ' doubled first: a'b\c becomes a''b\\c.
-            Dim edfName As String = argColumnName.Replace("edf.", "").Replace("\", "\\").Replace("'", "''")
+            Dim edfName As String = argColumnName.Substring(4).Replace("\", "\\").Replace("'", "''")
             ' argTargetId defaults to Nothing, which is 0 for an Integer, so this test means
             ' argTargetId > 0.
             If argTargetId > Nothing Then
@@ -355,6 +355,7 @@ Partial Public Class ManagedSqlComputerRepository
                     Return dataSet.Tables(0).Rows(0)(0).ToString
                 End If
             End Using
+            Return ""
         Else
             ' Check  multi-table records '
             If argColumnName.ToLower.StartsWith("processors.") Then
@@ -477,7 +478,7 @@ Partial Public Class ManagedSqlComputerRepository
         Using dataSet As DataSet = _sqlRepository.RetrieveDataSet(sqlStatement)
             If SqlHelper.IsDataSetPopulated(dataSet) Then
                 For Each row As DataRow In dataSet.Tables(0).Rows
-                    efID = row.Item("Id")
+                    efID = row.Item("ExtraFieldId")
                     If idList.Contains(efID) = False Then
                         Dim extraFieldData As New ManagedExtraFieldData
                         extraFieldData.ExtraFieldId = row.Item("ExtraFieldId")
@@ -2599,7 +2600,7 @@ Partial Public Class ManagedSqlComputerRepository
                                                       EvvaLinObjectModelInformation.DataTypeEnum.TypeNumber,
                                                       "",
                                                       "",
-                                                      "IFNULL(ROUND((SELECT MIN(Speed) FROM Inv_processor WHERE inv_processor.computerid = Computers.Computerid),2),0)",
+                                                      "IFNULL(ROUND((SELECT MIN(Speed)/1000 FROM Inv_processor WHERE inv_processor.computerid = Computers.Computerid),2),0)",
                                                       "Processor speed for the computer in GHz.",
                                                       "")
 

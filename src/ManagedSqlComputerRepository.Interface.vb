@@ -163,6 +163,7 @@ Partial Public Class ManagedSqlComputerRepository
                     ' Size is in MB, matching the Computer.MemorySlots.Size.MB search entry.
                     slot.Size = CInt(row("Size"))
                     slot.MemoryType = CInt(row("MemoryType"))
+                    slot.Speed = CInt(row("Speed"))
                     slot.Manufacturer = row("Manufacturer").ToString
                     slot.SerialNumber = row("SerialNumber").ToString
                     slot.PartNumber = row("PartNumber").ToString
@@ -424,15 +425,108 @@ Partial Public Class ManagedSqlComputerRepository
         Return videoCardList
     End Function
 
+    ''' <summary>
+    ''' Replaces the computer's inv_chassis rows with one row per item of argList, in the columns
+    ''' GetAllInventoryChassis reads. Unset numbers are written as 0 and an unset DateUpdated as
+    ''' now. Returns the number of rows written.
+    ''' </summary>
     Public Function SaveAllInventoryChassis(argComputerId As Integer, argList As IList(Of IManagedComputerInventoryChassis)) As Integer Implements IManagedComputerRepository.SaveAllInventoryChassis
-        Return -1
+        DeleteInventoryRows("inv_chassis", argComputerId)
+        For Each chassis As IManagedComputerInventoryChassis In argList
+            Dim helper As New SqlHelper("inv_chassis")
+            helper.AddQuickSetData("ComputerID", argComputerId, SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("Manufacturer", chassis.Manufacturer, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("ProductName", chassis.ProductName, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("Version", chassis.Version, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("SerialNumber", chassis.SerialNumber, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("UUID", chassis.Uuid, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("SKUNumber", chassis.SkuNumber, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("Family", chassis.Family, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("ChassisType", chassis.ChassisType, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("ChassisLock", chassis.ChassisLock.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("AssetTag", chassis.AssetTag, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("HeightUnits", chassis.HeightUnits.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("SystemBootState", chassis.SystemBootState.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("PowerSupplyBootState", chassis.PowerSupplyBootState.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("ThermalBootState", chassis.ThermalBootState.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("MBProduct", chassis.MbProduct, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("MBSerialNumber", chassis.MbSerialNumber, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("MBVersion", chassis.MbVersion, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("MBManufacturer", chassis.MbManufacturer, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("DateUpdated", If(chassis.DateUpdated, Date.Now), SqlHelper.ColumnTypes.SqlDateTime)
+            _sqlRepository.ExecuteStatement(helper.BuildQuickInsertSqlStatment(False, False))
+        Next
+        Return argList.Count
     End Function
 
+    ''' <summary>
+    ''' Replaces the computer's Inv_MemorySlots rows with one row per item of argList, in the
+    ''' columns GetAllInventoryMemorySlots reads. Returns the number of rows written.
+    ''' </summary>
     Public Function SaveAllInventoryMemorySlots(argComputerId As Integer, argList As IList(Of IManagedComputerInventoryMemorySlot)) As Integer Implements IManagedComputerRepository.SaveAllInventoryMemorySlots
-        Return -1
+        DeleteInventoryRows("Inv_MemorySlots", argComputerId)
+        For Each slot As IManagedComputerInventoryMemorySlot In argList
+            Dim helper As New SqlHelper("Inv_MemorySlots")
+            helper.AddQuickSetData("SlotHandle", slot.SlotHande, SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("ComputerID", argComputerId, SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("Name", slot.Name, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("Bank", slot.Bank, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("FormFactor", slot.FormFactor.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("TotalWidth", slot.TotalWidth.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("DataWidth", slot.DataWidth.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("Size", slot.Size.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("MemoryType", slot.MemoryType.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("Speed", slot.Speed.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("Manufacturer", slot.Manufacturer, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("SerialNumber", slot.SerialNumber, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("PartNumber", slot.PartNumber, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("AssetTag", slot.AssetTag, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("DateUpdated", If(slot.DateUpdated, Date.Now), SqlHelper.ColumnTypes.SqlDateTime)
+            _sqlRepository.ExecuteStatement(helper.BuildQuickInsertSqlStatment(False, False))
+        Next
+        Return argList.Count
     End Function
 
+    ''' <summary>
+    ''' Replaces the computer's Inv_processor rows with one row per item of argList, in the columns
+    ''' GetAllInventoryProcessors reads. Returns the number of rows written.
+    ''' </summary>
     Public Function SaveAllInventoryProcessors(argComputerId As Integer, argList As IList(Of IManagedComputerInventoryProcessor)) As Integer Implements IManagedComputerRepository.SaveAllInventoryProcessors
-        Return -1
+        DeleteInventoryRows("Inv_processor", argComputerId)
+        For Each proc As IManagedComputerInventoryProcessor In argList
+            Dim helper As New SqlHelper("Inv_processor")
+            helper.AddQuickSetData("ProcessorHandle", proc.ProcessorHandle, SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("ComputerID", argComputerId, SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("Name", proc.Name, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("Socket", proc.Socket, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("Enabled", proc.IsEnabled.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("Family", proc.Family, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("Manufacturer", proc.Manufacturer, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("Speed", proc.Speed.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("L1Cache", proc.L1Cache.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("L2Cache", proc.L2Cache.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("L3Cache", proc.L3Cache.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("SerialNumber", proc.SerialNumber, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("PartNumber", proc.PartNumber, SqlHelper.ColumnTypes.SqlText)
+            helper.AddQuickSetData("Cores", proc.Cores.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("Threads", proc.Threads.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("64bit", proc.Is64Bit.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("Dep", proc.IsDep.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("Virutalization", proc.IsVirtual.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("PowerControl", proc.HasPowerControl.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("HardwareThread", proc.HadHardwareThreading.GetValueOrDefault(), SqlHelper.ColumnTypes.SqlInteger)
+            helper.AddQuickSetData("DateUpdated", If(proc.DateUpdated, Date.Now), SqlHelper.ColumnTypes.SqlDateTime)
+            _sqlRepository.ExecuteStatement(helper.BuildQuickInsertSqlStatment(False, False))
+        Next
+        Return argList.Count
     End Function
+
+    ''' <summary>
+    ''' Removes one computer's rows from an inventory table before a SaveAllInventory* rewrite.
+    ''' </summary>
+    Private Sub DeleteInventoryRows(argTable As String, argComputerId As Integer)
+        Dim helper As New SqlHelper(argTable)
+        helper.AddQuickWhereData("ComputerID", argComputerId, SqlHelper.ColumnTypes.SqlInteger)
+        _sqlRepository.ExecuteStatement(helper.BuildQuickDeleteSqlStatment(False))
+    End Sub
 End Class
