@@ -229,6 +229,311 @@ CREATE TABLE AlertTemplate (
 
 -- == issue 4: computers ==
 
+-- Flags, TotalMemory, ClientId, LocationId and ContactId are read with CLng or as they come, so a
+-- computer is written with them set. DNSInfo holds 'host:suffix:server1;server2'; VirusDefs
+-- 'yyyyMMdd'; Uptime minutes (negative: -1 shut down, -2 standby, -3 updating).
+CREATE TABLE Computers (
+  ComputerID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) DEFAULT '',
+  Flags INT NOT NULL DEFAULT 0,
+  FeatureFlags INT NOT NULL DEFAULT 0,
+  TotalMemory INT NOT NULL DEFAULT 0,
+  ClientID INT NOT NULL DEFAULT 0,
+  LocationID INT NOT NULL DEFAULT 0,
+  ContactID INT NOT NULL DEFAULT 0,
+  BiosName VARCHAR(255) DEFAULT '',
+  BiosFlash VARCHAR(255) DEFAULT '',
+  BiosVer VARCHAR(255) DEFAULT '',
+  BiosMFG VARCHAR(255) DEFAULT '',
+  AssetDate DATETIME NULL,
+  AssetTag VARCHAR(255) DEFAULT '',
+  MAC VARCHAR(50) DEFAULT '',
+  LastUsername VARCHAR(255) DEFAULT '',
+  UserName VARCHAR(255) DEFAULT '',
+  LocalAddress VARCHAR(50) DEFAULT '',
+  RouterAddress VARCHAR(50) DEFAULT '',
+  OS VARCHAR(255) DEFAULT '',
+  Version VARCHAR(255) DEFAULT '',
+  Processors VARCHAR(255) DEFAULT '',
+  Comment TEXT,
+  WarrantyEnd DATETIME NULL,
+  VirusScanner INT NOT NULL DEFAULT 0,
+  VirusDefs VARCHAR(20) DEFAULT '',
+  VirusAP INT NOT NULL DEFAULT 0,
+  LastContact DATETIME NULL,
+  LastInventory DATETIME NULL,
+  DateAdded DATETIME NULL DEFAULT CURRENT_TIMESTAMP,
+  ServiceVersion VARCHAR(50) DEFAULT '',
+  Domain VARCHAR(255) DEFAULT '',
+  DNSInfo VARCHAR(1000) DEFAULT '',
+  WinDir VARCHAR(255) DEFAULT '',
+  Uptime INT NOT NULL DEFAULT 0,
+  ScoreCPU DECIMAL(5,2) NULL,
+  ScoreD3D DECIMAL(5,2) NULL,
+  ScoreDisk DECIMAL(5,2) NULL,
+  ScoreGraphics DECIMAL(5,2) NULL,
+  ScoreMemory DECIMAL(5,2) NULL,
+  KEY (ClientID),
+  KEY (LocationID)
+);
+
+CREATE TABLE VirusScanners (
+  VSCanID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) DEFAULT ''
+);
+
+-- BiosDate is text as '%m/%d/%Y'.
+CREATE TABLE Inv_Bios (
+  ComputerID INT NOT NULL PRIMARY KEY,
+  BiosDate VARCHAR(20) DEFAULT '',
+  SMBiosVersion VARCHAR(50) DEFAULT '',
+  UEFISupport TINYINT(1) NOT NULL DEFAULT 0,
+  Portable TINYINT(1) NOT NULL DEFAULT 0,
+  VirtualMachine TINYINT(1) NOT NULL DEFAULT 0
+);
+
+CREATE TABLE Inv_OperatingSystem (
+  ComputerID INT NOT NULL PRIMARY KEY,
+  SystemDrive VARCHAR(10) DEFAULT '',
+  MajorVersion INT NOT NULL DEFAULT 0,
+  MinorVersion INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) DEFAULT '',
+  ServicePack VARCHAR(255) DEFAULT '',
+  Version VARCHAR(50) DEFAULT '',
+  NET_Version VARCHAR(255) DEFAULT ''
+);
+
+-- Sizes in MB.
+CREATE TABLE Drives (
+  DriveID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ComputerID INT NOT NULL DEFAULT 0,
+  Letter VARCHAR(10) DEFAULT '',
+  Size INT NOT NULL DEFAULT 0,
+  Free INT NOT NULL DEFAULT 0,
+  FileSystem VARCHAR(50) DEFAULT '',
+  Model VARCHAR(255) DEFAULT '',
+  SmartStatus VARCHAR(255) DEFAULT '',
+  Missing TINYINT(1) NOT NULL DEFAULT 0,
+  Last_Date DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  VolumeName VARCHAR(255) DEFAULT '',
+  BackupFlag INT NOT NULL DEFAULT 0,
+  SSD TINYINT(1) NOT NULL DEFAULT 0,
+  Internal TINYINT(1) NOT NULL DEFAULT 1,
+  KEY (ComputerID)
+);
+
+CREATE TABLE Inv_Chassis (
+  ComputerID INT NOT NULL DEFAULT 0,
+  Manufacturer VARCHAR(255) DEFAULT '',
+  ProductName VARCHAR(255) DEFAULT '',
+  Version VARCHAR(255) DEFAULT '',
+  SerialNumber VARCHAR(255) DEFAULT '',
+  UUID VARCHAR(64) DEFAULT '',
+  SKUNumber VARCHAR(255) DEFAULT '',
+  Family VARCHAR(255) DEFAULT '',
+  ChassisType VARCHAR(255) DEFAULT '',
+  ChassisLock INT NOT NULL DEFAULT 0,
+  AssetTag VARCHAR(255) DEFAULT '',
+  HeightUnits INT NOT NULL DEFAULT 0,
+  SystemBootState INT NOT NULL DEFAULT 0,
+  PowerSupplyBootState INT NOT NULL DEFAULT 0,
+  ThermalBootState INT NOT NULL DEFAULT 0,
+  MBProduct VARCHAR(255) DEFAULT '',
+  MBSerialNumber VARCHAR(255) DEFAULT '',
+  MBVersion VARCHAR(255) DEFAULT '',
+  MBManufacturer VARCHAR(255) DEFAULT '',
+  DateUpdated DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  KEY (ComputerID)
+);
+
+-- Size in MB, Speed in MHz; FormFactor and MemoryType are CIM codes (cim_memorytype).
+CREATE TABLE Inv_MemorySlots (
+  SlotHandle INT NOT NULL DEFAULT 0,
+  ComputerID INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) DEFAULT '',
+  Bank VARCHAR(255) DEFAULT '',
+  FormFactor INT NOT NULL DEFAULT 0,
+  TotalWidth INT NOT NULL DEFAULT 0,
+  DataWidth INT NOT NULL DEFAULT 0,
+  Size INT NOT NULL DEFAULT 0,
+  MemoryType INT NOT NULL DEFAULT 0,
+  Speed INT NOT NULL DEFAULT 0,
+  Manufacturer VARCHAR(255) DEFAULT '',
+  SerialNumber VARCHAR(255) DEFAULT '',
+  PartNumber VARCHAR(255) DEFAULT '',
+  AssetTag VARCHAR(255) DEFAULT '',
+  DateUpdated DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  KEY (ComputerID)
+);
+
+-- Speed in MHz; Family is a cim_processorfamily ID.
+CREATE TABLE Inv_Processor (
+  ProcessorHandle INT NOT NULL DEFAULT 0,
+  ComputerID INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) DEFAULT '',
+  Socket VARCHAR(255) DEFAULT '',
+  Enabled TINYINT(1) NOT NULL DEFAULT 0,
+  Family VARCHAR(50) DEFAULT '',
+  Manufacturer VARCHAR(255) DEFAULT '',
+  Speed INT NOT NULL DEFAULT 0,
+  L1Cache INT NOT NULL DEFAULT 0,
+  L2Cache INT NOT NULL DEFAULT 0,
+  L3Cache INT NOT NULL DEFAULT 0,
+  SerialNumber VARCHAR(255) DEFAULT '',
+  PartNumber VARCHAR(255) DEFAULT '',
+  Cores INT NOT NULL DEFAULT 0,
+  Threads INT NOT NULL DEFAULT 0,
+  `64bit` TINYINT(1) NOT NULL DEFAULT 0,
+  Dep TINYINT(1) NOT NULL DEFAULT 0,
+  Virutalization TINYINT(1) NOT NULL DEFAULT 0,
+  PowerControl TINYINT(1) NOT NULL DEFAULT 0,
+  HardwareThread TINYINT(1) NOT NULL DEFAULT 0,
+  DateUpdated DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  KEY (ComputerID)
+);
+
+-- Modules is a ':'-separated list; MemSize in bytes.
+CREATE TABLE Processes (
+  ComputerID INT NOT NULL DEFAULT 0,
+  ProcID INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) DEFAULT '',
+  ProcPath VARCHAR(1000) DEFAULT '',
+  Args TEXT,
+  CPUTime INT NOT NULL DEFAULT 0,
+  MemSize BIGINT NOT NULL DEFAULT 0,
+  Modules TEXT,
+  Priority INT NOT NULL DEFAULT 0,
+  KEY (ComputerID)
+);
+
+-- Size in bytes.
+CREATE TABLE Software (
+  ComputerID INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) DEFAULT '',
+  Version VARCHAR(255) DEFAULT '',
+  DateInstalled DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  Location VARCHAR(1000) DEFAULT '',
+  Last_Date DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  Size BIGINT NOT NULL DEFAULT 0,
+  Uninstall TEXT,
+  KEY (ComputerID)
+);
+
+CREATE TABLE Services (
+  ComputerID INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) DEFAULT '',
+  Display VARCHAR(255) DEFAULT '',
+  Driver INT NOT NULL DEFAULT 0,
+  PathName VARCHAR(1000) DEFAULT '',
+  RunLevels VARCHAR(255) DEFAULT '',
+  Startup VARCHAR(50) DEFAULT '',
+  State VARCHAR(50) DEFAULT '',
+  ServiceType VARCHAR(50) DEFAULT '',
+  Username VARCHAR(255) DEFAULT '',
+  KEY (ComputerID)
+);
+
+CREATE TABLE Inv_Devices (
+  ComputerID INT NOT NULL DEFAULT 0,
+  PNPDeviceID VARCHAR(255) DEFAULT '',
+  Name VARCHAR(255) DEFAULT '',
+  DeviceType VARCHAR(255) DEFAULT '',
+  DriverVersion VARCHAR(255) DEFAULT '',
+  DriverDate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  DriverName VARCHAR(255) DEFAULT '',
+  DriverFile VARCHAR(1000) DEFAULT '',
+  Manufacturer VARCHAR(255) DEFAULT '',
+  DateUpdated DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  KEY (ComputerID)
+);
+
+CREATE TABLE Inv_NetworkCard (
+  ComputerID INT NOT NULL DEFAULT 0,
+  PNPDeviceID VARCHAR(255) DEFAULT '',
+  Description VARCHAR(255) DEFAULT '',
+  AdapterType VARCHAR(255) DEFAULT '',
+  Mac VARCHAR(50) DEFAULT '',
+  IPAddress VARCHAR(255) DEFAULT '',
+  NetMask VARCHAR(255) DEFAULT '',
+  Gateway VARCHAR(255) DEFAULT '',
+  DHCPEnabled TINYINT(1) NOT NULL DEFAULT 0,
+  DateUpdated DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  KEY (ComputerID)
+);
+
+-- Memory in MB, as text the summaries add up with CLng.
+CREATE TABLE Inv_VideoCard (
+  ComputerID INT NOT NULL DEFAULT 0,
+  PNPDeviceID VARCHAR(255) DEFAULT '',
+  VideoProcessor VARCHAR(255) DEFAULT '',
+  Mode VARCHAR(255) DEFAULT '',
+  Memory VARCHAR(50) NOT NULL DEFAULT '0',
+  Architecture VARCHAR(255) DEFAULT '',
+  MemoryType VARCHAR(255) DEFAULT '',
+  AdapterDAC VARCHAR(255) DEFAULT '',
+  BitsPerPixel INT NOT NULL DEFAULT 0,
+  DateUpdated DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  KEY (ComputerID)
+);
+
+-- Type 1 assigned by hand, 2 excluded; other rows count while CurrentlyDetected = 1.
+CREATE TABLE RoleDefinitions (
+  RoleDefinitionID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  RoleName VARCHAR(255) DEFAULT '',
+  RoleType VARCHAR(255) DEFAULT '',
+  RoleSubType VARCHAR(255) DEFAULT '',
+  RoleDetectionGuid VARCHAR(36) DEFAULT ''
+);
+
+CREATE TABLE ComputerRoleDefinitions (
+  ComputerID INT NOT NULL DEFAULT 0,
+  RoleDefinitionID INT NOT NULL DEFAULT 0,
+  SerialKey VARCHAR(255) DEFAULT '',
+  ProductKey VARCHAR(255) DEFAULT '',
+  Type INT NOT NULL DEFAULT 0,
+  CurrentlyDetected TINYINT(1) NOT NULL DEFAULT 0,
+  PRIMARY KEY (ComputerID, RoleDefinitionID)
+);
+
+CREATE TABLE ComputerConfig (
+  ComputerID INT NOT NULL PRIMARY KEY,
+  BalloonTipTitleText VARCHAR(255) DEFAULT '',
+  TrayText VARCHAR(255) DEFAULT '',
+  CacheDir VARCHAR(255) DEFAULT '',
+  CacheUsername VARCHAR(255) DEFAULT '',
+  HeartbeatFrequency INT NOT NULL DEFAULT 0,
+  HeartbeatPort INT NOT NULL DEFAULT 0,
+  HeartbeatServer VARCHAR(255) DEFAULT '',
+  HeartbeatEnable TINYINT(1) NOT NULL DEFAULT 0,
+  EnableRSS TINYINT(1) NOT NULL DEFAULT 0,
+  ProxyServer VARCHAR(255) DEFAULT '',
+  ProxyUsername VARCHAR(255) DEFAULT '',
+  RSSFeedAddress1 VARCHAR(255) DEFAULT '',
+  RSSFeedAddress2 VARCHAR(255) DEFAULT '',
+  RSSFeedAddress3 VARCHAR(255) DEFAULT '',
+  RSSFeedAddress4 VARCHAR(255) DEFAULT '',
+  ServerAddress VARCHAR(255) DEFAULT '',
+  TechConnectedTitle VARCHAR(255) DEFAULT '',
+  TempDir VARCHAR(255) DEFAULT '',
+  TicketFromName VARCHAR(255) DEFAULT '',
+  TicketSubjectName VARCHAR(255) DEFAULT ''
+);
+
+CREATE TABLE ProbeConfig (
+  ProbeID INT NOT NULL PRIMARY KEY,
+  EvvaLinPush INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE cim_memorytype (
+  MemoryType INT NOT NULL PRIMARY KEY,
+  Description VARCHAR(255) DEFAULT ''
+);
+
+CREATE TABLE cim_processorfamily (
+  ID INT NOT NULL PRIMARY KEY,
+  Value VARCHAR(255) DEFAULT ''
+);
+
 -- == issue 5: devices and tickets ==
 
 -- == issue 6: search ==
