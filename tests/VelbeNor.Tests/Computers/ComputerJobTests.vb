@@ -110,10 +110,11 @@ Namespace Computers
             Assert.Contains(New KeyValuePair(Of String, String)(roleIds(3).ToString, "role3"), ctx.RoleDefinitions().GetOptionListById())
         End Sub
 
-        ''' <summary>Two FORM=1 fields with defaults (ID 0); the computer has its own value for the first.</summary>
+        ''' <summary>Two FORM=1 fields with defaults (ID 0); the computer has its own value for the first,
+        ''' which is made last so that its default is not the last row read.</summary>
         Friend Shared Function NewExtraFields(id As Integer) As String()
             Dim f = {NewGuid(), NewGuid()}
-            Dim ids = f.Select(Function(g) Sql.ExecuteInsertGetIdentifier($"INSERT INTO ExtraField (LTGuid, Name, Form) VALUES ('{g}', 'n{g}', 1)")).ToArray
+            Dim ids = f.Reverse.Select(Function(g) Sql.ExecuteInsertGetIdentifier($"INSERT INTO ExtraField (LTGuid, Name, Form) VALUES ('{g}', 'n{g}', 1)")).ToArray.Reverse.ToArray
             Sql.ExecuteStatement($"INSERT INTO ExtraFieldData (ID, ExtraFieldId, Value) VALUES (0,{ids(0)},'default1'),(0,{ids(1)},'default2'),({id},{ids(0)},'own1')")
             Return f
         End Function

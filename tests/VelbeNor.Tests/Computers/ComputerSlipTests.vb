@@ -27,7 +27,7 @@ Namespace Computers
             Dim id = ComputerJobTests.NewComputer(ctx).ComputerId
             Dim f = ComputerJobTests.NewExtraFields(id)
             Assert.Equal("own1", ctx.Computers().GetColumnPreviewData("EDF.n" & f(0), id))
-            Assert.Equal("", ctx.Computers().GetColumnPreviewData("edf.no such field", id))
+            Assert.Equal("", ctx.Computers().GetColumnPreviewData("edf.nosuchfield", id))
         End Sub
 
         <Fact>
