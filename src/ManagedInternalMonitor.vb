@@ -72,9 +72,39 @@ Public Class ManagedInternalMonitor
     End Property
 
     Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
+        Dim xmlChildNode As Xml.XmlNode = argXmlNode.FirstChild
+        While xmlChildNode IsNot Nothing
+            Select Case xmlChildNode.Name
+                Case NameOf(AgentId) : AgentId = CInt(xmlChildNode.InnerText)
+                Case NameOf(AlertAction) : AlertAction = CInt(xmlChildNode.InnerText)
+                Case NameOf(AlertMessage) : AlertMessage = xmlChildNode.InnerText
+                Case NameOf(CheckAction) : CheckAction = CInt(xmlChildNode.InnerText)
+                Case NameOf(ClientId) : ClientId = CInt(xmlChildNode.InnerText)
+                Case NameOf(ComputerId) : ComputerId = CInt(xmlChildNode.InnerText)
+                Case NameOf(DataOut) : DataOut = xmlChildNode.InnerText
+                Case NameOf(FailCount) : FailCount = CInt(xmlChildNode.InnerText)
+                Case NameOf(LocationId) : LocationId = CInt(xmlChildNode.InnerText)
+                Case NameOf(Name) : Name = xmlChildNode.InnerText
+                Case NameOf(What) : What = xmlChildNode.InnerText
+                Case NameOf(Where) : Where = xmlChildNode.InnerText
+            End Select
+            xmlChildNode = xmlChildNode.NextSibling
+        End While
     End Sub
 
     Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(AgentId), AgentId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(AlertAction), AlertAction)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(AlertMessage), AlertMessage)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(CheckAction), CheckAction)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(ClientId), ClientId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(ComputerId), ComputerId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(DataOut), DataOut)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(FailCount), FailCount)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(LocationId), LocationId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(Name), Name)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(What), What)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(Where), Where)
     End Sub
 
 #Region "IFieldMap Functions"

@@ -97,11 +97,53 @@ Public Class ManagedMobileDevice
     Private Const FieldMapBase As String = "MobileDevice"
 
     Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
-
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(ClientId), ClientId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(ContactId), ContactId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(DeviceName), DeviceName)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(LocationId), LocationId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(MobileId), MobileId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(ModelName), ModelName)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(OS), OS)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(DeviceType), DeviceType)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(OSVersion), OSVersion)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(PropertyStatus), PropertyStatus)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(MAC), MAC)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(IPAddress), IPAddress)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(UDID), UDID)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(CPUCoreCount), CPUCoreCount)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(CPUType), CPUType)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(DiskTotal), DiskTotal)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(ManufacturerName), ManufacturerName)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(PhoneNumber), PhoneNumber)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(TotalMemory), TotalMemory)
     End Sub
 
     Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
-
+        Dim xmlChildNode As Xml.XmlNode = argXmlNode.FirstChild
+        While xmlChildNode IsNot Nothing
+            Select Case xmlChildNode.Name
+                Case NameOf(ClientId) : ClientId = CInt(xmlChildNode.InnerText)
+                Case NameOf(ContactId) : ContactId = CInt(xmlChildNode.InnerText)
+                Case NameOf(DeviceName) : DeviceName = xmlChildNode.InnerText
+                Case NameOf(LocationId) : LocationId = CInt(xmlChildNode.InnerText)
+                Case NameOf(MobileId) : MobileId = CInt(xmlChildNode.InnerText)
+                Case NameOf(ModelName) : ModelName = xmlChildNode.InnerText
+                Case NameOf(OS) : OS = CType([Enum].Parse(GetType(ManagedEnums.MobileOperatingSystem), xmlChildNode.InnerText), ManagedEnums.MobileOperatingSystem)
+                Case NameOf(DeviceType) : DeviceType = CType([Enum].Parse(GetType(ManagedEnums.MobileDeviceType), xmlChildNode.InnerText), ManagedEnums.MobileDeviceType)
+                Case NameOf(OSVersion) : OSVersion = xmlChildNode.InnerText
+                Case NameOf(PropertyStatus) : PropertyStatus = CType([Enum].Parse(GetType(ManagedEnums.MobilePropertyStatus), xmlChildNode.InnerText), ManagedEnums.MobilePropertyStatus)
+                Case NameOf(MAC) : MAC = xmlChildNode.InnerText
+                Case NameOf(IPAddress) : IPAddress = xmlChildNode.InnerText
+                Case NameOf(UDID) : UDID = xmlChildNode.InnerText
+                Case NameOf(CPUCoreCount) : CPUCoreCount = CInt(xmlChildNode.InnerText)
+                Case NameOf(CPUType) : CPUType = xmlChildNode.InnerText
+                Case NameOf(DiskTotal) : DiskTotal = CInt(xmlChildNode.InnerText)
+                Case NameOf(ManufacturerName) : ManufacturerName = xmlChildNode.InnerText
+                Case NameOf(PhoneNumber) : PhoneNumber = xmlChildNode.InnerText
+                Case NameOf(TotalMemory) : TotalMemory = CInt(xmlChildNode.InnerText)
+            End Select
+            xmlChildNode = xmlChildNode.NextSibling
+        End While
     End Sub
 
     Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IManagedObject.GetValueFromFieldMap

@@ -74,9 +74,41 @@ Public Class ManagedNetworkDevice
     End Property
 
     Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
+        Dim xmlChildNode As Xml.XmlNode = argXmlNode.FirstChild
+        While xmlChildNode IsNot Nothing
+            Select Case xmlChildNode.Name
+                Case NameOf(DeviceId) : DeviceId = CInt(xmlChildNode.InnerText)
+                Case NameOf(Name) : Name = xmlChildNode.InnerText
+                Case NameOf(LocationId) : LocationId = CInt(xmlChildNode.InnerText)
+                Case NameOf(AssetDate) : AssetDate = CDate(xmlChildNode.InnerText)
+                Case NameOf(MAC) : MAC = xmlChildNode.InnerText
+                Case NameOf(LastContact) : LastContact = CDate(xmlChildNode.InnerText)
+                Case NameOf(IPAddress) : IPAddress = xmlChildNode.InnerText
+                Case NameOf(DeviceType) : DeviceType = CType([Enum].Parse(GetType(ManagedEnums.NetworkDeviceType), xmlChildNode.InnerText), ManagedEnums.NetworkDeviceType)
+                Case NameOf(OS) : OS = xmlChildNode.InnerText
+                Case NameOf(ManufacturerName) : ManufacturerName = xmlChildNode.InnerText
+                Case NameOf(Sync) : Sync = CInt(xmlChildNode.InnerText)
+                Case NameOf(ModelName) : ModelName = xmlChildNode.InnerText
+                Case NameOf(OpenPorts) : OpenPorts = xmlChildNode.InnerText
+            End Select
+            xmlChildNode = xmlChildNode.NextSibling
+        End While
     End Sub
 
     Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(DeviceId), DeviceId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(Name), Name)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(LocationId), LocationId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(AssetDate), AssetDate)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(MAC), MAC)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(LastContact), LastContact)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(IPAddress), IPAddress)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(DeviceType), DeviceType)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(OS), OS)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(ManufacturerName), ManufacturerName)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(Sync), Sync)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(ModelName), ModelName)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(OpenPorts), OpenPorts)
     End Sub
 
 #Region "IFieldMap Functions"

@@ -60,11 +60,39 @@ Public Class ManagedRemoteMonitor
 
 
     Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
-
+        Dim xmlChildNode As Xml.XmlNode = argXmlNode.FirstChild
+        While xmlChildNode IsNot Nothing
+            Select Case xmlChildNode.Name
+                Case NameOf(AgentId) : AgentId = CInt(xmlChildNode.InnerText)
+                Case NameOf(AlertAction) : AlertAction = CInt(xmlChildNode.InnerText)
+                Case NameOf(AlertMessage) : AlertMessage = xmlChildNode.InnerText
+                Case NameOf(CheckAction) : CheckAction = CInt(xmlChildNode.InnerText)
+                Case NameOf(ContactId) : ContactId = CInt(xmlChildNode.InnerText)
+                Case NameOf(DataOut) : DataOut = xmlChildNode.InnerText
+                Case NameOf(GroupId) : GroupId = CInt(xmlChildNode.InnerText)
+                Case NameOf(Interval) : Interval = CInt(xmlChildNode.InnerText)
+                Case NameOf(Name) : Name = xmlChildNode.InnerText
+                Case NameOf(SearchId) : SearchId = CInt(xmlChildNode.InnerText)
+                Case NameOf(What) : What = xmlChildNode.InnerText
+                Case NameOf(Where) : Where = xmlChildNode.InnerText
+            End Select
+            xmlChildNode = xmlChildNode.NextSibling
+        End While
     End Sub
 
     Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
-
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(AgentId), AgentId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(AlertAction), AlertAction)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(AlertMessage), AlertMessage)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(CheckAction), CheckAction)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(ContactId), ContactId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(DataOut), DataOut)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(GroupId), GroupId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(Interval), Interval)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(Name), Name)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(SearchId), SearchId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(What), What)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(Where), Where)
     End Sub
 
 #End Region

@@ -19,7 +19,8 @@ Public Class ManagedSqlInternalMonitorRepository
         Dim helper As New SqlHelper("agents")
         PopulateSqlHelperFromMonitor(helper, entity)
 
-        Return _db.ExecuteInsertGetIdentifier(helper.BuildQuickInsertSqlStatment(False, False))
+        entity.AgentId = _db.ExecuteInsertGetIdentifier(helper.BuildQuickInsertSqlStatment(False, False))
+        Return entity.AgentId
     End Function
 
 
@@ -62,6 +63,7 @@ Public Class ManagedSqlInternalMonitorRepository
     Public Function Update(entity As IManagedInternalMonitor) As Integer Implements IManagedRepository(Of IManagedInternalMonitor).Update
         Dim helper As New SqlHelper("agents")
         PopulateSqlHelperFromMonitor(helper, entity)
+        helper.AddQuickWhereData("AgentId", entity.AgentId)
 
         Return _db.ExecuteInsertGetIdentifier(helper.BuildQuickUpdateSqlStatment(False))
     End Function

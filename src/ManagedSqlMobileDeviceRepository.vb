@@ -124,6 +124,7 @@ Public Class ManagedSqlMobileDeviceRepository
         Using dataSet = _sqlRepository.RetrieveDataSet(sqlStatement)
             If SqlHelper.IsDataSetPopulated(dataSet) Then
                 For Each row As DataRow In dataSet.Tables(0).Rows
+                    If IsDBNull(row("AppName")) Then Continue For
                     Dim hardware = New ManagedMobileDeviceApp
                     ' The IsDBNull checks handle the app-less row from the LEFT JOIN. In that
                     ' case the list holds one app whose fields are left unset.
@@ -158,12 +159,12 @@ Public Class ManagedSqlMobileDeviceRepository
                 .MAC = argRow("MAC").ToString,
                 .IPAddress = argRow("IPAddr").ToString,
                 .UDID = argRow("UDID").ToString,
-                .CPUCoreCount = CType(argRow("CpuTotal"), Integer),
+                .CPUCoreCount = If(IsDBNull(argRow("CpuTotal")), 0, CType(argRow("CpuTotal"), Integer)),
                 .ManufacturerName = argRow("Manufacturer").ToString,
                 .CPUType = argRow("CpuType").ToString,
-                .DiskTotal = CType(argRow("DiskTotal"), Integer),
+                .DiskTotal = If(IsDBNull(argRow("DiskTotal")), 0, CType(argRow("DiskTotal"), Integer)),
                 .PhoneNumber = argRow("PhoneNumber").ToString,
-                .TotalMemory = CType(argRow("TotalMemory"), Integer)
+                .TotalMemory = If(IsDBNull(argRow("TotalMemory")), 0, CType(argRow("TotalMemory"), Integer))
             }
     End Function
 
@@ -189,13 +190,12 @@ Public Class ManagedSqlMobileDeviceRepository
         ' Column names that start with "edf" in any case are extra fields, looked up by name
         ' with LIKE, so % and _ in the name act as wildcards. Backslashes and single quotes
         ' are doubled so the name stays inside the MySQL string literal. When no value is
-        ' found, execution goes on to the generic column query below, still using the edf
-        ' name.
+        ' found, the result is "".
         If (argColumnName.ToLower.StartsWith("edf") = True) Then
             If argTargetId > 0 Then
-                sqlStatement = String.Format("SELECT Value FROM ExtraFieldData LEFT JOIN extraField ON ExtraFieldData.ExtraFieldId=ExtraField.Id WHERE `extrafield`.`FORM`={0} AND `extrafield`.`Name` LIKE '{1}' AND `extrafielddata`.`ID` = {2};", 8, argColumnName.Replace("\", "\\").Replace("'", "''"), argTargetId)
+                sqlStatement = String.Format("SELECT Value FROM ExtraFieldData LEFT JOIN extraField ON ExtraFieldData.ExtraFieldId=ExtraField.Id WHERE `extrafield`.`FORM`={0} AND `extrafield`.`Name` LIKE '{1}' AND `extrafielddata`.`ID` = {2};", 8, argColumnName.Substring(4).Replace("\", "\\").Replace("'", "''"), argTargetId)
             Else
-                sqlStatement = String.Format("SELECT Value FROM ExtraFieldData LEFT JOIN extraField ON ExtraFieldData.ExtraFieldId=ExtraField.Id WHERE FORM={0} AND Name LIKE '{1}' ORDER BY RAND() LIMIT 1", 8, argColumnName.Replace("\", "\\").Replace("'", "''"))
+                sqlStatement = String.Format("SELECT Value FROM ExtraFieldData LEFT JOIN extraField ON ExtraFieldData.ExtraFieldId=ExtraField.Id WHERE FORM={0} AND Name LIKE '{1}' ORDER BY RAND() LIMIT 1", 8, argColumnName.Substring(4).Replace("\", "\\").Replace("'", "''"))
             End If
 
             Using dataSet = _sqlRepository.RetrieveDataSet(sqlStatement)
@@ -204,6 +204,7 @@ Public Class ManagedSqlMobileDeviceRepository
                     Return retVal
                 End If
             End Using
+            Return ""
         ElseIf argColumnName = "OS" Then
             'If user is previewing rather than script design we need to do some kind of translation on the preview data
             If argTargetId > 0 Then
@@ -230,7 +231,7 @@ Public Class ManagedSqlMobileDeviceRepository
 
                 Return CType(v.GetValue(i), MobileOperatingSystem).ToString
             End If
-        ElseIf argColumnName = "DeviceType." Then
+        ElseIf argColumnName.StartsWith("DeviceType.") Then
             'If user is previewing rather than script design we need to do some kind of translation on the preview data
             If argTargetId > 0 Then
                 'Get ID from mobile device

@@ -123,7 +123,7 @@ Public Class ManagedSqlNetworkDeviceRepository
         Dim sentinel As New SqlHelper("NetworkDevices")
         Dim device As New ManagedNetworkDevice
         device.DeviceId = argDeviceId
-        AddQuickSetData(sentinel, device)
+        BuildSelectStatement(sentinel)
         sentinel.AddQuickWhereData("DeviceId", argDeviceId, SqlHelper.ColumnTypes.SqlInteger)
         Dim sql As String = sentinel.BuildQuickSelectStatmenet()
         Using dSet = _sqlRepository.RetrieveDataSet(sql)
@@ -168,6 +168,10 @@ Public Class ManagedSqlNetworkDeviceRepository
 
         If (IsDate(argRow("LastContact").ToString())) Then
             device.LastContact = Convert.ToDateTime(argRow("LastContact"))
+        End If
+
+        If (IsDate(argRow("AssetDate").ToString())) Then
+            device.AssetDate = Convert.ToDateTime(argRow("AssetDate"))
         End If
 
         device.DeviceType = DirectCast(argRow("DeviceType"), ManagedEnums.NetworkDeviceType)
@@ -243,7 +247,7 @@ Public Class ManagedSqlNetworkDeviceRepository
 
         If argColumnName.ToLower.StartsWith("edf.") Then
             Dim sql As String
-            Dim likeValue As String = argColumnName.Replace("\", "\\").Replace("'", "''")
+            Dim likeValue As String = argColumnName.Substring(4).Replace("\", "\\").Replace("'", "''")
             If argTargetId > 0 Then
                 sql = String.Format("SELECT Value FROM ExtraFieldData LEFT JOIN extraField ON ExtraFieldData.ExtraFieldId=ExtraField.Id WHERE `extrafield`.`FORM`={0} AND `extrafield`.`Name` LIKE '{1}' AND `extrafielddata`.`ID` = {2};", 5, likeValue, argTargetId)
             Else
@@ -254,6 +258,7 @@ Public Class ManagedSqlNetworkDeviceRepository
                     Return dSet.Tables(0).Rows(0)(0).ToString
                 End If
             End Using
+            Return ""
         End If
 
         Dim query As String

@@ -40,7 +40,8 @@ Public Class ManagedSqlRemoteMonitorRepository
         Dim helper As New SqlHelper("groupagents")
         PopulateHelperFromMonitor(helper, entity)
 
-        Return _db.ExecuteInsertGetIdentifier(helper.BuildQuickInsertSqlStatment(False, False))
+        entity.AgentId = _db.ExecuteInsertGetIdentifier(helper.BuildQuickInsertSqlStatment(False, False))
+        Return entity.AgentId
     End Function
 
     Public Function Delete(entity As IManagedRemoteMonitor) As Integer Implements IManagedRepository(Of IManagedRemoteMonitor).Delete
@@ -72,6 +73,7 @@ Public Class ManagedSqlRemoteMonitorRepository
     Public Function Update(entity As IManagedRemoteMonitor) As Integer Implements IManagedRepository(Of IManagedRemoteMonitor).Update
         Dim helper As New SqlHelper("groupagents")
         PopulateHelperFromMonitor(helper, entity)
+        helper.AddQuickWhereData("AgentId", entity.AgentId)
 
         Return _db.ExecuteInsertGetIdentifier(helper.BuildQuickUpdateSqlStatment(False))
     End Function

@@ -178,7 +178,11 @@ Public Class ManagedSqlRetiredAssetRepository
     End Function
 
     Public Function Update(entity As IManagedRetiredAsset) As Integer Implements IManagedRetiredAssetRepository.Update
-        Throw New NotImplementedException
+        Dim helper As New SqlHelper(SqlHelper.Tables.RetiredAssets)
+        AddQuickSetData(helper, entity)
+        helper.AddQuickWhereData(SqlHelper.Columns.RetiredAssets.ID, entity.ID, SqlHelper.ColumnTypes.SqlInteger)
+
+        Return Me._sqlRepository.ExecuteInsertGetIdentifier(helper.BuildQuickUpdateSqlStatment(False))
     End Function
 #End Region
 

@@ -18,11 +18,18 @@ Public Class ManagedSqlTicketDataRepository
     End Sub
 
     Function Create(entity As IManagedTicketData) As Integer Implements IManagedTicketDataRepository.Create
-        Throw New NotImplementedException("Creating an ITicketData object has not yet been implemented.")
+        Dim helper = New SqlHelper("TicketData")
+        AddQuickSetData(helper, entity)
+
+        entity.TicketDataId = _sqlRepository.ExecuteInsertGetIdentifier(helper.BuildQuickInsertSqlStatment(False, False))
+        Return entity.TicketDataId
     End Function
 
     Function Delete(entity As IManagedTicketData) As Integer Implements IManagedTicketDataRepository.Delete
-        Throw New NotImplementedException("Deleting an ITicketData object has not yet been implemented.")
+        Dim helper = New SqlHelper("TicketData")
+        helper.AddQuickWhereData("TicketDataId", entity.TicketDataId, SqlHelper.ColumnTypes.SqlInteger)
+
+        Return _sqlRepository.ExecuteInsertGetIdentifier(helper.BuildQuickDeleteSqlStatment(False))
     End Function
 
     Function GetAll() As IList(Of IManagedTicketData) Implements IManagedTicketDataRepository.GetAll
@@ -49,8 +56,25 @@ Public Class ManagedSqlTicketDataRepository
     End Function
 
     Function Update(entity As IManagedTicketData) As Integer Implements IManagedTicketDataRepository.Update
-        Throw New NotImplementedException("Updating an ITicketData object has not yet been implemented.")
+        Dim helper = New SqlHelper("TicketData")
+        AddQuickSetData(helper, entity)
+        helper.AddQuickWhereData("TicketDataId", entity.TicketDataId, SqlHelper.ColumnTypes.SqlInteger)
+
+        Return _sqlRepository.ExecuteInsertGetIdentifier(helper.BuildQuickUpdateSqlStatment(False))
     End Function
+
+    ''' <summary>
+    ''' The columns the readers select, less the key TicketDataId.
+    ''' </summary>
+    Private Sub AddQuickSetData(helper As SqlHelper, ticketData As IManagedTicketData)
+        helper.AddQuickSetData("Address", ticketData.Address, SqlHelper.ColumnTypes.SqlText)
+        helper.AddQuickSetData("Attachment", ticketData.Attachment, SqlHelper.ColumnTypes.SqlText)
+        helper.AddQuickSetData("Data", ticketData.Data, SqlHelper.ColumnTypes.SqlText)
+        helper.AddQuickSetData("DataType", ticketData.DataType, SqlHelper.ColumnTypes.SqlText)
+        helper.AddQuickSetData("TicketDataDate", ticketData.TicketDataDate, SqlHelper.ColumnTypes.SqlText)
+        helper.AddQuickSetData("TicketId", ticketData.TicketId, SqlHelper.ColumnTypes.SqlText)
+        helper.AddQuickSetData("UserId", ticketData.UserId, SqlHelper.ColumnTypes.SqlText)
+    End Sub
 
     ''' <summary>
     ''' ticketId is an Integer, so the formatted filter holds only digits and an optional sign;

@@ -15,7 +15,7 @@ Public Class ManagedTicket
     Private Const FieldMapBase As String = "Ticket"
 
     ''' <summary>
-    ''' Leaves every property at its type default until StoreInXml or a caller fills it: 0 for
+    ''' Leaves every property at its type default until RetrieveFromXml or a caller fills it: 0 for
     ''' integers, Nothing for strings and Date.MinValue for dates.
     ''' </summary>
     Public Sub New()
@@ -50,11 +50,11 @@ Public Class ManagedTicket
     End Property
 
     ''' <summary>
-    ''' Writes the ticket's fields into argXmlNode under the element names that StoreInXml
+    ''' Writes the ticket's fields into argXmlNode under the element names that RetrieveFromXml
     ''' matches. If an element is renamed here, rename it there too, or that field stops coming
     ''' back.
     ''' </summary>
-    Public Sub RetrieveFromXml(ByVal argXmlNode As XmlNode) Implements IManagedObject.RetrieveFromXml
+    Public Sub StoreInXml(ByVal argXmlNode As XmlNode) Implements IManagedObject.StoreInXml
 
         XmlHelper.ConditionalAddNameProperty(argXmlNode, "Category", Category)
         XmlHelper.ConditionalAddNameProperty(argXmlNode, "CCEmail", CCEmail)
@@ -86,7 +86,7 @@ Public Class ManagedTicket
     ''' matching child keep their current value, and if a name repeats, the last occurrence
     ''' wins.
     ''' </summary>
-    Public Sub StoreInXml(ByVal argXmlNode As XmlNode) Implements IManagedObject.StoreInXml
+    Public Sub RetrieveFromXml(ByVal argXmlNode As XmlNode) Implements IManagedObject.RetrieveFromXml
         Dim xmlChildNode As XmlNode
 
         xmlChildNode = argXmlNode.FirstChild

@@ -45,11 +45,21 @@ Public Class ManagedTicketCategory
     End Property
 
     Public Sub RetrieveFromXml(ByVal argXmlNode As XmlNode) Implements IManagedObject.RetrieveFromXml
-
+        Dim xmlChildNode As XmlNode = argXmlNode.FirstChild
+        While xmlChildNode IsNot Nothing
+            Select Case xmlChildNode.Name
+                Case NameOf(Id) : Id = CInt(xmlChildNode.InnerText)
+                Case NameOf(CategoryName) : CategoryName = xmlChildNode.InnerText
+                Case NameOf(Description) : Description = xmlChildNode.InnerText
+            End Select
+            xmlChildNode = xmlChildNode.NextSibling
+        End While
     End Sub
 
     Public Sub StoreInXml(ByVal argXmlNode As XmlNode) Implements IManagedObject.StoreInXml
-
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(Id), Id)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(CategoryName), CategoryName)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(Description), Description)
     End Sub
 
 #End Region

@@ -44,16 +44,17 @@ Public Class ManagedTicketData
     End Property
 
     ''' <summary>
-    ''' Writes fields under the element names that StoreInXml compares against; keep the two
+    ''' Writes fields under the element names that RetrieveFromXml compares against; keep the two
     ''' lists in step.
     ''' </summary>
-    Public Sub RetrieveFromXml(ByVal argXmlNode As XmlNode) Implements IManagedObject.RetrieveFromXml
+    Public Sub StoreInXml(ByVal argXmlNode As XmlNode) Implements IManagedObject.StoreInXml
 
         XmlHelper.ConditionalAddNameProperty(argXmlNode, "TicketDataId", TicketDataId)
         XmlHelper.ConditionalAddNameProperty(argXmlNode, "TicketId", TicketId)
         XmlHelper.ConditionalAddNameProperty(argXmlNode, "DataType", DataType)
         XmlHelper.ConditionalAddNameProperty(argXmlNode, "Data", Data)
         XmlHelper.ConditionalAddNameProperty(argXmlNode, "Attachment", Attachment)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Address", Address)
         XmlHelper.ConditionalAddNameProperty(argXmlNode, "UserId", UserId)
         XmlHelper.ConditionalAddNameProperty(argXmlNode, "TicketDataDate", TicketDataDate)
     End Sub
@@ -63,7 +64,7 @@ Public Class ManagedTicketData
     ''' names are skipped, absent fields are left as they are, and the last duplicate wins.
     ''' Empty or malformed text for the Integer and Date fields throws InvalidCastException.
     ''' </summary>
-    Public Sub StoreInXml(ByVal argXmlNode As XmlNode) Implements IManagedObject.StoreInXml
+    Public Sub RetrieveFromXml(ByVal argXmlNode As XmlNode) Implements IManagedObject.RetrieveFromXml
         Dim xmlChildNode As XmlNode
 
         xmlChildNode = argXmlNode.FirstChild
@@ -78,8 +79,14 @@ Public Class ManagedTicketData
             If xmlChildNode.Name = "DataType" Then
                 DataType = xmlChildNode.InnerText
             End If
+            If xmlChildNode.Name = "Data" Then
+                Data = xmlChildNode.InnerText
+            End If
             If xmlChildNode.Name = "Attachment" Then
                 Attachment = xmlChildNode.InnerText
+            End If
+            If xmlChildNode.Name = "Address" Then
+                Address = xmlChildNode.InnerText
             End If
             If xmlChildNode.Name = "UserId" Then
                 UserId = xmlChildNode.InnerText

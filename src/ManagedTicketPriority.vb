@@ -11,7 +11,7 @@ Public Class ManagedTicketPriority
     ''' Prefix passed to every field-map helper below. All three lookups on this type resolve
     ''' under it, so a change here moves them together.
     ''' </summary>
-    Private Const FieldMapBase As String = "AlertTemplate"
+    Private Const FieldMapBase As String = "TicketPriority"
 
     Public Sub New()
 
@@ -44,11 +44,19 @@ Public Class ManagedTicketPriority
     End Property
 
     Public Sub RetrieveFromXml(ByVal argXmlNode As XmlNode) Implements IManagedObject.RetrieveFromXml
-
+        Dim xmlChildNode As XmlNode = argXmlNode.FirstChild
+        While xmlChildNode IsNot Nothing
+            Select Case xmlChildNode.Name
+                Case NameOf(Id) : Id = CInt(xmlChildNode.InnerText)
+                Case NameOf(Name) : Name = xmlChildNode.InnerText
+            End Select
+            xmlChildNode = xmlChildNode.NextSibling
+        End While
     End Sub
 
     Public Sub StoreInXml(ByVal argXmlNode As XmlNode) Implements IManagedObject.StoreInXml
-
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(Id), Id)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(Name), Name)
     End Sub
 
 

@@ -44,11 +44,19 @@ Public Class ManagedTicketStatus
     End Property
 
     Public Sub RetrieveFromXml(ByVal argXmlNode As XmlNode) Implements IManagedObject.RetrieveFromXml
-
+        Dim xmlChildNode As XmlNode = argXmlNode.FirstChild
+        While xmlChildNode IsNot Nothing
+            Select Case xmlChildNode.Name
+                Case NameOf(Id) : Id = CInt(xmlChildNode.InnerText)
+                Case NameOf(Name) : Name = xmlChildNode.InnerText
+            End Select
+            xmlChildNode = xmlChildNode.NextSibling
+        End While
     End Sub
 
     Public Sub StoreInXml(ByVal argXmlNode As XmlNode) Implements IManagedObject.StoreInXml
-
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(Id), Id)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, NameOf(Name), Name)
     End Sub
 
 
