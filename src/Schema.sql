@@ -231,6 +231,224 @@ CREATE TABLE AlertTemplate (
 
 -- == issue 5: devices and tickets ==
 
+-- Mobile devices: one row per device, details in mobiledeviceinfo (may be missing).
+CREATE TABLE mobiledevices (
+  MobileID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ClientID INT NOT NULL DEFAULT 0,
+  LocationID INT NOT NULL DEFAULT 0,
+  ContactID INT NOT NULL DEFAULT 0,
+  OsType INT NOT NULL DEFAULT 0,
+  DeviceType INT NOT NULL DEFAULT 0,
+  PropertyStatus INT NOT NULL DEFAULT 0,
+  UDID VARCHAR(100) NOT NULL DEFAULT ''
+);
+CREATE TABLE mobiledeviceinfo (
+  MobileID INT NOT NULL PRIMARY KEY,
+  DeviceName VARCHAR(255) NOT NULL DEFAULT '',
+  ModelName VARCHAR(255) NOT NULL DEFAULT '',
+  Model VARCHAR(255) NOT NULL DEFAULT '',
+  OsVersion VARCHAR(50) NOT NULL DEFAULT '',
+  MAC VARCHAR(50) NOT NULL DEFAULT '',
+  IPAddr VARCHAR(50) NOT NULL DEFAULT '',
+  CpuTotal INT NOT NULL DEFAULT 0,
+  CpuType VARCHAR(100) NOT NULL DEFAULT '',
+  DiskTotal INT NOT NULL DEFAULT 0,
+  TotalMemory INT NOT NULL DEFAULT 0,
+  Manufacturer VARCHAR(255) NOT NULL DEFAULT '',
+  PhoneNumber VARCHAR(50) NOT NULL DEFAULT ''
+);
+CREATE TABLE MobileAndroidInstalledApps (
+  MobileId INT NOT NULL,
+  AppId INT NOT NULL,
+  Entered DATETIME NULL,
+  PRIMARY KEY (MobileId, AppId)
+);
+CREATE TABLE MobileAndroidAppLookup (
+  AppId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  AppName VARCHAR(255) NOT NULL DEFAULT '',
+  AppVersion VARCHAR(50) NOT NULL DEFAULT ''
+);
+CREATE TABLE MobileIosInstalledApps (
+  MobileId INT NOT NULL,
+  AppId INT NOT NULL,
+  Entered DATETIME NULL,
+  PRIMARY KEY (MobileId, AppId)
+);
+CREATE TABLE MobileIosAppLookup (
+  AppId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  AppName VARCHAR(255) NOT NULL DEFAULT '',
+  AppVersion VARCHAR(50) NOT NULL DEFAULT ''
+);
+
+-- Network devices (DeviceType INT: read as a boxed Int32), SNMP data and the device library.
+CREATE TABLE NetworkDevices (
+  DeviceId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) NOT NULL DEFAULT '',
+  LocationId INT NOT NULL DEFAULT 0,
+  AssetDate DATETIME NOT NULL DEFAULT '0000-00-00 00:00:00',
+  MAC VARCHAR(50) NOT NULL DEFAULT '',
+  LastContact DATETIME NOT NULL DEFAULT '0000-00-00 00:00:00',
+  LastInventory DATETIME NOT NULL DEFAULT '0000-00-00 00:00:00',
+  IPAddress VARCHAR(50) NOT NULL DEFAULT '',
+  OS VARCHAR(255) NOT NULL DEFAULT '',
+  DeviceType INT NOT NULL DEFAULT 0,
+  ManufacturerName VARCHAR(255) NOT NULL DEFAULT '',
+  Sync INT NOT NULL DEFAULT 0,
+  ModelName VARCHAR(255) NOT NULL DEFAULT '',
+  OpenPorts TEXT NOT NULL DEFAULT '',
+  SnmpCOMM VARCHAR(100) NOT NULL DEFAULT '',
+  CommunitySet VARCHAR(100) NOT NULL DEFAULT '',
+  SnmpVersions INT NOT NULL DEFAULT 0,
+  SnmpV3AuthMethod INT NOT NULL DEFAULT 0,
+  SnmpV3AuthPassword VARCHAR(100) NOT NULL DEFAULT '',
+  SnmpV3EncryptMethod INT NOT NULL DEFAULT 0,
+  SnmpV3EncryptPassword VARCHAR(100) NOT NULL DEFAULT '',
+  SnmpV3User VARCHAR(100) NOT NULL DEFAULT '',
+  SNMPTree VARCHAR(255) NOT NULL DEFAULT ''
+);
+CREATE TABLE LookupDeviceCode (
+  DeviceCode INT NOT NULL PRIMARY KEY,
+  DeviceType VARCHAR(50) NOT NULL DEFAULT ''
+);
+-- Labels of the device type codes (ManagedConstants.vb).
+INSERT INTO LookupDeviceCode (DeviceCode, DeviceType) VALUES
+  (0,'Generic'),(1,'Terminal'),(2,'Printer'),(3,'Computer'),(4,'NAS/Disk'),(5,'VOIP'),(6,'Camera/Scanner'),
+  (7,'Router'),(8,'Firewall'),(9,'Bridge'),(10,'Switch'),(11,'WiFi Access Point'),(12,'Multimedia Device'),
+  (13,'HomeAutomation'),(14,'PLC'),(15,'UPS/Battery Backup'),(16,'HewlettPackard ILO'),(17,'Dell Remote Access ILO'),
+  (18,'VMWare Management Interface');
+CREATE TABLE ProbeInternal_SystemInfo (
+  DeviceId INT NOT NULL PRIMARY KEY,
+  SysContact VARCHAR(255) NOT NULL DEFAULT '',
+  SysDescr TEXT NOT NULL DEFAULT '',
+  SysLocation VARCHAR(255) NOT NULL DEFAULT '',
+  SysName VARCHAR(255) NOT NULL DEFAULT '',
+  SysObjectId VARCHAR(255) NOT NULL DEFAULT '',
+  SysServices INT NOT NULL DEFAULT 0,
+  SysUptime BIGINT NOT NULL DEFAULT 0
+);
+CREATE TABLE DeviceLibrary (
+  ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  GUID VARCHAR(36) NOT NULL DEFAULT '',
+  DeviceName VARCHAR(255) NOT NULL DEFAULT ''
+);
+-- Retired computers (the readers check for NULL, Create writes NULL for unset text).
+CREATE TABLE RetiredAssets (
+  ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ClientID INT NOT NULL DEFAULT 0,
+  LocationID INT NOT NULL DEFAULT 0,
+  ComputerID INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) NULL,
+  OS VARCHAR(255) NULL,
+  WinDir VARCHAR(255) NULL,
+  Version VARCHAR(255) NULL,
+  BiosName VARCHAR(255) NULL,
+  BiosVer VARCHAR(255) NULL,
+  BiosMFG VARCHAR(255) NULL,
+  BiosFlash VARCHAR(255) NULL,
+  USB TEXT NULL,
+  Tape TEXT NULL,
+  Sound TEXT NULL,
+  SCSI TEXT NULL,
+  Serial TEXT NULL,
+  Parallel TEXT NULL,
+  Comment TEXT NULL,
+  Memory TEXT NULL,
+  Video TEXT NULL,
+  Processors TEXT NULL,
+  Nic TEXT NULL,
+  DNSInfo TEXT NULL,
+  LocalAddress VARCHAR(50) NULL,
+  RouterAddress VARCHAR(50) NULL,
+  Modems TEXT NULL,
+  AssetTag VARCHAR(255) NULL,
+  Assetdate DATETIME NULL,
+  RetiredDate DATETIME NULL,
+  RetireComments TEXT NULL,
+  Password VARCHAR(255) NULL,
+  KEY (ComputerID)
+);
+
+-- Tickets and their entries; the readers convert every column without NULL checks.
+CREATE TABLE Tickets (
+  TicketId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ClientId INT NOT NULL DEFAULT 0,
+  ProjectId INT NOT NULL DEFAULT 0,
+  ComputerId INT NOT NULL DEFAULT 0,
+  Status INT NOT NULL DEFAULT 0,
+  Subject VARCHAR(255) NOT NULL DEFAULT '',
+  `Time` INT NOT NULL DEFAULT 0,
+  Priority INT NOT NULL DEFAULT 0,
+  UserID INT NOT NULL DEFAULT 0,
+  DueDate DATETIME NOT NULL DEFAULT '0000-00-00 00:00:00',
+  StartedDate DATETIME NOT NULL DEFAULT '0000-00-00 00:00:00',
+  ContactDate DATETIME NOT NULL DEFAULT '0000-00-00 00:00:00',
+  UpdateDate DATETIME NOT NULL DEFAULT '0000-00-00 00:00:00',
+  RequestorEmail VARCHAR(255) NOT NULL DEFAULT '',
+  CCEmail VARCHAR(255) NOT NULL DEFAULT '',
+  `Level` INT NOT NULL DEFAULT 0,
+  Category INT NOT NULL DEFAULT 0,
+  LocationId INT NOT NULL DEFAULT 0,
+  ExternalId INT NOT NULL DEFAULT 0,
+  MonitorId INT NOT NULL DEFAULT 0,
+  GroupId INT NOT NULL DEFAULT 0,
+  GUID VARCHAR(36) NOT NULL DEFAULT ''
+);
+CREATE TABLE TicketData (
+  TicketDataId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  TicketId INT NOT NULL DEFAULT 0,
+  DataType INT NOT NULL DEFAULT 0,
+  Data TEXT NOT NULL DEFAULT '',
+  Attachment BLOB NOT NULL DEFAULT '',
+  Address VARCHAR(255) NOT NULL DEFAULT '',
+  UserId INT NOT NULL DEFAULT 0,
+  TicketDataDate DATETIME NOT NULL DEFAULT '0000-00-00 00:00:00',
+  KEY (TicketId)
+);
+CREATE TABLE TicketPriority (
+  Priority INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(100) NOT NULL DEFAULT ''
+);
+CREATE TABLE TicketStatus (
+  TicketStatusId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  TicketStatus VARCHAR(100) NOT NULL DEFAULT ''
+);
+CREATE TABLE infocategory (
+  ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  CategoryName VARCHAR(100) NOT NULL DEFAULT '',
+  Description VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+-- Internal monitors (agents) and remote monitors of groups (groupagents).
+CREATE TABLE agents (
+  AgentId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) NULL,
+  LocId INT NOT NULL DEFAULT 0,
+  ClientId INT NOT NULL DEFAULT 0,
+  ComputerId INT NOT NULL DEFAULT 0,
+  CheckAction INT NOT NULL DEFAULT 0,
+  DataOut TEXT NULL,
+  `Where` TEXT NULL,
+  What TEXT NULL,
+  AlertAction INT NOT NULL DEFAULT 0,
+  AlertMessage TEXT NULL,
+  FailCount INT NOT NULL DEFAULT 0
+);
+CREATE TABLE groupagents (
+  AgentId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  GroupId INT NOT NULL DEFAULT 0,
+  SearchId INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) NULL,
+  ContactId INT NOT NULL DEFAULT 0,
+  CheckAction INT NOT NULL DEFAULT 0,
+  AlertAction INT NOT NULL DEFAULT 0,
+  AlertMessage TEXT NULL,
+  `Interval` INT NOT NULL DEFAULT 0,
+  `Where` TEXT NULL,
+  What TEXT NULL,
+  DataOut TEXT NULL,
+  KEY (GroupId)
+);
+
 -- == issue 6: search ==
 
 -- == issue 8: scripts ==
@@ -240,3 +458,9 @@ CREATE TABLE AlertTemplate (
 -- == routines ==
 -- Functions and procedures go here, each between DELIMITER // and DELIMITER ; (the mariadb
 -- client reads them so); mark functions DETERMINISTIC.
+
+-- n-th item (1-based) of a delimited list; '' when there is none.
+DELIMITER //
+CREATE FUNCTION stringSplit(s TEXT, delim VARCHAR(12), n INT) RETURNS TEXT DETERMINISTIC
+  RETURN REPLACE(SUBSTRING(SUBSTRING_INDEX(s, delim, n), CHAR_LENGTH(SUBSTRING_INDEX(s, delim, n - 1)) + 1), delim, '') //
+DELIMITER ;
