@@ -18,6 +18,14 @@ Namespace Devices
             Return id
         End Function
 
+        ''' <summary>Runs each catalog entry of the device itself (not client/location) against the schema.</summary>
+        Private Sub AssertCatalogSqlRuns(catalog As Dictionary(Of String, EvvaLinObjectModelInformation), prefix As String, table As String)
+            For Each info In catalog.Values.Where(Function(i) i.FieldAccess <> "" AndAlso Not i.ObjectModelKey.StartsWith(prefix & ".Client.") AndAlso Not i.ObjectModelKey.StartsWith(prefix & ".Location."))
+                Dim join = If(info.RelatedTable = "", "", " LEFT JOIN " & info.RelatedTable.Replace("|", " ON "))
+                Assert.NotNull(sql.RetrieveDataSet($"SELECT {info.FieldAccess} FROM {table}{join} LIMIT 1"))
+            Next
+        End Sub
+
         <Fact>
         Public Sub MobileDevices_ReadUpdateAppsPreviewAndCatalog()
             Dim cl = NewClientAndLocation(), other = NewClientAndLocation()
@@ -53,6 +61,7 @@ Namespace Devices
             Assert.Equal("MobileDevices.OSType", catalog("MobileDevice.OS.Type").FieldAccess)
             Assert.Contains(catalog.Keys, Function(k) k.StartsWith("MobileDevice.Client."))
             Assert.Contains(catalog.Keys, Function(k) k.StartsWith("MobileDevice.Location."))
+            AssertCatalogSqlRuns(catalog, "MobileDevice", "MobileDevices")
         End Sub
 
         <Fact>
@@ -79,6 +88,7 @@ Namespace Devices
             Assert.Equal("NetworkDevice.Extra Data Field.Site.Rack", catalog("NetworkDevice.Edf." & fieldGuid).ObjectModelText)
             Assert.Contains("NetworkDevice.Snmp.SystemInfo.Uptime.Days", catalog.Keys)
             Assert.Contains(catalog.Keys, Function(k) k.StartsWith("NetworkDevice.Client."))
+            AssertCatalogSqlRuns(catalog, "NetworkDevice", "NetworkDevices")
             Dim library = catalog("NetworkDevice.DeviceLibrary.Type")
             Dim joinOn = library.RelatedTable.Split("|"c)
             Dim found = sql.RetrieveDataSet($"SELECT {library.FieldAccess} FROM NetworkDevices JOIN {joinOn(0)} ON {joinOn(1)} WHERE DeviceId = {id}")
