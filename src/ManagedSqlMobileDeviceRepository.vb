@@ -126,8 +126,7 @@ Public Class ManagedSqlMobileDeviceRepository
                 For Each row As DataRow In dataSet.Tables(0).Rows
                     If IsDBNull(row("AppName")) Then Continue For
                     Dim hardware = New ManagedMobileDeviceApp
-                    ' The IsDBNull checks handle the app-less row from the LEFT JOIN. In that
-                    ' case the list holds one app whose fields are left unset.
+                    ' The app-less row from the LEFT JOIN is skipped above.
                     If Not IsDBNull(row("AppName")) Then hardware.AppName = row("AppName")
                     If Not IsDBNull(row("AppVersion")) Then hardware.AppVersion = row("AppVersion")
                     If Not IsDBNull(row("Entered")) Then hardware.Entered = CDate(row("Entered"))
