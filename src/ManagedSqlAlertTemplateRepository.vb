@@ -36,11 +36,17 @@ Public Class ManagedSqlAlertTemplateRepository
         Return alertTemplate
     End Function
     Public Function Create(entity As IManagedAlertTemplate) As Integer Implements IManagedAlertTemplateRepository.Create
-
+        Dim sqlHelp As New SqlHelper("AlertTemplate")
+        sqlHelp.AddQuickSetData("Name", entity.Name, SqlHelper.ColumnTypes.SqlText)
+        sqlHelp.AddQuickSetData("Comment", entity.Comment, SqlHelper.ColumnTypes.SqlText)
+        entity.AlertActionID = _sqlRepository.ExecuteInsertGetIdentifier(sqlHelp.BuildQuickInsertSqlStatment(False, False))
+        Return entity.AlertActionID
     End Function
 
     Public Function Delete(entity As IManagedAlertTemplate) As Integer Implements IManagedRepository(Of IManagedAlertTemplate).Delete
-
+        Dim sqlHelp As New SqlHelper("AlertTemplate")
+        sqlHelp.AddQuickWhereData("AlertActionId", entity.AlertActionID, SqlHelper.ColumnTypes.SqlInteger)
+        Return _sqlRepository.ExecuteInsertGetIdentifier(sqlHelp.BuildQuickDeleteSqlStatment(False))
     End Function
 
     ''' <summary>
@@ -67,7 +73,11 @@ Public Class ManagedSqlAlertTemplateRepository
     End Function
 
     Public Function Update(entity As IManagedAlertTemplate) As Integer Implements IManagedAlertTemplateRepository.Update
-
+        Dim sqlHelp As New SqlHelper("AlertTemplate")
+        sqlHelp.AddQuickSetData("Name", entity.Name, SqlHelper.ColumnTypes.SqlText)
+        sqlHelp.AddQuickSetData("Comment", entity.Comment, SqlHelper.ColumnTypes.SqlText)
+        sqlHelp.AddQuickWhereData("AlertActionId", entity.AlertActionID, SqlHelper.ColumnTypes.SqlInteger)
+        Return _sqlRepository.ExecuteInsertGetIdentifier(sqlHelp.BuildQuickUpdateSqlStatment(False))
     End Function
 
 End Class

@@ -214,7 +214,7 @@ Public Class ManagedSqlContactRepository
     End Function
 
     ''' <summary>
-    ''' Returns one entry per distinct row Id. Each entry holds the field id, name, value and
+    ''' Returns one entry per extra field. Each entry holds the field id, name, value and
     ''' LTGuid.
     ''' </summary>
     Public Function GetExtraFieldData(contactId As Integer) As IList(Of IManagedExtraFieldData) Implements IManagedContactRepository.GetExtraFieldData
@@ -228,9 +228,9 @@ Public Class ManagedSqlContactRepository
         Using dataSet = _sqlRepository.RetrieveDataSet(sql)
             If SqlHelper.IsDataSetPopulated(dataSet) Then
                 For Each row As DataRow In dataSet.Tables(0).Rows
-                    idxContactId = CInt(row("Id"))
-                    ' Only the first row seen for each Id value is kept. All later rows with the
-                    ' same Id are skipped, whatever their ExtraFieldId.
+                    idxContactId = CInt(row("ExtraFieldId"))
+                    ' Only the first row seen for each ExtraFieldId is kept, so the contact's own
+                    ' value wins over the id-0 default.
                     If Not contactIdsSeen.Contains(idxContactId) Then
                         Dim extraFieldData As New ManagedExtraFieldData
                         extraFieldData.ExtraFieldId = CInt(row("ExtraFieldId"))

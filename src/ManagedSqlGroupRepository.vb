@@ -78,6 +78,7 @@ Public Class ManagedSqlGroupRepository
     Public Function Update(entity As IManagedGroup) As Integer Implements IManagedRepository(Of IManagedGroup).Update
         Dim helper As New SqlHelper("mastergroups")
         PopulateHelperFromGroup(helper, entity)
+        helper.AddQuickWhereData("GroupID", entity.GroupId, SqlHelper.ColumnTypes.SqlText)
         Return _db.ExecuteInsertGetIdentifier(helper.BuildQuickUpdateSqlStatment(False))
     End Function
 

@@ -97,6 +97,7 @@ Public Class ManagedSqlLocationRepository
     Public Function Update(entity As IManagedLocation) As Integer Implements IManagedRepository(Of IManagedLocation).Update
         Dim helper As New SqlHelper("locations")
         AddLocationToHelper(entity, helper)
+        helper.AddQuickWhereData("LocationId", entity.LocationId, SqlHelper.ColumnTypes.SqlText)
 
         Return _db.ExecuteInsertGetIdentifier(helper.BuildQuickUpdateSqlStatment(False))
     End Function

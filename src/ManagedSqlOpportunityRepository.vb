@@ -41,6 +41,15 @@ Public Class ManagedSqlOpportunityRepository
     End Function
 
     Public Function GetByOpportunityId(ID As Integer) As ManagedOpportunity Implements IManagedOpportunityRepository.GetByOpportunityId
-        Throw New NotImplementedException
+        Using ds As DataSet = _sqlRepository.RetrieveDataSet(SqlHelper.BuildSelectStatement("Opportunities", String.Format("OpportunityId={0}", ID), "OpportunityData"))
+            If Not SqlHelper.IsDataSetPopulated(ds) Then Return Nothing
+            Dim xmlDoc As New XmlDocument()
+            xmlDoc.LoadXml(ds.Tables(0).Rows(0)(0).ToString)
+            Dim opportunity As New ManagedOpportunity()
+            opportunity.RetrieveFromXml(xmlDoc.DocumentElement)
+            ' The stored XML was written before the id was known.
+            opportunity.OpportunityId = ID
+            Return opportunity
+        End Using
     End Function
 End Class

@@ -22,7 +22,7 @@ Public Class ManagedSqlPermissionRepository
 
         ' The next PermID is one past the current maximum. For example, if the highest PermID is
         ' 40, the new set gets 41.
-        sql = String.Format("SELECT MAX({0})+1 FROM {1}", "PermID", "Permissions")
+        sql = String.Format("SELECT IFNULL(MAX({0}),0)+1 FROM {1}", "PermID", "Permissions")
         Using ds = _sqlRepository.RetrieveDataSet(sql)
             If ds IsNot Nothing Then
                 If ds.Tables.Count > 0 Then

@@ -87,6 +87,7 @@ Public Class ManagedSqlUserRepository
         Dim helper As New SqlHelper("users")
 
         AddUserToHelper(entity, helper)
+        helper.AddQuickWhereData("UserID", entity.UserID, SqlHelper.ColumnTypes.SqlText)
 
         Return _db.ExecuteInsertGetIdentifier(helper.BuildQuickUpdateSqlStatment(False))
     End Function
