@@ -76,10 +76,10 @@ Public Class ManagedLocation
 
     ''' <summary>
     ''' Field map prefix passed to the shared helpers. Lookups for a location resolve against
-    ''' the names registered under "AlertTemplate", so changing this string changes which field
+    ''' the names registered under "Location", so changing this string changes which field
     ''' maps a location exposes.
     ''' </summary>
-    Private Const FieldMapBase As String = "AlertTemplate"
+    Private Const FieldMapBase As String = "Location"
 
     Public Function GetValueFromFieldMap(fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IManagedObject.GetValueFromFieldMap
         Return GetValueFromFieldMapForType(fieldMap, FieldMapBase, context, doComparerOverride)

@@ -278,6 +278,10 @@ Public Class ManagedPossibility
             If attr.Name = "PossibilityName" Then PossibilityName = attr.InnerText
             If attr.Name = "PossibilityText" Then PossibilityText = attr.InnerText
             If attr.Name = "LastQuoteId" Then LastQuoteId = CInt(attr.InnerText)
+            If attr.Name = "LastUpdate" Then LastUpdate = CDate(attr.InnerText)
+            If attr.Name = "LastQuoteDate" Then LastQuoteDate = CDate(attr.InnerText)
+            If attr.Name = "LastQuotePrice" Then LastQuotePrice = CDbl(attr.InnerText)
+            If attr.Name = "LastQuoteQuantity" Then LastQuoteQuantity = CInt(attr.InnerText)
         Next
     End Sub
 

@@ -54,14 +54,13 @@ Friend Class ManagedSqlClientRepository
     End Function
 
     ''' <summary>
-    ''' Returns an empty list when no rows come back. Permissions is not in the select list, so it
-    ''' is not loaded here.
+    ''' Returns an empty list when no rows come back.
     ''' </summary>
     Public Function GetAll() As IList(Of IManagedClient) Implements IManagedClientRepository.GetAll
         Dim retList As List(Of IManagedClient) = New List(Of IManagedClient)
         Dim q As String = SqlHelper.BuildSelectStatement("Clients", "", New String() {"ClientID", "ExternalID", "GUID",
                                                          "Name", "FirstName", "LastName", "Company", "Address1", "Address2", "City",
-                                            "State", "Zip", "Country", "Phone", "Fax", "Comment", "Last_Date", "Last_User",
+                                            "State", "Zip", "Country", "Phone", "Fax", "Comment", "Permissions", "Last_Date", "Last_User",
                                             "SupportMins", "Flags", "Score"})
         Using ds As DataSet = _sqlRepository.RetrieveDataSet(q)
             If (SqlHelper.IsDataSetPopulated(ds)) Then
@@ -120,7 +119,7 @@ Friend Class ManagedSqlClientRepository
     ''' Copies only columns present in the row, so partial selects work. NULL text columns become
     ''' empty strings. A NULL in ClientID, ExternalID, SupportMins, Flags or Score makes CInt throw.
     ''' Last_Date is parsed from its text form under the current culture, so NULL or an unparseable
-    ''' date throws as well. Permissions is never read back.
+    ''' date throws as well.
     ''' </summary>
     Private Sub GetSetTableDataFromDataRow(row As DataRow, client As IManagedClient)
         If row.Table.Columns.Contains("ClientID") Then client.ClientId = CInt(row("ClientID"))
@@ -139,6 +138,7 @@ Friend Class ManagedSqlClientRepository
         If row.Table.Columns.Contains("Phone") Then client.Phone = row("Phone").ToString
         If row.Table.Columns.Contains("Fax") Then client.Fax = row("Fax").ToString
         If row.Table.Columns.Contains("Comment") Then client.Comment = row("Comment").ToString
+        If row.Table.Columns.Contains("Permissions") Then client.Permissions = CInt(row("Permissions"))
         If row.Table.Columns.Contains("Last_Date") Then client.LastDate = CDate(row("Last_Date").ToString)
         If row.Table.Columns.Contains("Last_User") Then client.LastUser = row("Last_User").ToString
         If row.Table.Columns.Contains("SupportMins") Then client.SupportMins = CInt(row("SupportMins"))

@@ -44,7 +44,8 @@ Public Class ManagedSqlGroupRepository
     Public Function Create(entity As IManagedGroup) As Integer Implements IManagedRepository(Of IManagedGroup).Create
         Dim helper As New SqlHelper("mastergroups")
         PopulateHelperFromGroup(helper, entity)
-        Return _db.ExecuteInsertGetIdentifier(helper.BuildQuickInsertSqlStatment(False, False))
+        entity.GroupId = _db.ExecuteInsertGetIdentifier(helper.BuildQuickInsertSqlStatment(False, False))
+        Return entity.GroupId
     End Function
 
     ''' <summary>

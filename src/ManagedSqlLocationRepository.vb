@@ -64,7 +64,8 @@ Public Class ManagedSqlLocationRepository
         Dim helper As New SqlHelper("locations")
         AddLocationToHelper(entity, helper)
 
-        Return _db.ExecuteInsertGetIdentifier(helper.BuildQuickInsertSqlStatment(False, False))
+        entity.LocationId = _db.ExecuteInsertGetIdentifier(helper.BuildQuickInsertSqlStatment(False, False))
+        Return entity.LocationId
     End Function
 
     Public Function Delete(entity As IManagedLocation) As Integer Implements IManagedRepository(Of IManagedLocation).Delete

@@ -88,6 +88,7 @@ Public Class ManagedSqlProductRepository
 
     Public Function GetProductsInListOfIds(ids As IEnumerable(Of Integer)) As IEnumerable(Of IManagedProduct) Implements IManagedProductRepository.GetProductsInListOfIds
         Dim products As New List(Of IManagedProduct)
+        If Not ids.Any() Then Return products
         Dim CMD As String = SqlHelper.BuildSelectStatement("VendorProducts", "", {"ProductId", "VendorId", "LastUpdate", "ProductName", "ProductDescription", "Price", "ProductSku", "ProductType"})
 
         ' The IN list is built from integers, so each entry is plain digits. For ids {3, 7, 12}

@@ -80,7 +80,7 @@ Public Class ManagedSqlUserClassRepository
         Dim ret = _db.ExecuteInsertGetIdentifier(helper.BuildQuickUpdateSqlStatment(False))
 
         ' This runs after the class row is written. It stamps Last_date on users whose ClientID
-        ' text contains the class ID.
+        ' list holds the class ID.
         UpdateUserLastDateForUserClass(entity.UserClassID)
         Return ret
     End Function
@@ -100,9 +100,7 @@ Public Class ManagedSqlUserClassRepository
 
 
         Using ds = _db.RetrieveDataSet(helper.BuildQuickSelectStatmenet())
-            If ds IsNot Nothing AndAlso ds.Tables.Count > 0 Then
-                ' A row must exist, because Rows(0) on an empty table throws. Nothing comes back
-                ' only when no data set or table is returned.
+            If SqlHelper.IsDataSetPopulated(ds) Then
                 retval = GetUserClassFromRow(ds.Tables.Item(0).Rows(0))
 
             End If
@@ -135,7 +133,7 @@ Public Class ManagedSqlUserClassRepository
     End Function
 
     Private Sub UpdateUserLastDateForUserClass(ClassID As Integer)
-        Dim sql = $"UPDATE users SET Last_date=NOW() WHERE ClientID Like '%{ClassID}%';"
+        Dim sql = $"UPDATE users SET Last_date=NOW() WHERE CONCAT(',', `ClientID`) LIKE '%,{ClassID},%';"
         _db.ExecuteStatement(sql)
     End Sub
 

@@ -19,9 +19,7 @@ Public Class ManagedSqlUserRepository
         AddUserSelectColumns(helper)
         helper.AddQuickWhereData("UserID", argUserID, SqlHelper.ColumnTypes.SqlText)
         Using ds = _db.RetrieveDataSet(helper.BuildQuickSelectStatmenet)
-            If ds IsNot Nothing AndAlso ds.Tables.Count > 0 Then
-                ' A matching row must exist, because Rows(0) on an empty table throws. Nothing
-                ' comes back only when no data set or table is returned.
+            If SqlHelper.IsDataSetPopulated(ds) Then
                 retVal = GetUserFromRow(ds.Tables(0).Rows(0))
             End If
         End Using
@@ -35,9 +33,8 @@ Public Class ManagedSqlUserRepository
         AddUserSelectColumns(helper)
         helper.AddQuickWhereData("Name", argUserName, SqlHelper.ColumnTypes.SqlText)
         Using ds = _db.RetrieveDataSet(helper.BuildQuickSelectStatmenet)
-            If ds IsNot Nothing AndAlso ds.Tables.Count > 0 Then
-                ' If several users share the name, only the first row returned is used. No match
-                ' throws, the same as in GetUser by ID.
+            If SqlHelper.IsDataSetPopulated(ds) Then
+                ' If several users share the name, only the first row returned is used.
                 retVal = GetUserFromRow(ds.Tables(0).Rows(0))
             End If
         End Using

@@ -30,9 +30,8 @@ Public Class ManagedSqlVendorRepository
 
         argVendor.VendorName = argRow.Item("VendorName").ToString
         argVendor.VendorUrl = argRow.Item("VendorUrl").ToString
-        ' The value goes through ToString, so a NULL weight becomes "" and CInt throws
-        ' InvalidCastException.
-        argVendor.VendorWeight = CInt(argRow.Item("VendorWeight").ToString)
+        ' A NULL weight reads back as Nothing.
+        argVendor.VendorWeight = If(IsDBNull(argRow.Item("VendorWeight")), New Integer?, CInt(argRow.Item("VendorWeight")))
         argVendor.VendorGuid = argRow.Item("VendorGuid").ToString
     End Sub
 
