@@ -233,7 +233,8 @@ Public Class ManagedSqlContext
             Dim newItem = New T
             For Each dc As DataColumn In dr.Table.Columns
                 If infoDict.ContainsKey(dc.ColumnName) Then
-                    infoDict(dc.ColumnName).SetValue(newItem, Convert.ChangeType(dr(dc), infoDict(dc.ColumnName).PropertyType))
+                    Dim propType = infoDict(dc.ColumnName).PropertyType
+                    infoDict(dc.ColumnName).SetValue(newItem, If(IsDBNull(dr(dc)), Nothing, Convert.ChangeType(dr(dc), If(Nullable.GetUnderlyingType(propType), propType))))
                 End If
             Next
             ret.Add(newItem)

@@ -180,17 +180,19 @@ Namespace Data
 
         Public Class NamedRow
             <Column(ColumnName:="Name")> Public Property Title As String
-            <Column> Public Property Score As Integer
+            <Column> Public Property Score As Integer?
+            <Column> Public Property Weight As Integer?
         End Class
 
         <Fact>
         Public Sub GetObjectsFromSqlAndGetDataSet()
             Dim name = Unique("Mapped")
             ctx.Clients.Create(New ManagedClient With {.Name = name, .Score = 7})
-            Dim sql = $"SELECT Name, Score, ClientID FROM Clients WHERE Name='{name}'"
+            Dim sql = $"SELECT Name, Score, NULL AS Weight, ClientID FROM Clients WHERE Name='{name}'"
             Dim row = Assert.Single(ctx.GetObjectsFromSQL(Of NamedRow)(sql))
             Assert.Equal(name, row.Title)
             Assert.Equal(7, row.Score)
+            Assert.Null(row.Weight)
             Assert.Empty(ctx.GetObjectsFromSQL(Of NamedRow)(sql & " AND 1=0"))
             Assert.Equal(name, ctx.GetDataSet(sql).Tables(0).Rows(0)("Name"))
         End Sub
