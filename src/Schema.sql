@@ -229,7 +229,530 @@ CREATE TABLE AlertTemplate (
 
 -- == issue 4: computers ==
 
+-- Flags, TotalMemory, ClientId, LocationId and ContactId are read with CLng or as they come, so a
+-- computer is written with them set. DNSInfo holds 'host:suffix:server1;server2'; VirusDefs
+-- 'yyyyMMdd'; Uptime minutes (negative: -1 shut down, -2 standby, -3 updating).
+CREATE TABLE Computers (
+  ComputerID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) DEFAULT '',
+  Flags INT NOT NULL DEFAULT 0,
+  FeatureFlags INT NOT NULL DEFAULT 0,
+  TotalMemory INT NOT NULL DEFAULT 0,
+  ClientID INT NOT NULL DEFAULT 0,
+  LocationID INT NOT NULL DEFAULT 0,
+  ContactID INT NOT NULL DEFAULT 0,
+  BiosName VARCHAR(255) DEFAULT '',
+  BiosFlash VARCHAR(255) DEFAULT '',
+  BiosVer VARCHAR(255) DEFAULT '',
+  BiosMFG VARCHAR(255) DEFAULT '',
+  AssetDate DATETIME NULL,
+  AssetTag VARCHAR(255) DEFAULT '',
+  MAC VARCHAR(50) DEFAULT '',
+  LastUsername VARCHAR(255) DEFAULT '',
+  UserName VARCHAR(255) DEFAULT '',
+  LocalAddress VARCHAR(50) DEFAULT '',
+  RouterAddress VARCHAR(50) DEFAULT '',
+  OS VARCHAR(255) DEFAULT '',
+  Version VARCHAR(255) DEFAULT '',
+  Processors VARCHAR(255) DEFAULT '',
+  Comment TEXT,
+  WarrantyEnd DATETIME NULL,
+  VirusScanner INT NOT NULL DEFAULT 0,
+  VirusDefs VARCHAR(20) DEFAULT '',
+  VirusAP INT NOT NULL DEFAULT 0,
+  LastContact DATETIME NULL,
+  LastInventory DATETIME NULL,
+  DateAdded DATETIME NULL DEFAULT CURRENT_TIMESTAMP,
+  ServiceVersion VARCHAR(50) DEFAULT '',
+  Domain VARCHAR(255) DEFAULT '',
+  DNSInfo VARCHAR(1000) DEFAULT '',
+  WinDir VARCHAR(255) DEFAULT '',
+  Uptime INT NOT NULL DEFAULT 0,
+  ScoreCPU DECIMAL(5,2) NULL,
+  ScoreD3D DECIMAL(5,2) NULL,
+  ScoreDisk DECIMAL(5,2) NULL,
+  ScoreGraphics DECIMAL(5,2) NULL,
+  ScoreMemory DECIMAL(5,2) NULL,
+  KEY (ClientID),
+  KEY (LocationID)
+);
+
+CREATE TABLE VirusScanners (
+  VSCanID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) DEFAULT ''
+);
+
+-- BiosDate is text as '%m/%d/%Y'.
+CREATE TABLE Inv_Bios (
+  ComputerID INT NOT NULL PRIMARY KEY,
+  BiosDate VARCHAR(20) DEFAULT '',
+  SMBiosVersion VARCHAR(50) DEFAULT '',
+  UEFISupport TINYINT(1) NOT NULL DEFAULT 0,
+  Portable TINYINT(1) NOT NULL DEFAULT 0,
+  VirtualMachine TINYINT(1) NOT NULL DEFAULT 0
+);
+
+CREATE TABLE Inv_OperatingSystem (
+  ComputerID INT NOT NULL PRIMARY KEY,
+  SystemDrive VARCHAR(10) DEFAULT '',
+  MajorVersion INT NOT NULL DEFAULT 0,
+  MinorVersion INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) DEFAULT '',
+  ServicePack VARCHAR(255) DEFAULT '',
+  Version VARCHAR(50) DEFAULT '',
+  NET_Version VARCHAR(255) DEFAULT ''
+);
+
+-- Sizes in MB.
+CREATE TABLE Drives (
+  DriveID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ComputerID INT NOT NULL DEFAULT 0,
+  Letter VARCHAR(10) DEFAULT '',
+  Size INT NOT NULL DEFAULT 0,
+  Free INT NOT NULL DEFAULT 0,
+  FileSystem VARCHAR(50) DEFAULT '',
+  Model VARCHAR(255) DEFAULT '',
+  SmartStatus VARCHAR(255) DEFAULT '',
+  Missing TINYINT(1) NOT NULL DEFAULT 0,
+  Last_Date DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  VolumeName VARCHAR(255) DEFAULT '',
+  BackupFlag INT NOT NULL DEFAULT 0,
+  SSD TINYINT(1) NOT NULL DEFAULT 0,
+  Internal TINYINT(1) NOT NULL DEFAULT 1,
+  KEY (ComputerID)
+);
+
+CREATE TABLE Inv_Chassis (
+  ComputerID INT NOT NULL DEFAULT 0,
+  Manufacturer VARCHAR(255) DEFAULT '',
+  ProductName VARCHAR(255) DEFAULT '',
+  Version VARCHAR(255) DEFAULT '',
+  SerialNumber VARCHAR(255) DEFAULT '',
+  UUID VARCHAR(64) DEFAULT '',
+  SKUNumber VARCHAR(255) DEFAULT '',
+  Family VARCHAR(255) DEFAULT '',
+  ChassisType VARCHAR(255) DEFAULT '',
+  ChassisLock INT NOT NULL DEFAULT 0,
+  AssetTag VARCHAR(255) DEFAULT '',
+  HeightUnits INT NOT NULL DEFAULT 0,
+  SystemBootState INT NOT NULL DEFAULT 0,
+  PowerSupplyBootState INT NOT NULL DEFAULT 0,
+  ThermalBootState INT NOT NULL DEFAULT 0,
+  MBProduct VARCHAR(255) DEFAULT '',
+  MBSerialNumber VARCHAR(255) DEFAULT '',
+  MBVersion VARCHAR(255) DEFAULT '',
+  MBManufacturer VARCHAR(255) DEFAULT '',
+  DateUpdated DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  KEY (ComputerID)
+);
+
+-- Size in MB, Speed in MHz; FormFactor and MemoryType are CIM codes (cim_memorytype).
+CREATE TABLE Inv_MemorySlots (
+  SlotHandle INT NOT NULL DEFAULT 0,
+  ComputerID INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) DEFAULT '',
+  Bank VARCHAR(255) DEFAULT '',
+  FormFactor INT NOT NULL DEFAULT 0,
+  TotalWidth INT NOT NULL DEFAULT 0,
+  DataWidth INT NOT NULL DEFAULT 0,
+  Size INT NOT NULL DEFAULT 0,
+  MemoryType INT NOT NULL DEFAULT 0,
+  Speed INT NOT NULL DEFAULT 0,
+  Manufacturer VARCHAR(255) DEFAULT '',
+  SerialNumber VARCHAR(255) DEFAULT '',
+  PartNumber VARCHAR(255) DEFAULT '',
+  AssetTag VARCHAR(255) DEFAULT '',
+  DateUpdated DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  KEY (ComputerID)
+);
+
+-- Speed in MHz; Family is a cim_processorfamily ID.
+CREATE TABLE Inv_Processor (
+  ProcessorHandle INT NOT NULL DEFAULT 0,
+  ComputerID INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) DEFAULT '',
+  Socket VARCHAR(255) DEFAULT '',
+  Enabled TINYINT(1) NOT NULL DEFAULT 0,
+  Family VARCHAR(50) DEFAULT '',
+  Manufacturer VARCHAR(255) DEFAULT '',
+  Speed INT NOT NULL DEFAULT 0,
+  L1Cache INT NOT NULL DEFAULT 0,
+  L2Cache INT NOT NULL DEFAULT 0,
+  L3Cache INT NOT NULL DEFAULT 0,
+  SerialNumber VARCHAR(255) DEFAULT '',
+  PartNumber VARCHAR(255) DEFAULT '',
+  Cores INT NOT NULL DEFAULT 0,
+  Threads INT NOT NULL DEFAULT 0,
+  `64bit` TINYINT(1) NOT NULL DEFAULT 0,
+  Dep TINYINT(1) NOT NULL DEFAULT 0,
+  Virutalization TINYINT(1) NOT NULL DEFAULT 0,
+  PowerControl TINYINT(1) NOT NULL DEFAULT 0,
+  HardwareThread TINYINT(1) NOT NULL DEFAULT 0,
+  DateUpdated DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  KEY (ComputerID)
+);
+
+-- Modules is a ':'-separated list; MemSize in bytes.
+CREATE TABLE Processes (
+  ComputerID INT NOT NULL DEFAULT 0,
+  ProcID INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) DEFAULT '',
+  ProcPath VARCHAR(1000) DEFAULT '',
+  Args TEXT,
+  CPUTime INT NOT NULL DEFAULT 0,
+  MemSize BIGINT NOT NULL DEFAULT 0,
+  Modules TEXT,
+  Priority INT NOT NULL DEFAULT 0,
+  KEY (ComputerID)
+);
+
+-- Size in bytes.
+CREATE TABLE Software (
+  ComputerID INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) DEFAULT '',
+  Version VARCHAR(255) DEFAULT '',
+  DateInstalled DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  Location VARCHAR(1000) DEFAULT '',
+  Last_Date DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  Size BIGINT NOT NULL DEFAULT 0,
+  Uninstall TEXT,
+  KEY (ComputerID)
+);
+
+CREATE TABLE Services (
+  ComputerID INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) DEFAULT '',
+  Display VARCHAR(255) DEFAULT '',
+  Driver INT NOT NULL DEFAULT 0,
+  PathName VARCHAR(1000) DEFAULT '',
+  RunLevels VARCHAR(255) DEFAULT '',
+  Startup VARCHAR(50) DEFAULT '',
+  State VARCHAR(50) DEFAULT '',
+  ServiceType VARCHAR(50) DEFAULT '',
+  Username VARCHAR(255) DEFAULT '',
+  KEY (ComputerID)
+);
+
+CREATE TABLE Inv_Devices (
+  ComputerID INT NOT NULL DEFAULT 0,
+  PNPDeviceID VARCHAR(255) DEFAULT '',
+  Name VARCHAR(255) DEFAULT '',
+  DeviceType VARCHAR(255) DEFAULT '',
+  DriverVersion VARCHAR(255) DEFAULT '',
+  DriverDate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  DriverName VARCHAR(255) DEFAULT '',
+  DriverFile VARCHAR(1000) DEFAULT '',
+  Manufacturer VARCHAR(255) DEFAULT '',
+  DateUpdated DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  KEY (ComputerID)
+);
+
+CREATE TABLE Inv_NetworkCard (
+  ComputerID INT NOT NULL DEFAULT 0,
+  PNPDeviceID VARCHAR(255) DEFAULT '',
+  Description VARCHAR(255) DEFAULT '',
+  AdapterType VARCHAR(255) DEFAULT '',
+  Mac VARCHAR(50) DEFAULT '',
+  IPAddress VARCHAR(255) DEFAULT '',
+  NetMask VARCHAR(255) DEFAULT '',
+  Gateway VARCHAR(255) DEFAULT '',
+  DHCPEnabled TINYINT(1) NOT NULL DEFAULT 0,
+  DateUpdated DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  KEY (ComputerID)
+);
+
+-- Memory in MB, as text the summaries add up with CLng.
+CREATE TABLE Inv_VideoCard (
+  ComputerID INT NOT NULL DEFAULT 0,
+  PNPDeviceID VARCHAR(255) DEFAULT '',
+  VideoProcessor VARCHAR(255) DEFAULT '',
+  Mode VARCHAR(255) DEFAULT '',
+  Memory VARCHAR(50) NOT NULL DEFAULT '0',
+  Architecture VARCHAR(255) DEFAULT '',
+  MemoryType VARCHAR(255) DEFAULT '',
+  AdapterDAC VARCHAR(255) DEFAULT '',
+  BitsPerPixel INT NOT NULL DEFAULT 0,
+  DateUpdated DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  KEY (ComputerID)
+);
+
+-- Type 1 assigned by hand, 2 excluded; other rows count while CurrentlyDetected = 1.
+CREATE TABLE RoleDefinitions (
+  RoleDefinitionID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  RoleName VARCHAR(255) DEFAULT '',
+  RoleType VARCHAR(255) DEFAULT '',
+  RoleSubType VARCHAR(255) DEFAULT '',
+  RoleDetectionGuid VARCHAR(36) DEFAULT ''
+);
+
+CREATE TABLE ComputerRoleDefinitions (
+  ComputerID INT NOT NULL DEFAULT 0,
+  RoleDefinitionID INT NOT NULL DEFAULT 0,
+  SerialKey VARCHAR(255) DEFAULT '',
+  ProductKey VARCHAR(255) DEFAULT '',
+  Type INT NOT NULL DEFAULT 0,
+  CurrentlyDetected TINYINT(1) NOT NULL DEFAULT 0,
+  PRIMARY KEY (ComputerID, RoleDefinitionID)
+);
+
+CREATE TABLE ComputerConfig (
+  ComputerID INT NOT NULL PRIMARY KEY,
+  BalloonTipTitleText VARCHAR(255) DEFAULT '',
+  TrayText VARCHAR(255) DEFAULT '',
+  CacheDir VARCHAR(255) DEFAULT '',
+  CacheUsername VARCHAR(255) DEFAULT '',
+  HeartbeatFrequency INT NOT NULL DEFAULT 0,
+  HeartbeatPort INT NOT NULL DEFAULT 0,
+  HeartbeatServer VARCHAR(255) DEFAULT '',
+  HeartbeatEnable TINYINT(1) NOT NULL DEFAULT 0,
+  EnableRSS TINYINT(1) NOT NULL DEFAULT 0,
+  ProxyServer VARCHAR(255) DEFAULT '',
+  ProxyUsername VARCHAR(255) DEFAULT '',
+  RSSFeedAddress1 VARCHAR(255) DEFAULT '',
+  RSSFeedAddress2 VARCHAR(255) DEFAULT '',
+  RSSFeedAddress3 VARCHAR(255) DEFAULT '',
+  RSSFeedAddress4 VARCHAR(255) DEFAULT '',
+  ServerAddress VARCHAR(255) DEFAULT '',
+  TechConnectedTitle VARCHAR(255) DEFAULT '',
+  TempDir VARCHAR(255) DEFAULT '',
+  TicketFromName VARCHAR(255) DEFAULT '',
+  TicketSubjectName VARCHAR(255) DEFAULT ''
+);
+
+CREATE TABLE ProbeConfig (
+  ProbeID INT NOT NULL PRIMARY KEY,
+  EvvaLinPush INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE cim_memorytype (
+  MemoryType INT NOT NULL PRIMARY KEY,
+  Description VARCHAR(255) DEFAULT ''
+);
+
+CREATE TABLE cim_processorfamily (
+  ID INT NOT NULL PRIMARY KEY,
+  Value VARCHAR(255) DEFAULT ''
+);
+
 -- == issue 5: devices and tickets ==
+
+-- Mobile devices: one row per device, details in mobiledeviceinfo (may be missing).
+CREATE TABLE mobiledevices (
+  MobileID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ClientID INT NOT NULL DEFAULT 0,
+  LocationID INT NOT NULL DEFAULT 0,
+  ContactID INT NOT NULL DEFAULT 0,
+  OsType INT NOT NULL DEFAULT 0,
+  DeviceType INT NOT NULL DEFAULT 0,
+  PropertyStatus INT NOT NULL DEFAULT 0,
+  UDID VARCHAR(100) NOT NULL DEFAULT ''
+);
+CREATE TABLE mobiledeviceinfo (
+  MobileID INT NOT NULL PRIMARY KEY,
+  DeviceName VARCHAR(255) NOT NULL DEFAULT '',
+  ModelName VARCHAR(255) NOT NULL DEFAULT '',
+  Model VARCHAR(255) NOT NULL DEFAULT '',
+  OsVersion VARCHAR(50) NOT NULL DEFAULT '',
+  MAC VARCHAR(50) NOT NULL DEFAULT '',
+  IPAddr VARCHAR(50) NOT NULL DEFAULT '',
+  CpuTotal INT NOT NULL DEFAULT 0,
+  CpuType VARCHAR(100) NOT NULL DEFAULT '',
+  DiskTotal INT NOT NULL DEFAULT 0,
+  TotalMemory INT NOT NULL DEFAULT 0,
+  Manufacturer VARCHAR(255) NOT NULL DEFAULT '',
+  PhoneNumber VARCHAR(50) NOT NULL DEFAULT ''
+);
+CREATE TABLE MobileAndroidInstalledApps (
+  MobileId INT NOT NULL,
+  AppId INT NOT NULL,
+  Entered DATETIME NULL,
+  PRIMARY KEY (MobileId, AppId)
+);
+CREATE TABLE MobileAndroidAppLookup (
+  AppId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  AppName VARCHAR(255) NOT NULL DEFAULT '',
+  AppVersion VARCHAR(50) NOT NULL DEFAULT ''
+);
+CREATE TABLE MobileIosInstalledApps (
+  MobileId INT NOT NULL,
+  AppId INT NOT NULL,
+  Entered DATETIME NULL,
+  PRIMARY KEY (MobileId, AppId)
+);
+CREATE TABLE MobileIosAppLookup (
+  AppId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  AppName VARCHAR(255) NOT NULL DEFAULT '',
+  AppVersion VARCHAR(50) NOT NULL DEFAULT ''
+);
+
+-- Network devices (DeviceType INT: read as a boxed Int32), SNMP data and the device library.
+CREATE TABLE NetworkDevices (
+  DeviceId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) NOT NULL DEFAULT '',
+  LocationId INT NOT NULL DEFAULT 0,
+  AssetDate DATETIME NOT NULL DEFAULT '0000-00-00 00:00:00',
+  MAC VARCHAR(50) NOT NULL DEFAULT '',
+  LastContact DATETIME NOT NULL DEFAULT '0000-00-00 00:00:00',
+  LastInventory DATETIME NOT NULL DEFAULT '0000-00-00 00:00:00',
+  IPAddress VARCHAR(50) NOT NULL DEFAULT '',
+  OS VARCHAR(255) NOT NULL DEFAULT '',
+  DeviceType INT NOT NULL DEFAULT 0,
+  ManufacturerName VARCHAR(255) NOT NULL DEFAULT '',
+  Sync INT NOT NULL DEFAULT 0,
+  ModelName VARCHAR(255) NOT NULL DEFAULT '',
+  OpenPorts TEXT NOT NULL DEFAULT '',
+  SnmpCOMM VARCHAR(100) NOT NULL DEFAULT '',
+  CommunitySet VARCHAR(100) NOT NULL DEFAULT '',
+  SnmpVersions INT NOT NULL DEFAULT 0,
+  SnmpV3AuthMethod INT NOT NULL DEFAULT 0,
+  SnmpV3AuthPassword VARCHAR(100) NOT NULL DEFAULT '',
+  SnmpV3EncryptMethod INT NOT NULL DEFAULT 0,
+  SnmpV3EncryptPassword VARCHAR(100) NOT NULL DEFAULT '',
+  SnmpV3User VARCHAR(100) NOT NULL DEFAULT '',
+  SNMPTree VARCHAR(255) NOT NULL DEFAULT ''
+);
+CREATE TABLE LookupDeviceCode (
+  DeviceCode INT NOT NULL PRIMARY KEY,
+  DeviceType VARCHAR(50) NOT NULL DEFAULT ''
+);
+-- Labels of the device type codes (ManagedConstants.vb).
+INSERT INTO LookupDeviceCode (DeviceCode, DeviceType) VALUES
+  (0,'Generic'),(1,'Terminal'),(2,'Printer'),(3,'Computer'),(4,'NAS/Disk'),(5,'VOIP'),(6,'Camera/Scanner'),
+  (7,'Router'),(8,'Firewall'),(9,'Bridge'),(10,'Switch'),(11,'WiFi Access Point'),(12,'Multimedia Device'),
+  (13,'HomeAutomation'),(14,'PLC'),(15,'UPS/Battery Backup'),(16,'HewlettPackard ILO'),(17,'Dell Remote Access ILO'),
+  (18,'VMWare Management Interface');
+CREATE TABLE ProbeInternal_SystemInfo (
+  DeviceId INT NOT NULL PRIMARY KEY,
+  SysContact VARCHAR(255) NOT NULL DEFAULT '',
+  SysDescr TEXT NOT NULL DEFAULT '',
+  SysLocation VARCHAR(255) NOT NULL DEFAULT '',
+  SysName VARCHAR(255) NOT NULL DEFAULT '',
+  SysObjectId VARCHAR(255) NOT NULL DEFAULT '',
+  SysServices INT NOT NULL DEFAULT 0,
+  SysUptime BIGINT NOT NULL DEFAULT 0
+);
+CREATE TABLE DeviceLibrary (
+  ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  GUID VARCHAR(36) NOT NULL DEFAULT '',
+  DeviceName VARCHAR(255) NOT NULL DEFAULT ''
+);
+-- Retired computers (the readers check for NULL, Create writes NULL for unset text).
+CREATE TABLE RetiredAssets (
+  ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ClientID INT NOT NULL DEFAULT 0,
+  LocationID INT NOT NULL DEFAULT 0,
+  ComputerID INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) NULL,
+  OS VARCHAR(255) NULL,
+  WinDir VARCHAR(255) NULL,
+  Version VARCHAR(255) NULL,
+  BiosName VARCHAR(255) NULL,
+  BiosVer VARCHAR(255) NULL,
+  BiosMFG VARCHAR(255) NULL,
+  BiosFlash VARCHAR(255) NULL,
+  USB TEXT NULL,
+  Tape TEXT NULL,
+  Sound TEXT NULL,
+  SCSI TEXT NULL,
+  Serial TEXT NULL,
+  Parallel TEXT NULL,
+  Comment TEXT NULL,
+  Memory TEXT NULL,
+  Video TEXT NULL,
+  Processors TEXT NULL,
+  Nic TEXT NULL,
+  DNSInfo TEXT NULL,
+  LocalAddress VARCHAR(50) NULL,
+  RouterAddress VARCHAR(50) NULL,
+  Modems TEXT NULL,
+  AssetTag VARCHAR(255) NULL,
+  Assetdate DATETIME NULL,
+  RetiredDate DATETIME NULL,
+  RetireComments TEXT NULL,
+  Password VARCHAR(255) NULL,
+  KEY (ComputerID)
+);
+
+-- Tickets and their entries; the readers convert every column without NULL checks.
+CREATE TABLE Tickets (
+  TicketId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ClientId INT NOT NULL DEFAULT 0,
+  ProjectId INT NOT NULL DEFAULT 0,
+  ComputerId INT NOT NULL DEFAULT 0,
+  Status INT NOT NULL DEFAULT 0,
+  Subject VARCHAR(255) NOT NULL DEFAULT '',
+  `Time` INT NOT NULL DEFAULT 0,
+  Priority INT NOT NULL DEFAULT 0,
+  UserID INT NOT NULL DEFAULT 0,
+  DueDate DATETIME NOT NULL DEFAULT '0000-00-00 00:00:00',
+  StartedDate DATETIME NOT NULL DEFAULT '0000-00-00 00:00:00',
+  ContactDate DATETIME NOT NULL DEFAULT '0000-00-00 00:00:00',
+  UpdateDate DATETIME NOT NULL DEFAULT '0000-00-00 00:00:00',
+  RequestorEmail VARCHAR(255) NOT NULL DEFAULT '',
+  CCEmail VARCHAR(255) NOT NULL DEFAULT '',
+  `Level` INT NOT NULL DEFAULT 0,
+  Category INT NOT NULL DEFAULT 0,
+  LocationId INT NOT NULL DEFAULT 0,
+  ExternalId INT NOT NULL DEFAULT 0,
+  MonitorId INT NOT NULL DEFAULT 0,
+  GroupId INT NOT NULL DEFAULT 0,
+  GUID VARCHAR(36) NOT NULL DEFAULT ''
+);
+CREATE TABLE TicketData (
+  TicketDataId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  TicketId INT NOT NULL DEFAULT 0,
+  DataType INT NOT NULL DEFAULT 0,
+  Data TEXT NOT NULL DEFAULT '',
+  Attachment BLOB NOT NULL DEFAULT '',
+  Address VARCHAR(255) NOT NULL DEFAULT '',
+  UserId INT NOT NULL DEFAULT 0,
+  TicketDataDate DATETIME NOT NULL DEFAULT '0000-00-00 00:00:00',
+  KEY (TicketId)
+);
+CREATE TABLE TicketPriority (
+  Priority INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(100) NOT NULL DEFAULT ''
+);
+CREATE TABLE TicketStatus (
+  TicketStatusId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  TicketStatus VARCHAR(100) NOT NULL DEFAULT ''
+);
+CREATE TABLE infocategory (
+  ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  CategoryName VARCHAR(100) NOT NULL DEFAULT '',
+  Description VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+-- Internal monitors (agents) and remote monitors of groups (groupagents).
+CREATE TABLE agents (
+  AgentId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) NULL,
+  LocId INT NOT NULL DEFAULT 0,
+  ClientId INT NOT NULL DEFAULT 0,
+  ComputerId INT NOT NULL DEFAULT 0,
+  CheckAction INT NOT NULL DEFAULT 0,
+  DataOut TEXT NULL,
+  `Where` TEXT NULL,
+  What TEXT NULL,
+  AlertAction INT NOT NULL DEFAULT 0,
+  AlertMessage TEXT NULL,
+  FailCount INT NOT NULL DEFAULT 0
+);
+CREATE TABLE groupagents (
+  AgentId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  GroupId INT NOT NULL DEFAULT 0,
+  SearchId INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) NULL,
+  ContactId INT NOT NULL DEFAULT 0,
+  CheckAction INT NOT NULL DEFAULT 0,
+  AlertAction INT NOT NULL DEFAULT 0,
+  AlertMessage TEXT NULL,
+  `Interval` INT NOT NULL DEFAULT 0,
+  `Where` TEXT NULL,
+  What TEXT NULL,
+  DataOut TEXT NULL,
+  KEY (GroupId)
+);
 
 -- == issue 6: search ==
 
@@ -345,3 +868,9 @@ DELIMITER ;
 -- == routines ==
 -- Functions and procedures go here, each between DELIMITER // and DELIMITER ; (the mariadb
 -- client reads them so); mark functions DETERMINISTIC.
+
+-- n-th item (1-based) of a delimited list; '' when there is none.
+DELIMITER //
+CREATE FUNCTION stringSplit(s TEXT, delim VARCHAR(12), n INT) RETURNS TEXT DETERMINISTIC
+  RETURN REPLACE(SUBSTRING(SUBSTRING_INDEX(s, delim, n), CHAR_LENGTH(SUBSTRING_INDEX(s, delim, n - 1)) + 1), delim, '') //
+DELIMITER ;
