@@ -1,7 +1,7 @@
 Imports DevExpress.Data.Filtering
 Imports DevExpress.Data.Filtering.Helpers
 Imports DevExpress.XtraEditors.Filtering
-Imports EvvaLinObjectModelInformation
+Imports VelbeNor.EvvaLinObjectModelInformation
 
 Namespace EvvaLinXpress.Control
     ''' <summary>

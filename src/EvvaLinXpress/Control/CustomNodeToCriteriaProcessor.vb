@@ -1,6 +1,6 @@
 Imports DevExpress.Data.Filtering
 Imports DevExpress.Data.Filtering.Helpers
-Imports EvvaLinObjectModelInformation
+Imports VelbeNor.EvvaLinObjectModelInformation
 
 Namespace EvvaLinXpress.Control
     ''' <summary>

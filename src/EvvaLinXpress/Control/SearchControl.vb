@@ -9,6 +9,7 @@ Imports DevExpress.XtraEditors.Repository
 Imports DevExpress.XtraBars
 Imports System.Xml
 Imports System.Text.RegularExpressions
+Imports TypeEnum = VelbeNor.Enums.AbstractSearchTargets
 
 Namespace EvvaLinXpress.Control
     ''' <summary>
@@ -520,17 +521,17 @@ Namespace EvvaLinXpress.Control
                     ' chosen. ResetTextEditStyleToStandardInFilterControl is turned off so the
                     ' filter control keeps that style.
                     If IsDataLookupStringFixed(lookupString) Then
-                        kvpitem.TextEditStyle = Controls.TextEditStyles.DisableTextEditor
+                        kvpitem.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
                         kvpitem.ResetTextEditStyleToStandardInFilterControl = False
                     Else
-                        kvpitem.TextEditStyle = Controls.TextEditStyles.Standard
+                        kvpitem.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard
                     End If
 
                     lookupItem.DataSource = data
-                    lookupItem.TextEditStyle = Controls.TextEditStyles.DisableTextEditor
+                    lookupItem.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
 
                     lookupItem.NullText = String.Empty
-                    lookupItem.Columns.Add(New Controls.LookUpColumnInfo("Value"))
+                    lookupItem.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Value"))
                     lookupItem.ValueMember = "Key"
                     lookupItem.DisplayMember = "Value"
 
