@@ -186,6 +186,7 @@ Public Class CustomCriteriaToTreeProcessor : Inherits CriteriaToTreeProcessor
                 Dim newNode = New CustomGroupNode(model)
                 newNode.NodeType = GroupType.NotAnd
                 Dim node As CustomGroupNode = newNode
+                operand.SetParentNode(node)
                 node.SubNodes.Add(operand)
                 Return node
             End If

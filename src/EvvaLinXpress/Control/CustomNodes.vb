@@ -262,6 +262,7 @@ Namespace EvvaLinXpress.Control
         Return MyBase.FocusInfo
       End Get
       Set(value As FilterControlFocusInfo)
+        MyBase.FocusInfo = value
       End Set
     End Property
 

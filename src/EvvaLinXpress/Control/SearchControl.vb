@@ -861,7 +861,7 @@ Namespace EvvaLinXpress.Control
                 ' The time of day is dropped. In a .NET custom format "/" is the current culture's
                 ' date separator, so the saved text depends on the culture. ConvertDataValueType
                 ' parses it back with the current culture too.
-                firstString = Convert.ToDateTime(ro.XmlValue).ToString("yyyy/MM/dd")
+                firstString = If(TypeOf ro.XmlValue Is NullValue, nullText, Convert.ToDateTime(ro.XmlValue).ToString("yyyy/MM/dd"))
                 secondString = firstString
             Else
                 ' Values picked from a lookup combo arrive as KeyValueData. The key is stored as
@@ -1247,7 +1247,7 @@ Namespace EvvaLinXpress.Control
                 Case AbstractSearch.SearchType.ComparisonNode
                     'Detects Node Type
                     If (_objectLookup.ContainsKey(node.EvvaLinObjectKey)) Then
-                        Dim GenericType As EvvaLinObjectModelInformation.DataTypeEnum = GetModelType(node.EvvaLinObjectName)
+                        Dim GenericType As EvvaLinObjectModelInformation.DataTypeEnum = GetModelType(node.EvvaLinObjectKey)
                         If (IsEvvaLinOperatorBinary(node.EvvaLinModeOperator)) Then
                             If (GenericType = EvvaLinObjectModelInformation.DataTypeEnum.TypeEquality) Then
                                 ' Equality values are rebuilt as KeyValueData so the lookup editor
@@ -1282,7 +1282,7 @@ Namespace EvvaLinXpress.Control
         End Function
 
         Private Function GetCriteriaOperandForUnaryOperator(node As AbstractSearch.AbstractSearchNode) As CriteriaOperator
-            Dim [cType] As EvvaLinObjectModelInformation.DataTypeEnum = GetModelType(node.EvvaLinObjectName)
+            Dim [cType] As EvvaLinObjectModelInformation.DataTypeEnum = GetModelType(node.EvvaLinObjectKey)
 
             Select Case node.NodeType
                 Case AbstractSearch.SearchType.AndNode,
@@ -1510,11 +1510,11 @@ Namespace EvvaLinXpress.Control
         End Sub
 
         Private Sub RefreshData(sender As Object, e As EventArgs)
+            _lookupCache = New Dictionary(Of String, List(Of KeyValuePair(Of String, String)))
             LoadCriticalData()
             ' Dropping the menu makes the next property click rebuild it from the reloaded
             ' columns.
             _propertiesPopUpMenu = Nothing
-            _lookupCache = Nothing
         End Sub
 #End Region
 
