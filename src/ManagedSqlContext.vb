@@ -263,12 +263,25 @@ Public Class ManagedSqlContext
         Return sb.ToString
     End Function
 
-    Private Function ConvertComparisonToSql(evvalinObjectKey As String, c As EvvaLinComparer.Comparers, dataValue As String) As String
+    Private Function ConvertComparisonToSql(sih As SqlInformationHolder, evvalinObjectKey As String, c As EvvaLinComparer.Comparers, dataValue As String, modelInformation As Dictionary(Of String, EvvaLinObjectModelInformation), allColumns As Boolean) As String
         Select Case evvalinObjectKey
             Case "Computer.IsProbe"
                 Return ConvertBooleanOperator("IF(Computers.flags & 128,1,0)", c, dataValue)
             Case Else
-                Return ""
+                Dim lmo As EvvaLinObjectModelInformation.DataTypeComparersEnum
+                Select Case c
+                    Case EvvaLinComparer.Comparers.Equals, EvvaLinComparer.Comparers.NotEquals
+                        ' On a Boolean field "equals false" is "not true", as ConvertBooleanOperator reads the value.
+                        Dim isFalseBoolean = modelInformation.ContainsKey(evvalinObjectKey) AndAlso modelInformation(evvalinObjectKey).DataType = EvvaLinObjectModelInformation.DataTypeEnum.TypeBoolean AndAlso Not dataValue.ToLower.StartsWith("t")
+                        lmo = If((c = EvvaLinComparer.Comparers.Equals) Xor isFalseBoolean, EvvaLinObjectModelInformation.DataTypeComparersEnum.Equals, EvvaLinObjectModelInformation.DataTypeComparersEnum.NotEqual)
+                    Case EvvaLinComparer.Comparers.Contains
+                        lmo = EvvaLinObjectModelInformation.DataTypeComparersEnum.Contains
+                    Case EvvaLinComparer.Comparers.NotContains
+                        lmo = EvvaLinObjectModelInformation.DataTypeComparersEnum.NotContains
+                    Case Else
+                        Throw New Exception("Unsupported comparer:" & c.ToString)
+                End Select
+                Return ConvertModelOperatorToSql(sih, evvalinObjectKey, lmo, dataValue, dataValue, modelInformation, allColumns)
         End Select
     End Function
 
@@ -356,10 +369,12 @@ Public Class ManagedSqlContext
                 sih.DataColumns.Add(fieldAccess, fieldDescription)
             End If
         End If
+        If lmo = EvvaLinObjectModelInformation.DataTypeComparersEnum.IsAssigned Then Return $"({fieldAccess} IS NOT NULL AND {fieldAccess}<>'')"
+        If lmo = EvvaLinObjectModelInformation.DataTypeComparersEnum.IsNotAssigned Then Return $"({fieldAccess} IS NULL OR {fieldAccess}='')"
         Select Case evvalinInformation.DataType
             Case EvvaLinObjectModelInformation.DataTypeEnum.TypeBoolean
                 sb.Append(fieldAccess)
-                If lmo = EvvaLinObjectModelInformation.DataTypeComparersEnum.Equals Then
+                If lmo = EvvaLinObjectModelInformation.DataTypeComparersEnum.Equals OrElse lmo = EvvaLinObjectModelInformation.DataTypeComparersEnum.IsTrue Then
                     sb.Append("<>0")
                 Else
                     sb.Append("=0")
@@ -395,6 +410,8 @@ Public Class ManagedSqlContext
                         sb.Append(" not like ")
                     Case EvvaLinObjectModelInformation.DataTypeComparersEnum.NotEqual
                         sb.Append(" <> ")
+                    Case Else
+                        Throw New Exception("Unsupported comparer:" & lmo.ToString)
                 End Select
                 sb.Append($"'{dataValue}'")
 
@@ -414,6 +431,8 @@ Public Class ManagedSqlContext
                         sb.Append(" <= ")
                     Case EvvaLinObjectModelInformation.DataTypeComparersEnum.NotEqual
                         sb.Append(" <> ")
+                    Case Else
+                        Throw New Exception("Unsupported comparer:" & lmo.ToString)
                 End Select
 
                 sb.Append($"DATE('{StringUtilities.EscapeStringForSql(dataValue)}')")
@@ -434,6 +453,8 @@ Public Class ManagedSqlContext
                         sb.Append(" <= ")
                     Case EvvaLinObjectModelInformation.DataTypeComparersEnum.NotEqual
                         sb.Append(" <> ")
+                    Case Else
+                        Throw New Exception("Unsupported comparer:" & lmo.ToString)
                 End Select
                 Dim numericValue As Decimal
                 If Not Decimal.TryParse(dataKey, NumberStyles.Float, CultureInfo.InvariantCulture, numericValue) Then
@@ -447,6 +468,8 @@ Public Class ManagedSqlContext
                         sb.Append(" >0 ")
                     Case EvvaLinObjectModelInformation.DataTypeComparersEnum.NotHasRole
                         sb.Append(" =0 ")
+                    Case Else
+                        Throw New Exception("Unsupported comparer:" & lmo.ToString)
                 End Select
             Case EvvaLinObjectModelInformation.DataTypeEnum.TypeVersion
                 sb.Append($"LT_CompareVersions({fieldAccess},'{StringUtilities.EscapeStringForSql(dataValue)}')")
@@ -463,6 +486,8 @@ Public Class ManagedSqlContext
                         sb.Append(" <= 0")
                     Case EvvaLinObjectModelInformation.DataTypeComparersEnum.NotEqual
                         sb.Append(" <> 0")
+                    Case Else
+                        Throw New Exception("Unsupported comparer:" & lmo.ToString)
                 End Select
 
             Case EvvaLinObjectModelInformation.DataTypeEnum.TypeEquality
@@ -472,6 +497,8 @@ Public Class ManagedSqlContext
                         sb.Append(" = ")
                     Case EvvaLinObjectModelInformation.DataTypeComparersEnum.NotEqual
                         sb.Append(" <> ")
+                    Case Else
+                        Throw New Exception("Unsupported comparer:" & lmo.ToString)
                 End Select
                 sb.Append($"'{StringUtilities.EscapeStringForSql(dataKey)}'")
             Case Else
@@ -482,6 +509,10 @@ Public Class ManagedSqlContext
 
     Private Sub ProcessAbstractSearchNode(asn As AbstractSearch.AbstractSearchNode, sih As SqlInformationHolder, modelInformation As Dictionary(Of String, EvvaLinObjectModelInformation), allColumns As Boolean)
         Dim i As Integer = 0
+        If asn.ChildrenNodes.Count = 0 AndAlso (asn.NodeType = AbstractSearch.SearchType.AndNode OrElse asn.NodeType = AbstractSearch.SearchType.OrNode OrElse asn.NodeType = AbstractSearch.SearchType.NotNode) Then
+            sih.WhereStatement.Append("1=1")
+            Return
+        End If
         Select Case asn.NodeType
             Case AbstractSearch.SearchType.AndNode
                 sih.WhereStatement.Append("(")
@@ -521,7 +552,7 @@ Public Class ManagedSqlContext
                 sih.WhereStatement.Append(")")
             Case AbstractSearch.SearchType.ComparisonNode
                 If asn.ComparisonOperator IsNot Nothing Then
-                    sih.WhereStatement.Append(ConvertComparisonToSql(asn.EvvaLinObjectKey, CType(asn.ComparisonOperator, EvvaLinComparer.Comparers), asn.DataKey))
+                    sih.WhereStatement.Append(ConvertComparisonToSql(sih, asn.EvvaLinObjectKey, CType(asn.ComparisonOperator, EvvaLinComparer.Comparers), asn.DataKey, modelInformation, allColumns))
                 ElseIf asn.EvvaLinModeOperator IsNot Nothing Then
                     sih.WhereStatement.Append(ConvertModelOperatorToSql(sih, asn.EvvaLinObjectKey, CType(asn.EvvaLinModeOperator, EvvaLinObjectModelInformation.DataTypeComparersEnum), asn.DataKey, asn.DataValue, modelInformation, allColumns))
                 End If
@@ -541,12 +572,14 @@ Public Class ManagedSqlContext
                 If tableName.Length < 1 OrElse tableSelector.Length < 1 Then
                     Throw New Exception("Invalid table specifications")
                 End If
-                Dim subSearch As New SqlInformationHolder
+                Dim subSearch As New SqlInformationHolder With {.JoinCounter = sih.JoinCounter}
                 For Each n In asn.ChildrenNodes
                     subSearch.WhereStatement.Append(" AND ")
                     ProcessAbstractSearchNode(n, subSearch, modelInformation, allColumns)
                 Next
-                sih.WhereStatement.Append($"((SELECT COUNT(*) FROM {tableName} WHERE {tableSelector} {subSearch.WhereStatement})")
+                sih.JoinCounter = subSearch.JoinCounter
+                Dim subJoins = String.Concat(subSearch.TableJoins.Where(Function(j) j.Key <> tableName).Select(Function(j) $" LEFT JOIN {j.Key} ON ({j.Value})"))
+                sih.WhereStatement.Append($"((SELECT COUNT(*) FROM {tableName}{subJoins} WHERE {tableSelector} {subSearch.WhereStatement})")
                 If asn.NodeType = AbstractSearch.SearchType.AnyMeetsNode Then
                     sih.WhereStatement.Append(">0")
                 End If
