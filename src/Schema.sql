@@ -240,3 +240,27 @@ CREATE TABLE AlertTemplate (
 -- == routines ==
 -- Functions and procedures go here, each between DELIMITER // and DELIMITER ; (the mariadb
 -- client reads them so); mark functions DETERMINISTIC.
+
+-- LT_CompareVersions(a, b): <0, 0 or >0 as version a is below, equal to or above b; the dotted
+-- parts are compared as numbers (a missing part counts as 0, so 1.2 = 1.2.0). NULL if either is NULL.
+DELIMITER //
+CREATE FUNCTION LT_CompareVersions(a VARCHAR(255), b VARCHAR(255)) RETURNS INT DETERMINISTIC
+BEGIN
+  DECLARE i INT DEFAULT 1;
+  DECLARE partA, partB DECIMAL(65, 0);
+  DECLARE parts INT;
+  IF a IS NULL OR b IS NULL THEN
+    RETURN NULL;
+  END IF;
+  SET parts = GREATEST(LENGTH(a) - LENGTH(REPLACE(a, '.', '')), LENGTH(b) - LENGTH(REPLACE(b, '.', ''))) + 1;
+  WHILE i <= parts DO
+    SET partA = IFNULL(NULLIF(REGEXP_SUBSTR(SUBSTRING_INDEX(SUBSTRING_INDEX(CONCAT(TRIM(a), REPEAT('.', parts)), '.', i), '.', -1), '^[0-9]+'), ''), '0');
+    SET partB = IFNULL(NULLIF(REGEXP_SUBSTR(SUBSTRING_INDEX(SUBSTRING_INDEX(CONCAT(TRIM(b), REPEAT('.', parts)), '.', i), '.', -1), '^[0-9]+'), ''), '0');
+    IF partA <> partB THEN
+      RETURN IF(partA < partB, -1, 1);
+    END IF;
+    SET i = i + 1;
+  END WHILE;
+  RETURN 0;
+END //
+DELIMITER ;
