@@ -572,12 +572,11 @@ Public Class ManagedSqlContext
                 If tableName.Length < 1 OrElse tableSelector.Length < 1 Then
                     Throw New Exception("Invalid table specifications")
                 End If
-                Dim subSearch As New SqlInformationHolder With {.JoinCounter = sih.JoinCounter}
+                Dim subSearch As New SqlInformationHolder
                 For Each n In asn.ChildrenNodes
                     subSearch.WhereStatement.Append(" AND ")
                     ProcessAbstractSearchNode(n, subSearch, modelInformation, allColumns)
                 Next
-                sih.JoinCounter = subSearch.JoinCounter
                 Dim subJoins = String.Concat(subSearch.TableJoins.Where(Function(j) j.Key <> tableName).Select(Function(j) $" LEFT JOIN {j.Key} ON ({j.Value})"))
                 sih.WhereStatement.Append($"((SELECT COUNT(*) FROM {tableName}{subJoins} WHERE {tableSelector} {subSearch.WhereStatement})")
                 If asn.NodeType = AbstractSearch.SearchType.AnyMeetsNode Then
