@@ -38,6 +38,7 @@ Public Class InstallSoftwarePolicy
     Public Const SERVICE_BRANCH As String = "c21"
     Public Const FEATURE_UPDATES_DELAY As String = "c22"
     Public Const QUALITY_UPDATES_DELAY As String = "c23"
+    Public Const IN_DAYTIME_PATCHING As String = "c24"
 
     Private _UpdateMode As Integer
     Private _Options As Integer
@@ -212,10 +213,8 @@ Public Class InstallSoftwarePolicy
         AddNodeAndData(CUSTOM_DAYS, CustomDays.ToString(), xmlEle, xmlDOC)
         AddNodeAndData(POLICY_OPTIONS, Options.ToString(), xmlEle, xmlDOC)
         AddNodeAndData(POLICY_UPTIME, Uptime.ToString(), xmlEle, xmlDOC)
-        ' Double.ToString uses the current culture. For example, 7.5 is written as "7,5" under a
-        ' comma-decimal culture. The XML reads back correctly only under a culture with the same
-        ' decimal separator.
-        AddNodeAndData(POLICY_CVSS, CVSS.ToString(), xmlEle, xmlDOC)
+        ' Written and read with the invariant culture, so 7.5 stays "7.5" under any culture.
+        AddNodeAndData(POLICY_CVSS, CVSS.ToString(Globalization.CultureInfo.InvariantCulture), xmlEle, xmlDOC)
         AddNodeAndData(PROMPT_INTERVAL, PromptInterval.ToString(), xmlEle, xmlDOC)
         AddNodeAndData(REBOOT_DEADLINE, RebootDeadline.ToString(), xmlEle, xmlDOC)
         AddNodeAndData(SOFTWARE_UPDATE_MESSAGE, SoftwareUpdateMessage, xmlEle, xmlDOC)
@@ -226,6 +225,7 @@ Public Class InstallSoftwarePolicy
         AddNodeAndData(SERVICE_BRANCH, ServiceBranch.ToString(), xmlEle, xmlDOC)
         AddNodeAndData(FEATURE_UPDATES_DELAY, FeatureUpdatesDelay.ToString(), xmlEle, xmlDOC)
         AddNodeAndData(QUALITY_UPDATES_DELAY, QualityUpdatesDelay.ToString(), xmlEle, xmlDOC)
+        AddNodeAndData(IN_DAYTIME_PATCHING, If(InDaytimePatching, "1", "0"), xmlEle, xmlDOC)
 
         ConvertToXml = xmlDOC.OuterXml
     End Function
@@ -271,9 +271,7 @@ Public Class InstallSoftwarePolicy
                 Case POLICY_UPTIME
                     Me.Uptime = CInt(n.InnerText())
                 Case POLICY_CVSS
-                    ' CDbl also parses with the current culture, so it must match the culture used
-                    ' in ConvertToXml.
-                    Me.CVSS = CDbl(n.InnerText())
+                    Me.CVSS = Double.Parse(n.InnerText(), Globalization.CultureInfo.InvariantCulture)
                 Case PROMPT_INTERVAL
                     Me.PromptInterval = CInt(n.InnerText())
                 Case REBOOT_DEADLINE
@@ -296,6 +294,8 @@ Public Class InstallSoftwarePolicy
                     Me.FeatureUpdatesDelay = Convert.ToInt32(n.InnerText)
                 Case QUALITY_UPDATES_DELAY
                     Me.QualityUpdatesDelay = Convert.ToInt32(n.InnerText)
+                Case IN_DAYTIME_PATCHING
+                    Me.InDaytimePatching = CBool(n.InnerText)
             End Select
             n = n.NextSibling
         Loop
@@ -354,6 +354,8 @@ Public Class InstallSoftwarePolicy
             ElseIf Not UpdateMode = b.UpdateMode Then
                 Return False
             ElseIf Not Uptime = b.Uptime Then
+                Return False
+            ElseIf Not InDaytimePatching = b.InDaytimePatching Then
                 Return False
             Else
                 Return True

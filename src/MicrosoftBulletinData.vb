@@ -45,7 +45,7 @@ Public Class MicrosoftBulletinData
         AddNodeAndData("bi", BulletinId, bnode, doc)
         AddNodeAndData("bt", BulletinTitle, bnode, doc)
         AddNodeAndData("bs", BulletinSeverityText, bnode, doc)
-        AddNodeAndData("cs", CVEScore.ToString(), bnode, doc)
+        AddNodeAndData("cs", CVEScore.ToString(Globalization.CultureInfo.InvariantCulture), bnode, doc)
         AddNodeAndData("cl", CVELookup, bnode, doc)
         ' FoundCve is written as "1" or "0", not as True or False.
         AddNodeAndData("fc", If(FoundCve, "1", "0"), bnode, doc)
@@ -146,16 +146,17 @@ Public Class MicrosoftBulletinData
         doc.AppendChild(base)
         For Each mbd In blist
             If onlyRelevant Then
+                Dim callersOs = mbd.EvvaLinOperatingSystem
                 For Each evvaLinos In ValidateRelevantOperatingSystem(mbd)
-                    ' The bulletin still holds the last mapped name after this call returns.
+                    ' The caller's value is put back after the loop.
                     mbd.EvvaLinOperatingSystem = evvaLinos
                     bnode = doc.CreateElement("mbd")
                     mbd.StoreInXmlNode(bnode, doc)
                     base.AppendChild(bnode)
                 Next
+                mbd.EvvaLinOperatingSystem = callersOs
             Else
-                ' A EvvaLinOperatingSystem left over from an earlier relevant-only pass still
-                ' takes precedence over OperatingSystem here.
+                ' A EvvaLinOperatingSystem set by the caller takes precedence over OperatingSystem.
                 bnode = doc.CreateElement("mbd")
                 mbd.StoreInXmlNode(bnode, doc)
                 base.AppendChild(bnode)

@@ -196,8 +196,8 @@ Public Class PatchJob
         sb.AppendFormat("{0}!", Me.Sent)
         sb.AppendFormat("{0}!", Me.Closed)
         ' Dates keep only whole seconds and lose their DateTimeKind.
-        sb.AppendFormat("{0}!", Me.StartDate.ToString(MySQLDateFormat))
-        sb.AppendFormat("{0}", Me.FinishDate.ToString(MySQLDateFormat))
+        sb.AppendFormat("{0}!", Me.StartDate.ToString(MySQLDateFormat, Globalization.CultureInfo.InvariantCulture))
+        sb.AppendFormat("{0}", Me.FinishDate.ToString(MySQLDateFormat, Globalization.CultureInfo.InvariantCulture))
 
         Return sb.ToString()
     End Function
@@ -224,8 +224,8 @@ Public Class PatchJob
                 .ActionTime = Convert.ToInt64(splitted(9)),
                 .Sent = Convert.ToBoolean(splitted(10)),
                 .Closed = Convert.ToBoolean(splitted(11)),
-                .StartDate = Convert.ToDateTime(splitted(12)),
-                .FinishDate = Convert.ToDateTime(splitted(13))
+                .StartDate = Convert.ToDateTime(splitted(12), Globalization.CultureInfo.InvariantCulture),
+                .FinishDate = Convert.ToDateTime(splitted(13), Globalization.CultureInfo.InvariantCulture)
             }
 
         Return pj

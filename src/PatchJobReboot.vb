@@ -160,9 +160,9 @@ Public Class PatchJobReboot
         serializedPatchJobReboot.AppendFormat("{0}!", MaintenanceMode)
         serializedPatchJobReboot.AppendFormat("{0}!", Delayed)
         serializedPatchJobReboot.AppendFormat("{0}!", Aborted)
-        serializedPatchJobReboot.AppendFormat("{0}!", ShutdownDate.ToString(SerializationDateForm))
+        serializedPatchJobReboot.AppendFormat("{0}!", ShutdownDate.ToString(SerializationDateForm, Globalization.CultureInfo.InvariantCulture))
         ' No trailing '!' after the last field, so splitting gives exactly thirteen parts.
-        serializedPatchJobReboot.AppendFormat("{0}", BootUpDate.ToString(SerializationDateForm))
+        serializedPatchJobReboot.AppendFormat("{0}", BootUpDate.ToString(SerializationDateForm, Globalization.CultureInfo.InvariantCulture))
 
         Return serializedPatchJobReboot.ToString()
     End Function
@@ -193,8 +193,8 @@ Public Class PatchJobReboot
         DeserializedItem.MaintenanceMode = Convert.ToBoolean(parts(8))
         DeserializedItem.Delayed = Convert.ToBoolean(parts(9))
         DeserializedItem.Aborted = Convert.ToBoolean(parts(10))
-        DeserializedItem.ShutdownDate = Convert.ToDateTime(parts(11))
-        DeserializedItem.BootUpDate = Convert.ToDateTime(parts(12))
+        DeserializedItem.ShutdownDate = Convert.ToDateTime(parts(11), Globalization.CultureInfo.InvariantCulture)
+        DeserializedItem.BootUpDate = Convert.ToDateTime(parts(12), Globalization.CultureInfo.InvariantCulture)
 
         Return DeserializedItem
     End Function

@@ -54,7 +54,7 @@ Public Module PatchUtilities
     Private Function CheckForSearchMatch(searchNode As InstallSearch.AbstractSearchNode, installedSoftware As IInstalledSoftware, remoteHost As IPatchingHost) As Boolean
         Try
             Select Case searchNode.NodeType
-                Case InstallSearch.SearchType.AndNode
+                Case InstallSearch.SearchType.AndNode, InstallSearch.SearchType.AnyMeetsNode
                     For Each nextNode As InstallSearch.AbstractSearchNode In searchNode.ChildrenNodes
                         If CheckForSearchMatch(nextNode, installedSoftware, remoteHost) = False Then
                             Return False
@@ -68,6 +68,8 @@ Public Module PatchUtilities
                         End If
                     Next
                     Return False
+                Case InstallSearch.SearchType.NotNode
+                    Return Not searchNode.ChildrenNodes.All(Function(n) CheckForSearchMatch(n, installedSoftware, remoteHost))
                 Case InstallSearch.SearchType.ComparisonNode
                     Dim softwareValue As String = ConvertObjectModelToName(searchNode.EvvaLinObjectKey, installedSoftware, remoteHost)
                     Return EvvaLinComparer.DoComparison(softwareValue, searchNode.ComparisonOperator, searchNode.DataKey)
@@ -110,7 +112,7 @@ Public Module PatchUtilities
         Select Case instructionToRun.InstructionType
             Case SoftwareDefinition.DefinitionBasics.AdvancedInstructionTypes.RunBatchFile
                 Dim batchResult As String = patchingHost.ExcuteScriptFile(VelbeNor.PatchingConstants.ScriptFileType.Batch, instructionToRun.InstructionSupport, "", 1)
-                progressLog.Append(String.Format("Result of Batch File: {0}", batchResult))
+                progressLog.AppendLine(String.Format("Result of Batch File: {0}", batchResult))
             Case SoftwareDefinition.DefinitionBasics.AdvancedInstructionTypes.RunCustomScript
                 Dim spuHost As New ScriptProcessingUnit(remoteHost)
                 Dim scriptToRun As New PackedScript()
@@ -129,18 +131,18 @@ Public Module PatchUtilities
                     System.Threading.Thread.Sleep(50)
                 Loop Until scriptToExecute.IsFinished = True
 
-                progressLog.Append(scriptToExecute.ScriptLog)
+                progressLog.AppendLine(scriptToExecute.ScriptLog)
 
             Case SoftwareDefinition.DefinitionBasics.AdvancedInstructionTypes.RunPowershell
                 Dim powershellResult As String = patchingHost.ExcuteScriptFile(VelbeNor.PatchingConstants.ScriptFileType.PowerShell, instructionToRun.InstructionSupport, "", 1)
-                progressLog.Append(String.Format("Result of Powershell File: {0}", powershellResult))
+                progressLog.AppendLine(String.Format("Result of Powershell File: {0}", powershellResult))
             Case SoftwareDefinition.DefinitionBasics.AdvancedInstructionTypes.RunPowershellBypass
                 Dim powershellBypassResult As String = patchingHost.ExcuteScriptFile(VelbeNor.PatchingConstants.ScriptFileType.PowerShellBypass, instructionToRun.InstructionSupport, "", 1)
-                progressLog.Append(String.Format("Result of Powershell Bypass File: {0}", powershellBypassResult))
+                progressLog.AppendLine(String.Format("Result of Powershell Bypass File: {0}", powershellBypassResult))
 
             Case SoftwareDefinition.DefinitionBasics.AdvancedInstructionTypes.RunVBScript
                 Dim vbScriptResult As String = patchingHost.ExcuteScriptFile(VelbeNor.PatchingConstants.ScriptFileType.VisualBasic, instructionToRun.InstructionSupport, "", 1)
-                progressLog.Append(String.Format("Result of VB Script File: {0}", vbScriptResult))
+                progressLog.AppendLine(String.Format("Result of VB Script File: {0}", vbScriptResult))
 
             Case SoftwareDefinition.DefinitionBasics.AdvancedInstructionTypes.RunRemoteAgentScript
         End Select
@@ -273,10 +275,11 @@ Public Module PatchUtilities
         Dim failedDownloadHash As New Hashtable
         Dim downloadedFileHash As New Hashtable
         Dim cleanUrl As String
+        If varList Is Nothing Then varList = New Dictionary(Of String, String)
 
         progressLog.AppendLine(String.Format("Downloading required files"))
         For Each nextDownload In definitionBasics.DownloadFiles
-            cleanUrl = CheckForReplacementVariables(nextDownload.FileLocation, varList)
+            cleanUrl = patchingHost.ExpandEnvironment(CheckForReplacementVariables(nextDownload.FileLocation, varList))
             If downloadedFileHash.Contains(cleanUrl) Then
                 progressLog.AppendLine(String.Format("   Skipping {0} - already downloaded", nextDownload.DownloadUrl))
             Else

@@ -109,6 +109,26 @@ Public Class SoftwareDefinition
     Public Const FLAG_OS_CLASS_EIGHT_ONE_2012_R2 As Integer = &H10
     Public Const FLAG_OS_CLASS_TEN As Integer = &H20
 
+    ' The same bits by name, as ValidateApplicableOperatingSystems passes them to IsOs*Allowed.
+    Public Enum OperatingSystemBitSizes As Integer
+        x32 = FLAG_OS_BIT_SIZE_32
+        x64 = FLAG_OS_BIT_SIZE_64
+    End Enum
+
+    Public Enum OperatingSystemTypes As Integer
+        WindowsWorkstation = FLAG_OS_TYPE_WORKSTATION
+        Server = FLAG_OS_TYPE_SERVER
+    End Enum
+
+    Public Enum OperatingSystemVersionClasses As Integer
+        WindowsXPServer2003 = FLAG_OS_CLASS_XP_2003
+        WindowsVistaServer2008 = FLAG_OS_CLASS_VISTA_2008
+        Windows7Server2008R2 = FLAG_OS_CLASS_SEVEN_2008R2
+        Windows8Server2012 = FLAG_OS_CLASS_EIGHT_2012
+        Windows81Server2012R2 = FLAG_OS_CLASS_EIGHT_ONE_2012_R2
+        Windows10Server2016 = FLAG_OS_CLASS_TEN
+    End Enum
+
     Private _DefinitionName As String
     Private _DefinitionDescription As String
     Private _DefinitionManufacturer As String
@@ -433,9 +453,8 @@ Public Class SoftwareDefinition
         AddNodeAndData(LANGUAGE_CODE, LanguageCode, e, doc)
 
         AddNodeAndData(READINESS, DefinitionReadiness.ToString(), e, doc)
-        ' ToString follows the current culture, and so does the CDbl that reads the value back. A
-        ' file written under one decimal separator may not parse under another.
-        AddNodeAndData(DEFINITION_CVSS, CVSS.ToString(), e, doc)
+        ' Invariant culture both ways, so a file reads back under any decimal separator.
+        AddNodeAndData(DEFINITION_CVSS, CVSS.ToString(Globalization.CultureInfo.InvariantCulture), e, doc)
 
         AddNodeAndData(OS_BITS, ApplicableOperatingSystemBits.ToString(), e, doc)
         AddNodeAndData(OS_TYPES, ApplicableOperatingSystemTypes.ToString(), e, doc)
@@ -550,7 +569,7 @@ Public Class SoftwareDefinition
                     RemovalBasics.SetFromEncryptedText(nd.InnerText)
 
                 Case DEFINITION_CVSS
-                    CVSS = CDbl(nd.InnerText)
+                    CVSS = Double.Parse(nd.InnerText, Globalization.CultureInfo.InvariantCulture)
 
                 Case OS_BITS
                     ApplicableOperatingSystemBits = CInt(nd.InnerText)

@@ -45,14 +45,14 @@ Public Class SuperVersion
 
     ''' <summary>
     ''' Always four parts. Version reports an unset Build or Revision as -1, which is stored as
-    ''' is.
+    ''' 0.
     ''' </summary>
     Public Sub New(windowsVersion As Version)
         myVersionNumbers = New List(Of Integer)()
         myVersionNumbers.Add(windowsVersion.Major)
         myVersionNumbers.Add(windowsVersion.Minor)
-        myVersionNumbers.Add(windowsVersion.Build)
-        myVersionNumbers.Add(windowsVersion.Revision)
+        myVersionNumbers.Add(Math.Max(0, windowsVersion.Build))
+        myVersionNumbers.Add(Math.Max(0, windowsVersion.Revision))
     End Sub
 
     Public Sub New(ParamArray versioNumbers As Integer())
