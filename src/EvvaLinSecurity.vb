@@ -4,8 +4,9 @@ Imports System.Text
 
 ''' <summary>
 ''' Symmetric text encryption under one key text: the same key text encrypts and decrypts. The
-''' AES key is the SHA-256 of the key text; the output is Base64 of a random IV followed by the
-''' cipher bytes.
+''' AES key is the SHA-256 of the key text; the output is Base64 of the IV followed by the
+''' cipher bytes. The IV is an HMAC of the text under the key, so the same text always gives the
+''' same output (SoftwareDefinition.BuildHashIdentifier signs the encrypted basics).
 ''' </summary>
 Public Class EvvaLinSecurity
 
@@ -16,7 +17,9 @@ Public Class EvvaLinSecurity
     End Sub
 
     Public Function Encrypt(ByVal argText As String) As String
-        Return EncryptText(_key, argText, Nothing)
+        Using mac As New HMACSHA256(_key)
+            Return EncryptText(_key, argText, mac.ComputeHash(Encoding.UTF8.GetBytes(If(argText, ""))).Take(16).ToArray())
+        End Using
     End Function
 
     ''' <summary>
