@@ -130,6 +130,7 @@ Public Module PatchUtilities
                 Do
                     System.Threading.Thread.Sleep(50)
                 Loop Until scriptToExecute.IsFinished = True
+                spuHost.ResetKeepRunningFlag()
 
                 progressLog.AppendLine(scriptToExecute.ScriptLog)
 
