@@ -129,6 +129,8 @@ Namespace Patching
                 Assert.True(otherKey.VerifyData(hashBytes, New SHA1CryptoServiceProvider(), Convert.FromBase64String(sd.CatalogValidation)))
             End Using
             Assert.False(sd.VerifyLegitimateDefinition())
+            ' With no signature at all the check throws, as its summary says, rather than passing.
+            Assert.Throws(Of ArgumentNullException)(Function() New SoftwareDefinition().VerifyLegitimateDefinition())
         End Sub
 
         <Fact>
