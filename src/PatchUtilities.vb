@@ -296,8 +296,7 @@ Public Module PatchUtilities
                         failedDownloadHash.Remove(cleanUrl)
                     End If
                     ' The alias variable points at the local path, so later commands and scripts
-                    ' can refer to the file. varList must not be Nothing when any download has an
-                    ' alias.
+                    ' can refer to the file (varList is never Nothing here, see above).
                     If nextDownload.AliasName.Length > 0 Then
                         ' This file has an alias name, create the variable and
                         Dim aliasVarName = nextDownload.AliasNameAsVariable()
