@@ -44,7 +44,8 @@ Public Class ManagedSqlGroupRepository
     Public Function Create(entity As IManagedGroup) As Integer Implements IManagedRepository(Of IManagedGroup).Create
         Dim helper As New SqlHelper("mastergroups")
         PopulateHelperFromGroup(helper, entity)
-        Return _db.ExecuteInsertGetIdentifier(helper.BuildQuickInsertSqlStatment(False, False))
+        entity.GroupId = _db.ExecuteInsertGetIdentifier(helper.BuildQuickInsertSqlStatment(False, False))
+        Return entity.GroupId
     End Function
 
     ''' <summary>
@@ -78,6 +79,7 @@ Public Class ManagedSqlGroupRepository
     Public Function Update(entity As IManagedGroup) As Integer Implements IManagedRepository(Of IManagedGroup).Update
         Dim helper As New SqlHelper("mastergroups")
         PopulateHelperFromGroup(helper, entity)
+        helper.AddQuickWhereData("GroupID", entity.GroupId, SqlHelper.ColumnTypes.SqlText)
         Return _db.ExecuteInsertGetIdentifier(helper.BuildQuickUpdateSqlStatment(False))
     End Function
 

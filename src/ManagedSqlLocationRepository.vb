@@ -64,7 +64,8 @@ Public Class ManagedSqlLocationRepository
         Dim helper As New SqlHelper("locations")
         AddLocationToHelper(entity, helper)
 
-        Return _db.ExecuteInsertGetIdentifier(helper.BuildQuickInsertSqlStatment(False, False))
+        entity.LocationId = _db.ExecuteInsertGetIdentifier(helper.BuildQuickInsertSqlStatment(False, False))
+        Return entity.LocationId
     End Function
 
     Public Function Delete(entity As IManagedLocation) As Integer Implements IManagedRepository(Of IManagedLocation).Delete
@@ -97,6 +98,7 @@ Public Class ManagedSqlLocationRepository
     Public Function Update(entity As IManagedLocation) As Integer Implements IManagedRepository(Of IManagedLocation).Update
         Dim helper As New SqlHelper("locations")
         AddLocationToHelper(entity, helper)
+        helper.AddQuickWhereData("LocationId", entity.LocationId, SqlHelper.ColumnTypes.SqlText)
 
         Return _db.ExecuteInsertGetIdentifier(helper.BuildQuickUpdateSqlStatment(False))
     End Function
