@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.Security.Cryptography
+Imports VelbeNor.Hosts
 Imports VelbeNor.Hosts.Patching
 
 Namespace Patching
@@ -155,6 +156,23 @@ Namespace Patching
                 Assert.Contains("Result of Batch File: post-step", text)
                 Assert.Contains("   Args: " & Path.GetTempPath(), text)
                 Assert.Equal("/opt/demo", f.Host.GetInstalledSoftware().Single().InstallLocation)
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub RunStep_PostInstructionRunsACustomScript()
+            Using f As New InstallFixture()
+                Dim ps As New PackedScript With {.ScriptId = 77, .ScriptName = "After install"}
+                ps.InitializeScriptDataSet()
+                ps.ModifyScriptGuid(Guid.NewGuid().ToString())
+                ps.AddScriptStep(PackedScript.FunctionTypes.InitialCheck, 1, "", "", "", "", "", 0, 0, 0)
+                ps.AddScriptStep(PackedScript.FunctionTypes.ThenSection, 29, "Installed at %installedsoftwarelocation% for @who@", "", "", "", "", 0, 0, 0)
+                f.Definition.InstallBasics.PostInstruction.InstructionType = SoftwareDefinition.DefinitionBasics.AdvancedInstructionTypes.RunCustomScript
+                f.Definition.InstallBasics.PostInstruction.InstructionSupport = ps.ConvertToXml()
+                Dim log As New Text.StringBuilder()
+                Dim vars As New Dictionary(Of String, String) From {{"@who@", "patching"}}
+                Assert.True(RunSoftwareDefinitionBasics(f.Definition.InstallBasics, f.Host, New ScriptHost(), log, vars, f.Definition.InstallSearchCheck), log.ToString())
+                Assert.Contains("Installed at /opt/demo for patching", log.ToString())
             End Using
         End Sub
 
