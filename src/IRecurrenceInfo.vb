@@ -11,8 +11,8 @@ Public Interface IRecurrenceInfo
     Property Periodicity As Integer
     Property RecurrenceMax As Integer
     Property DayNumber As Integer
-    Property Days As CommonEnums.DaysOfWeek
-    Property Weeks As CommonEnums.WeeksOfMonth
+    Property Days As Legacy.LegacyEnums.DaysOfWeek
+    Property Weeks As Legacy.LegacyEnums.WeeksOfMonth
     Property Months As CommonEnums.MonthsOfYear
     Property OccurrenceType As CommonEnums.RecurrenceType
     Property OccurrencesMax As Integer

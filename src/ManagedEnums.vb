@@ -69,8 +69,7 @@ Public NotInheritable Class ManagedEnums
 End Class
 
 ''' <summary>
-''' Schedule enumerations of IRecurrenceInfo. The day and week flags keep the values of
-''' Legacy.LegacyEnums.
+''' Schedule enumerations of IRecurrenceInfo; its day and week flags are Legacy.LegacyEnums'.
 ''' </summary>
 Public NotInheritable Class CommonEnums
 
@@ -80,26 +79,6 @@ Public NotInheritable Class CommonEnums
 
     Public Enum RecurrenceRange As Integer
         None = 0
-    End Enum
-
-    <Flags()>
-    Public Enum DaysOfWeek As Integer
-        Sunday = 2
-        Monday = 4
-        Tuesday = 8
-        Wednesday = 16
-        Thursday = 32
-        Friday = 64
-        Saturday = 128
-    End Enum
-
-    <Flags()>
-    Public Enum WeeksOfMonth As Integer
-        First = 2
-        Second = 4
-        Third = 8
-        Fourth = 16
-        Fith = 32
     End Enum
 
     Public Enum MonthsOfYear As Integer
