@@ -1,5 +1,4 @@
 Imports System.Collections.Generic
-Imports LTAPI
 
 ''' <summary>
 ''' Condition step that always succeeds and takes no parameters.
