@@ -8,6 +8,7 @@ Imports Ui = VelbeNor.Tests.SearchControlTests.SearchUi
 Namespace SearchControlTests
 
     ''' <summary>Issue 7 jobs: the search control in a Form, worked through its own menus.</summary>
+    <Collection("SearchControl")>
     Public Class SearchControlJobTests
 
         Private Shared Function CatalogOf(type As Enums.AbstractSearchTargets) As Dictionary(Of String, EvvaLinObjectModelInformation)

@@ -159,4 +159,9 @@ Namespace SearchControlTests
         End Function
     End Class
 
+    ''' <summary>WinForms under Mono: the control's tests run one at a time, on one thread each.</summary>
+    <CollectionDefinition("SearchControl", DisableParallelization:=True)>
+    Public Class SearchControlCollection
+    End Class
+
 End Namespace
