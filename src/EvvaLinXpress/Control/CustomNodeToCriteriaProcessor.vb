@@ -66,7 +66,7 @@ Namespace EvvaLinXpress.Control
                         If (CType(icn.AdditionalOperands(0), OperandValue).Value IsNot Nothing) Then
                             Dim pv = TryCast(CType(icn.AdditionalOperands(0), OperandValue).Value, KeyValueData)
                             If pv IsNot Nothing Then
-                                propertyvalue = String.Format(",'{0}','{1}'", pv.Key, pv.Value)
+                                propertyvalue = String.Format(",'{0}','{1}'", pv.Key.Replace("'", "''"), pv.Value.Replace("'", "''"))
                             Else
                                 propertyvalue = String.Format(",'{0}'", CType(icn.AdditionalOperands(0), OperandValue).Value.ToString)
                             End If
@@ -79,7 +79,7 @@ Namespace EvvaLinXpress.Control
                         If (CType(icn.AdditionalOperands(0), OperandValue).Value IsNot Nothing) Then
                             Dim pv = TryCast(CType(icn.AdditionalOperands(0), OperandValue).Value, KeyValueData)
                             If pv IsNot Nothing Then
-                                propertyvalue = String.Format(",'{0}', '{1}'", pv.Key, pv.Value)
+                                propertyvalue = String.Format(",'{0}', '{1}'", pv.Key.Replace("'", "''"), pv.Value.Replace("'", "''"))
                             Else
                                 propertyvalue = String.Format(",'{0}'", CType(icn.AdditionalOperands(0), OperandValue).Value.ToString)
                             End If

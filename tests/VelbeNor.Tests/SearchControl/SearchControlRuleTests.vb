@@ -44,9 +44,9 @@ Namespace SearchControlTests
         End Sub
 
         <Fact>
-        Public Sub HasRole_OffersTheRolesOfTheDatabase_AndFocusMovesOnToTheValue()
+        Public Sub HasRole_OffersTheDatabasesRoles_QuotedNamesToo_AndFocusMovesOnToTheValue()
             Dim m = Marker(), c As SearchControl = Nothing, guid = System.Guid.NewGuid().ToString()
-            Dim roleId = TestDatabase.Sql.ExecuteInsertGetIdentifier($"INSERT INTO RoleDefinitions (RoleName, RoleDetectionGuid) VALUES ('{m}', '{guid}')")
+            Dim roleId = TestDatabase.Sql.ExecuteInsertGetIdentifier($"INSERT INTO RoleDefinitions (RoleName, RoleDetectionGuid) VALUES ('{m}''s', '{guid}')")
             Dim web = Ui.NewComputer(m & "w", "Windows 10")
             Dim other = Ui.NewComputer(m & "o", "Windows 10")
             TestDatabase.Sql.ExecuteStatement($"INSERT INTO ComputerRoleDefinitions (ComputerID, RoleDefinitionID, Type) VALUES ({web}, {roleId}, 1)")
@@ -58,8 +58,8 @@ Namespace SearchControlTests
             Ui.PickOperation(c, clause, Comparer.HasRole)
             Assert.Same(clause, c.FocusInfo.Node)
             Assert.Equal(2, c.FocusInfo.ElementIndex)
-            Ui.EnterValue(clause, Ui.ComboEntry(c, "Computer.EvvaLin.Roles", m))
-            Assert.Contains($"<lmo>HasRole</lmo><dv>{m}</dv><dk>{guid}</dk>", c.GetXML())
+            Ui.EnterValue(clause, Ui.ComboEntry(c, "Computer.EvvaLin.Roles", m & "'s"))
+            Assert.Contains($"<lmo>HasRole</lmo><dv>{m}'s</dv><dk>{guid}</dk>", c.GetXML())
             Assert.Equal({web}, Ui.Run(c))
             Ui.PickOperation(c, clause, Comparer.NotHasRole)
             Assert.Equal({other}, Ui.Run(c))
