@@ -81,29 +81,28 @@ Public Class SqlHelper
     End Sub
 
     ''' <summary>
-    ''' INSERT [IGNORE] or REPLACE of the set data.
+    ''' INSERT of the set data. No caller passes either flag as True; they are taken and not used.
     ''' </summary>
-    Public Function BuildQuickInsertSqlStatment(Optional ByVal argIgnore As Boolean = False, Optional ByVal argReplace As Boolean = False) As String
-        Dim verb As String = If(argReplace, "REPLACE", If(argIgnore, "INSERT IGNORE", "INSERT"))
-        Return String.Format("{0} INTO {1} ({2}) VALUES ({3});", verb, QuoteName(_table),
+    Public Function BuildQuickInsertSqlStatment(Optional ByVal argFlag1 As Boolean = False, Optional ByVal argFlag2 As Boolean = False) As String
+        Return String.Format("INSERT INTO {0} ({1}) VALUES ({2});", QuoteName(_table),
                              String.Join(",", _setData.Select(Function(d) QuoteName(d.Key))),
                              String.Join(",", _setData.Select(Function(d) FormatValue(d.Value))))
     End Function
 
     ''' <summary>
-    ''' UPDATE [IGNORE] of the set data; without where data every row is changed.
+    ''' UPDATE of the set data; without where data every row is changed. The flag is not used.
     ''' </summary>
-    Public Function BuildQuickUpdateSqlStatment(Optional ByVal argIgnore As Boolean = False) As String
-        Return String.Format("UPDATE {0}{1} SET {2}{3};", If(argIgnore, "IGNORE ", ""), QuoteName(_table),
+    Public Function BuildQuickUpdateSqlStatment(Optional ByVal argFlag As Boolean = False) As String
+        Return String.Format("UPDATE {0} SET {1}{2};", QuoteName(_table),
                              String.Join(",", _setData.Select(Function(d) QuoteName(d.Key) & " = " & FormatValue(d.Value))),
                              BuildWhereClause())
     End Function
 
     ''' <summary>
-    ''' DELETE [IGNORE]; without where data every row is removed.
+    ''' DELETE; without where data every row is removed. The flag is not used.
     ''' </summary>
-    Public Function BuildQuickDeleteSqlStatment(Optional ByVal argIgnore As Boolean = False) As String
-        Return String.Format("DELETE {0}FROM {1}{2};", If(argIgnore, "IGNORE ", ""), QuoteName(_table), BuildWhereClause())
+    Public Function BuildQuickDeleteSqlStatment(Optional ByVal argFlag As Boolean = False) As String
+        Return String.Format("DELETE FROM {0}{1};", QuoteName(_table), BuildWhereClause())
     End Function
 
     ''' <summary>
