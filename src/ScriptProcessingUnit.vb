@@ -28,6 +28,7 @@ Public Class ScriptProcessingUnit
   Private _finishedInstancesLockObject As Object = New Object
   Private _isPaused As Boolean
   Private Shared _lastThreadId As Integer = 0
+  Private Shared _threadIdLockObject As Object = New Object
 
   ''' <summary>
   ''' Loads the various Function Classes from the various assemblies
@@ -121,7 +122,11 @@ Public Class ScriptProcessingUnit
   ''' <remarks></remarks>
   Private Sub AddNewScriptInstance(newInstance As ScriptInstance)
     newInstance.AddScriptLogMessage(String.Format("Script: S{0} - Starting at Server Time: {1} {2}", newInstance.CurrentScript.ScriptId, DateTime.Now.ToLongDateString, DateTime.Now.ToLongTimeString))
-    If newInstance.ScriptTheadId = 0 Then newInstance.ScriptTheadId = Interlocked.Increment(_lastThreadId)
+    ' A restored instance keeps its saved id, and later new ids start past it.
+    SyncLock _threadIdLockObject
+      If newInstance.ScriptTheadId = 0 Then newInstance.ScriptTheadId = _lastThreadId + 1
+      _lastThreadId = Math.Max(_lastThreadId, newInstance.ScriptTheadId)
+    End SyncLock
     SyncLock _newInstanceLockObject
       _newInstances.Add(newInstance)
     End SyncLock

@@ -100,7 +100,12 @@ Public Class ScriptJobTests
         Assert.Equal("Owner", restored.TimeRecorder.TimeRecords(0).Owner)
 
         Dim unit2 As New ScriptProcessingUnit(New ScriptHost())
+        ' A fresh process counts ids from the start again, so the saved id can be the next one it
+        ' hands out. A new script started beside the restored one must not take it.
+        restored.ScriptTheadId = unit2.CreateRunningScript(NewScript(4, S(IfStep, 1))).ScriptTheadId + 1
         unit2.AddScriptInstance(restored)
+        Dim fresh = unit2.CreateRunningScript(NewScript(5, S(IfStep, 1)))
+        Assert.NotEqual(restored.ScriptTheadId, fresh.ScriptTheadId)
         Assert.True(WaitFor(Function() restored.IsFinished))
         unit2.ResetKeepRunningFlag()
         Assert.Equal(ScriptInstance.ScriptStates.FinishedSucceeded, restored.CurrentScriptState)
