@@ -443,10 +443,15 @@ Public Class ScriptProcessingUnit
           Else
             ' Cleared so the token comes only from LoadCurrentStep.
             si.CurrentToken = String.Empty
+            Dim depth = si.CurrentScriptDepth
             si.LoadCurrentStep()
             tpOne = si.CurrentToken
             If si.IsFinished Then
               Return False
+            ElseIf si.CurrentScriptDepth < depth Then
+              ' A subscript ended here and its parent was restored; the parent's step loads on
+              ' the next pass.
+              Return True
             Else
               ' Is the step applicable to this OS?
               If Not si.CurrentFunctionType = PackedScript.FunctionTypes.InitialCheck Then

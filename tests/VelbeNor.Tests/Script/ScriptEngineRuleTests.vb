@@ -88,6 +88,22 @@ Public Class ScriptEngineRuleTests
     End Sub
 
     <Fact>
+    Public Sub SubscriptWithEmptySectionReturnsOnce()
+        ' The subscript's check fails and it has no Else steps, so it ends as its section loads.
+        Dim host As New ScriptHost()
+        host.AddScript(NewScript(78, S(IfStep, 5, "x", "2", "5"), S(ThenStep, 29, "then in 78")))
+        Dim ps = NewScript(11, S(IfStep, 1), S(ThenStep, 9001, "78"), S(ThenStep, 29, "next step"), S(ThenStep, 29, "last step"))
+        Dim unit As ScriptProcessingUnit = Nothing
+        Dim si = Start(host, ps, unit, New Dictionary(Of String, String) From {{"@x@", "6"}})
+        Assert.True(WaitFor(Function() si.IsFinished))
+        unit.ResetKeepRunningFlag()
+        Assert.Equal(ScriptInstance.ScriptStates.FinishedSucceeded, si.CurrentScriptState)
+        Assert.DoesNotContain("then in 78", si.ScriptLog)
+        Assert.Equal(1, si.ScriptLog.Split({"next step"}, StringSplitOptions.None).Length - 1)
+        Assert.Contains("last step", si.ScriptLog)
+    End Sub
+
+    <Fact>
     Public Sub VariablesInternalScriptAndGlobal()
         Dim ps = NewScript(1, S(IfStep, 1), S(ThenStep, 29, "@a+b@ %in% @g1@ @g2@"))
         ps.ScriptGlobals = "g1=hello%20world,g2=global"
