@@ -1,7 +1,7 @@
 ' Stand-in for the program that drives the script engine (IScriptProcessingUnitHost). It is not
 ' that program: it logs, hands out the scripts it was given or rows of LT_Scripts read through
-' PackedScript.LoadFromDataRow, and returns Nothing where the real host would look up time
-' records or computer details.
+' PackedScript.LoadFromDataRow, hands out the time recorders it was given by script GUID, and
+' returns Nothing where the real host would look up computer details.
 Imports System.Text
 
 Public Class ScriptHost
@@ -9,6 +9,7 @@ Public Class ScriptHost
 
     Private ReadOnly _log As New StringBuilder
     Private ReadOnly _scripts As New Dictionary(Of String, PackedScript)
+    Private ReadOnly _timeRecorders As New Dictionary(Of String, ScriptTimeRecorder)(StringComparer.OrdinalIgnoreCase)
 
     ''' <summary>Rows of LT_Scripts; LoadScript looks here for ids it was not given.</summary>
     Public Property ScriptRows As DataTable
@@ -26,6 +27,11 @@ Public Class ScriptHost
 
     Public Sub AddScript(ps As PackedScript)
         _scripts(ps.ScriptId.ToString()) = ps
+    End Sub
+
+    ''' <summary>GetScriptTimeRecorder hands this recorder to each new instance of the script with this GUID.</summary>
+    Public Sub AddTimeRecorder(scriptGuid As String, recorder As ScriptTimeRecorder)
+        _timeRecorders(scriptGuid) = recorder
     End Sub
 
     Public Sub LogErrorMessage(message As String) Implements IScriptProcessingUnitHost.LogErrorMessage
@@ -60,6 +66,7 @@ Public Class ScriptHost
     End Function
 
     Public Function GetScriptTimeRecorder(scriptGuid As String) As ScriptTimeRecorder Implements IScriptProcessingUnitHost.GetScriptTimeRecorder
+        If _timeRecorders.ContainsKey(scriptGuid) Then Return _timeRecorders(scriptGuid)
         Return Nothing
     End Function
 

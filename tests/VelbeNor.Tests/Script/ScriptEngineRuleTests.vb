@@ -113,6 +113,17 @@ Public Class ScriptEngineRuleTests
     End Sub
 
     <Fact>
+    Public Sub HostTimeRecorderFillsTicketVariables()
+        Dim ps = NewScript(1, S(IfStep, 1), S(ThenStep, 29, "ticket %scriptticketsubject% %scriptticketcategory% %scriptticketemail%"))
+        Dim host As New ScriptHost()
+        Dim recorder As New ScriptTimeRecorder("T1", 2, "Subject", "Category", "Requestor")
+        host.AddTimeRecorder(ps.ScriptGuid, recorder)
+        Dim si = Run(ps, host:=host)
+        Assert.Contains("ticket Subject Category Requestor", si.ScriptLog)
+        Assert.Same(recorder, si.TimeRecorder)
+    End Sub
+
+    <Fact>
     Public Sub PauseAndKill()
         Dim unit As New ScriptProcessingUnit(New ScriptHost())
         unit.PauseScriptMachine()
