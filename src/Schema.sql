@@ -779,6 +779,31 @@ CREATE TABLE LT_Scripts (
   Parameters TEXT NULL
 );
 
+-- The script log rows ScriptUtilities.FormatScriptLogMessage writes (ScriptStatus 2), and the
+-- inventory tables whose newest Last_Date its SqlIsCurrentInventory* queries read, as they read
+-- Drives and Software.
+CREATE TABLE h_Scripts (
+  ScriptID INT NOT NULL DEFAULT 0,
+  ComputerID INT NOT NULL DEFAULT 0,
+  ClientID INT NOT NULL DEFAULT 0,
+  StepID INT NOT NULL DEFAULT 0,
+  ScriptStatus INT NOT NULL DEFAULT 0,
+  Message TEXT,
+  ScriptInstanceID INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE AutoStartup (
+  ComputerID INT NOT NULL DEFAULT 0,
+  Last_Date DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  KEY (ComputerID)
+);
+
+CREATE TABLE EventLogs (
+  ComputerID INT NOT NULL DEFAULT 0,
+  Last_Date DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  KEY (ComputerID)
+);
+
 
 -- == issue 11: permissions and configuration ==
 CREATE TABLE usersec (
