@@ -1406,7 +1406,7 @@ Public Class PackedScript
         If Not _scriptTable.Columns.Contains(ScriptTableExtradDataFields) Then
             ' Adds any column missing from data sets read from stored XML, so the property and
             ' step readers can rely on every column. Rows that already exist get DBNull in an
-            ' added column. Both table fields must be assigned before this runs.
+            ' added column.
             _scriptTable.Columns.Add(ScriptTableExtradDataFields, GetType(String))
         End If
         If Not _scriptTable.Columns.Contains(ScriptTableParameters) Then
@@ -2193,8 +2193,7 @@ Public Class PackedScript
             ' Any nonzero Continue value counts as True.
             s.ContinueOnFailure = If(IsDBNull(stepRow.Item(Me.ScriptStepsTableParamContinue)), False, CBool(stepRow.Item(Me.ScriptStepsTableParamContinue)))
             s.OsLimit = If(IsDBNull(stepRow.Item(Me.ScriptStepsTableParamOsLimit)), 0, CInt(stepRow.Item(Me.ScriptStepsTableParamOsLimit)))
-            ' Indentation is read with CInt, which throws on DBNull. GetIndentationValue returns 0
-            ' in that case.
+            ' A missing or DBNull Indentation gives 0 through GetIndentationValue.
             s.IndentationCount = GetIndentationValue(stepRow)
             outSteps.Add(s)
         Next

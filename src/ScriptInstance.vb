@@ -676,7 +676,7 @@ Public Class ScriptInstance
 
         If CurrentFunctionType = PackedScript.FunctionTypes.InitialCheck Then
             Dim l = CurrentScript.GetScriptStepsForFunctionType(PackedScript.FunctionTypes.InitialCheck)
-            ' The InitialCheck block always runs only its first step. An empty block throws here.
+            ' The InitialCheck block always runs only its first step. An empty block counts as If True.
             CurrentStepInformation = If(l.Count > 0, l(0), New PackedScript.ScriptStep With {.FunctionType = PackedScript.FunctionTypes.InitialCheck, .FunctionId = PackedScript.FunctionIdentifiers.InitialIfTrue})
         Else
             ' A missing step list or an index past the end finishes the script. The default next

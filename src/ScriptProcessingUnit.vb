@@ -604,11 +604,11 @@ Public Class ScriptProcessingUnit
           If Not currentScript.IsFinished Then
             ' On each actuation, the script returns whether it's worth running again or not
             Try
-            If ActuateScriptInstance(currentScript) Then
-              ' If it's still active (i.e. waiting to finish, see if the system is shutting down, and if not requeue additional actuations)
-              If Not ShuttingDown Then EnqueueInstance(currentScript, False)
-              ' Now, we won't requeue it, only for now it's finished.
-            End If
+              If ActuateScriptInstance(currentScript) Then
+                ' If it's still active (i.e. waiting to finish, see if the system is shutting down, and if not requeue additional actuations)
+                If Not ShuttingDown Then EnqueueInstance(currentScript, False)
+                ' Now, we won't requeue it, only for now it's finished.
+              End If
             Catch ex As Exception
               currentScript.CurrentScriptStateMessage = ex.Message
               currentScript.CurrentScriptState = ScriptInstance.ScriptStates.FinishedFailed
