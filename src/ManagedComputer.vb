@@ -81,8 +81,8 @@ Partial Public Class ManagedComputer
 #End Region
 
     ''' <summary>
-    ''' Only the seven detail objects below are built here, each given Me as owner. BiosInfo,
-    ''' SoftwareInformation, Services, DetectedRoles and ExtraFieldData stay Nothing.
+    ''' Only the eight detail objects below are built here, each given Me as owner. BiosInfo,
+    ''' Services, DetectedRoles and ExtraFieldData stay Nothing.
     ''' GetValueFromFieldMap depends on ExtraFieldData starting as Nothing so that it can load it on
     ''' first use.
     ''' </summary>
@@ -138,6 +138,7 @@ Partial Public Class ManagedComputer
         DeviceInformation = New ManagedComputerDeviceInformation(Me) 'Information field in its own table
         ProcessorInformation = New ManagedComputerProcessorInformation(Me) 'Information field in its own table
         VideoCardInformation = New ManagedComputerVideoCardInformation(Me) 'Information field in its own table
+        SoftwareInformation = New ManagedComputerSoftwareInformation(Me) 'Information field in its own table
         ' This replaces the Nothing assigned to Chassis above, so every new object starts with a
         ' chassis. Moving this line above the Nothing assignment would leave Chassis empty.
         Chassis = New ManagedComputerChassis(Me) 'Linked information

@@ -73,6 +73,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
+	<ContextAccessFunctions("Computers", "GetAllInventoryChassis", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Chassis")>
 	Public Property AssetTag As String Implements IManagedComputerInventoryChassis.AssetTag
 		Get
 			Return _assetTag
@@ -82,6 +83,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
+	<ContextAccessFunctions("Computers", "GetAllInventoryChassis", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Chassis")>
 	Public Property ChassisLock As Integer? Implements IManagedComputerInventoryChassis.ChassisLock
 		Get
 			Return _chassisLock
@@ -92,8 +94,9 @@ Public Class ManagedComputerChassis
 	End Property
 
 	''' <summary>
-	''' Names the same context call as Chassis below and differs only in its last argument. Keep
-	''' the two in step when the call changes.
+	''' Names the same context call as Chassis below and differs only in its last argument, as do
+	''' the other chassis values: each loads the list into Chassis, whose setter copies the first
+	''' saved chassis's values here. Keep them in step when the call changes.
 	''' </summary>
 	<ContextAccessFunctions("Computers", "GetAllInventoryChassis", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Chassis")>
 	Public Property ChassisType As String Implements IManagedComputerInventoryChassis.ChassisType
@@ -112,6 +115,30 @@ Public Class ManagedComputerChassis
 		End Get
 		Set
 			_Chassis = Value
+			If Value IsNot Nothing AndAlso Value.Count > 0 Then
+				With Value(0)
+					AssetTag = .AssetTag
+					ChassisLock = .ChassisLock
+					ChassisType = .ChassisType
+					ComputerId = .ComputerId
+					DateUpdated = .DateUpdated
+					Family = .Family
+					HeightUnits = .HeightUnits
+					Manufacturer = .Manufacturer
+					MbManufacturer = .MbManufacturer
+					MbProduct = .MbProduct
+					MbSerialNumber = .MbSerialNumber
+					MbVersion = .MbVersion
+					PowerSupplyBootState = .PowerSupplyBootState
+					ProductName = .ProductName
+					SerialNumber = .SerialNumber
+					SkuNumber = .SkuNumber
+					SystemBootState = .SystemBootState
+					ThermalBootState = .ThermalBootState
+					Uuid = .Uuid
+					Version = .Version
+				End With
+			End If
 		End Set
 	End Property
 
@@ -128,6 +155,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
+	<ContextAccessFunctions("Computers", "GetAllInventoryChassis", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Chassis")>
 	Public Property DateUpdated As DateTime? Implements IManagedComputerInventoryChassis.DateUpdated
 		Get
 			Return _dateUpdated
@@ -137,6 +165,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
+	<ContextAccessFunctions("Computers", "GetAllInventoryChassis", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Chassis")>
 	Public Property Family As String Implements IManagedComputerInventoryChassis.Family
 		Get
 			Return _family
@@ -146,6 +175,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
+	<ContextAccessFunctions("Computers", "GetAllInventoryChassis", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Chassis")>
 	Public Property HeightUnits As Integer? Implements IManagedComputerInventoryChassis.HeightUnits
 		Get
 			Return _heightUnits
@@ -155,6 +185,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
+	<ContextAccessFunctions("Computers", "GetAllInventoryChassis", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Chassis")>
 	Public Property Manufacturer As String Implements IManagedComputerInventoryChassis.Manufacturer
 		Get
 			Return _manufacturer
@@ -164,6 +195,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
+	<ContextAccessFunctions("Computers", "GetAllInventoryChassis", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Chassis")>
 	Public Property MbManufacturer As String Implements IManagedComputerInventoryChassis.MbManufacturer
 		Get
 			Return _mbManufacturer
@@ -173,6 +205,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
+	<ContextAccessFunctions("Computers", "GetAllInventoryChassis", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Chassis")>
 	Public Property MbProduct As String Implements IManagedComputerInventoryChassis.MbProduct
 		Get
 			Return _mbProduct
@@ -182,6 +215,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
+	<ContextAccessFunctions("Computers", "GetAllInventoryChassis", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Chassis")>
 	Public Property MbSerialNumber As String Implements IManagedComputerInventoryChassis.MbSerialNumber
 		Get
 			Return _mbSerialNumber
@@ -191,6 +225,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
+	<ContextAccessFunctions("Computers", "GetAllInventoryChassis", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Chassis")>
 	Public Property MbVersion As String Implements IManagedComputerInventoryChassis.MbVersion
 		Get
 			Return _mbVersion
@@ -200,6 +235,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
+	<ContextAccessFunctions("Computers", "GetAllInventoryChassis", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Chassis")>
 	Public Property PowerSupplyBootState As Integer? Implements IManagedComputerInventoryChassis.PowerSupplyBootState
 		Get
 			Return _powerSupplyBootState
@@ -209,6 +245,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
+	<ContextAccessFunctions("Computers", "GetAllInventoryChassis", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Chassis")>
 	Public Property ProductName As String Implements IManagedComputerInventoryChassis.ProductName
 		Get
 			Return _productName
@@ -218,6 +255,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
+	<ContextAccessFunctions("Computers", "GetAllInventoryChassis", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Chassis")>
 	Public Property SerialNumber As String Implements IManagedComputerInventoryChassis.SerialNumber
 		Get
 			Return _serialNumber
@@ -227,6 +265,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
+	<ContextAccessFunctions("Computers", "GetAllInventoryChassis", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Chassis")>
 	Public Property SkuNumber As String Implements IManagedComputerInventoryChassis.SkuNumber
 		Get
 			Return _skuNumber
@@ -236,6 +275,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
+	<ContextAccessFunctions("Computers", "GetAllInventoryChassis", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Chassis")>
 	Public Property SystemBootState As Integer? Implements IManagedComputerInventoryChassis.SystemBootState
 		Get
 			Return _systemBootState
@@ -245,6 +285,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
+	<ContextAccessFunctions("Computers", "GetAllInventoryChassis", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Chassis")>
 	Public Property ThermalBootState As Integer? Implements IManagedComputerInventoryChassis.ThermalBootState
 		Get
 			Return _thermalBootState
@@ -254,6 +295,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
+	<ContextAccessFunctions("Computers", "GetAllInventoryChassis", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Chassis")>
 	Public Property Uuid As String Implements IManagedComputerInventoryChassis.Uuid
 		Get
 			Return _uuid
@@ -263,6 +305,7 @@ Public Class ManagedComputerChassis
 		End Set
 	End Property
 
+	<ContextAccessFunctions("Computers", "GetAllInventoryChassis", ContextAccessFunctions.ContextCallData.ManagedObjectId, "Chassis")>
 	Public Property Version As String Implements IManagedComputerInventoryChassis.Version
 		Get
 			Return _version

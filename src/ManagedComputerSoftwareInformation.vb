@@ -1,18 +1,32 @@
 ''' <summary>
-''' Holds one computer's installed-software list. It has no owner computer, so its identity comes
-''' only from the values assigned below.
+''' Holds one computer's installed-software list. Its context id comes from the owner computer,
+''' which loads the list through InstalledSoftware.
 ''' </summary>
 Public Class ManagedComputerSoftwareInformation
     Inherits ManagedObject
     Implements IManagedComputerSoftwareInformation
     Private Const FieldMapBase As String = "SoftwareInformation"
 
+    <UsageInformation(UsageInformationAttribute.Usage.Invisible)>
+    Public Property OwnerComputer As ManagedComputer
+
+    Public Sub New(mc As ManagedComputer)
+        OwnerComputer = mc
+    End Sub
+
+    <ContextAccessFunctions("Computers", "GetAllInventorySoftware", ContextAccessFunctions.ContextCallData.ManagedObjectId, "")>
     Public Property InstalledSoftware As IList(Of IManagedComputerSoftware) Implements IManagedComputerSoftwareInformation.InstalledSoftware
     ''' <summary>
-    ''' Auto-properties, so these keep what is assigned, unlike the per-item records that always
-    ''' read 0 and "".
+    ''' Taken from the owner on every read; the setter discards the value. MspObjectName is an
+    ''' auto-property and keeps what is assigned.
     ''' </summary>
     Public Property MspObjectId As Integer Implements IManagedObject.MspObjectId
+        Get
+            Return OwnerComputer.ComputerId
+        End Get
+        Set(value As Integer)
+        End Set
+    End Property
     Public Property MspObjectName As String Implements IManagedObject.MspObjectName
 
     Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml

@@ -120,7 +120,7 @@ Partial Public Class ManagedSqlComputerRepository
         ' IsBiosPortable.
         If argRow.Table.Columns.Contains("Portable") AndAlso Not IsDBNull(argRow("Portable")) Then argComputer.IsBiosPortable = argRow("Portable")
         If argRow.Table.Columns.Contains("BiosVirtualMachine") AndAlso Not IsDBNull(argRow("BiosVirtualMachine")) Then argComputer.BiosVirtualMachine = argRow("BiosVirtualMachine") Else argComputer.BiosVirtualMachine = False
-        If argRow.Table.Columns.Contains("SystemDrive") AndAlso Not IsDBNull(argRow("SystemDrive")) Then argComputer.OSSystemDrive = argRow("SystemDrive").ToString Else argComputer.OSSystemDrive = Nothing
+        If argRow.Table.Columns.Contains("SystemDrive") AndAlso Not IsDBNull(argRow("SystemDrive")) Then argComputer.OSSystemDrive = argRow("SystemDrive").ToString : argComputer.OSDriveLetter = Left(argComputer.OSSystemDrive, 1) Else argComputer.OSSystemDrive = Nothing
         If argRow.Table.Columns.Contains("MajorVersion") AndAlso Not IsDBNull(argRow("MajorVersion")) Then argComputer.OSMajorVersion = argRow("MajorVersion") Else argComputer.OSMajorVersion = 0
         If argRow.Table.Columns.Contains("MinorVersion") AndAlso Not IsDBNull(argRow("MinorVersion")) Then argComputer.OSMinorVersion = argRow("MinorVersion") Else argComputer.OSMinorVersion = 0
         If argRow.Table.Columns.Contains("AssetTag") AndAlso Not IsDBNull(argRow("AssetTag")) Then argComputer.AssetTag = argRow("AssetTag") Else argComputer.AssetTag = Nothing

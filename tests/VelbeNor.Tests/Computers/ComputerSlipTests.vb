@@ -54,6 +54,21 @@ Namespace Computers
         End Sub
 
         <Fact>
+        Public Sub FieldMaps_LoadSoftwareChassisAndOSDriveLetter()
+            Dim ctx = TestDatabase.NewContext()
+            Dim id = ComputerJobTests.NewComputer(ctx).ComputerId
+            ctx.Computers().SaveAllInventoryChassis(id, {New ManagedComputerChassis With {.Manufacturer = "Lenovo", .ChassisType = "Desktop"}})
+            Sql.ExecuteStatement($"INSERT INTO Software (ComputerID, Name) VALUES ({id}, 'app');" &
+                $"INSERT INTO Inv_OperatingSystem (ComputerID, SystemDrive) VALUES ({id}, 'C:')")
+            Dim c = ctx.Computers().GetByComputerId(id)
+
+            Assert.Equal("app", c.GetValueFromFieldMap("Computer.SoftwareInformation.InstalledSoftware", ctx)(0).SoftwareName)
+            Assert.Equal("Lenovo", c.GetValueFromFieldMap("Computer.Chassis.Manufacturer", ctx))
+            Assert.Equal("Desktop", c.GetValueFromFieldMap("Computer.Chassis.ChassisType", ctx))
+            Assert.Equal("C", c.GetValueFromFieldMap("Computer.OSDriveLetter", ctx))
+        End Sub
+
+        <Fact>
         Public Sub DerivedValues_ProbeBitSystemDriveAndNoContext()
             Dim c As New ManagedComputer With {.Flags = 128, .OSSystemDrive = "C:"}
             Assert.True(c.IsProbe)
