@@ -48,11 +48,12 @@ Namespace Configuration.Models
             _id = id
         End Sub
         ''' <summary>
-        ''' Copies the settings and ServerId only. The new Id stays 0 because only the other
-        ''' constructor sets it. FriendlyName is read through its getter, so copying a global entry
-        ''' stores "Global" as the name.
+        ''' Copies the Id, the settings and ServerId, so Update on the copy writes the same row.
+        ''' FriendlyName is read through its getter, so copying a global entry stores "Global" as the
+        ''' name.
         ''' </summary>
         Public Sub New(config As WebServerConfiguration)
+            _id = config.Id
             ServerId = config.ServerId
             AllowNativeLinuxAgents = config.AllowNativeLinuxAgents
             AutoDeleteOnUninstall = config.AutoDeleteOnUninstall

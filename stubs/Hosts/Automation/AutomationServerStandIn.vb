@@ -3,6 +3,7 @@
 ' AutomationServerTestFunctions queues (command 27). For each queued test it tries the connection
 ' the command names, writes the result where AutomationServerTestFunctions reads it (the
 ' LT_ReplicationCheckFeedback property) and removes the command.
+Imports System.Net
 Imports System.Net.Sockets
 Imports EvvaLin.Interfaces
 Imports MySqlConnector
@@ -46,6 +47,12 @@ Public Class AutomationServerStandIn
         If config Is Nothing OrElse Not config.IsValid Then Return result
         Dim builder As New MySqlConnectionStringBuilder With {.Server = config.SlaveServerAddress, .Port = CUInt(config.SlaveServerPort),
             .UserID = config.ReplicationUser, .ConnectionTimeout = CUInt(ConnectTimeoutSeconds), .Pooling = False}
+        Try
+            Dns.GetHostAddresses(config.SlaveServerAddress)
+        Catch ex As SocketException
+            result.Message = "Failed: " & ex.Message
+            Return result
+        End Try
         Try
             Using connection As New MySqlConnection(builder.ConnectionString)
                 connection.Open()

@@ -163,6 +163,11 @@ Namespace Admin
                 updated.FriendlyName = Nothing
                 repository.Update(updated)
                 Assert.Equal("", repository.Get(serverId).FriendlyName)
+                ' A copy updates the row it was copied from.
+                Dim copy As New WebServerConfiguration(repository.Get(serverId)) With {.LogAllSQL = False, .FriendlyName = "copy"}
+                repository.Update(copy)
+                Assert.False(repository.Get(serverId).LogAllSQL)
+                Assert.Equal("copy", repository.Get(serverId).FriendlyName)
             End Using
         End Sub
 
@@ -184,6 +189,9 @@ Namespace Admin
             Assert.Equal(TestDatabase.Settings.Port, connected.Config.SlaveServerPort)
             Assert.Equal(ReplicationTestResult.Statuses.AuthenticationFailed, Run(New ReplicationSettings With {.SlaveServerAddress = TestDatabase.Settings.ServerName, .SlaveServerPort = TestDatabase.Settings.Port, .ReplicationUser = "no_such_user"}).Status)
             Assert.Equal(ReplicationTestResult.Statuses.InvalidAddress, Run(New ReplicationSettings With {.SlaveServerAddress = ""}).Status)
+            ' A name that does not resolve; its 64-character label is longer than DNS allows, so the
+            ' resolver fails it without sending a query.
+            Assert.Equal(ReplicationTestResult.Statuses.InvalidAddress, Run(New ReplicationSettings With {.SlaveServerAddress = "replica." & New String("x"c, 64) & ".invalid"}).Status)
         End Sub
 
         <Fact>
