@@ -167,6 +167,27 @@ Namespace Admin
         End Sub
 
         <Fact>
+        Public Sub WebServerConfiguration_GlobalMergedIntoAServersOwn()
+            Dim serverId = 900000 + New Random().Next(99999)
+            Using connection = TestDatabase.Factory.CreateConnection(TestDatabase.Settings)
+                Dim repository As New WebServerConfigurationRepository(connection)
+                repository.Set(New WebServerConfiguration(0) With {.ServerId = 0, .LogAllSQL = True, .MaxLogSize = 10, .MACSignUpTimeLimit = 30, .MACSignUpBlackList = ",aa,"})
+                repository.Set(New WebServerConfiguration(0) With {.ServerId = serverId, .EnableASPDebug = True, .MaxLogSize = 20, .MACSignUpTimeLimit = 10, .MACSignUpBlackList = "bb"})
+                Dim globalConfig = repository.GetGlobalConfig()
+                Assert.Equal({"Global", "10"}, {globalConfig.FriendlyName, CStr(globalConfig.MaxLogSize)})
+
+                Dim merged = WebServerConfiguration.MergeConfiguration(repository.Get(serverId), globalConfig)
+                Assert.Equal(serverId, merged.ServerId)
+                Assert.True(merged.LogAllSQL AndAlso merged.EnableASPDebug)
+                Assert.False(merged.LogLoginErrors)
+                Assert.Equal({20, 10}, {merged.MaxLogSize, merged.MACSignUpTimeLimit})
+                Assert.Equal("bb,aa", merged.MACSignUpBlackList)
+                ' Equal settings are left as they are, so a list is not doubled.
+                Assert.Equal(",aa,", WebServerConfiguration.MergeConfiguration(globalConfig, New WebServerConfiguration(globalConfig)).MACSignUpBlackList)
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub ReplicationTest_AnsweredByTheAutomationServer()
             Dim tests As New AutomationServerTestFunctions(TestDatabase.Settings, TestDatabase.Factory)
             Dim server As New AutomationServerStandIn(TestDatabase.Settings, TestDatabase.Factory)

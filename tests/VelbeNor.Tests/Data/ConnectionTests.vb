@@ -29,6 +29,26 @@ Namespace Data
             Assert.Equal(2, sql.ExecuteInsertGetIdentifier($"UPDATE AlertTemplate SET Comment='c' WHERE AlertActionID IN ({first},{first + 1})"))
         End Sub
 
+        <Fact>
+        Public Sub Connection_RefusedLoginComesOutAsDatabaseAccessException()
+            Dim settings As New EvvaLinConnectionSettings With {.ServerName = TestDatabase.Settings.ServerName, .Port = TestDatabase.Settings.Port,
+                .Database = TestDatabase.Settings.Database, .Username = "no_such_user", .Password = "wrong"}
+            Using c = TestDatabase.Factory.CreateConnection(settings)
+                Dim ex = Assert.Throws(Of DatabaseAccessException)(Function() c.ExecuteScalarQuery("SELECT 1"))
+                Assert.Contains("Access denied for user 'no_such_user'", ex.Message)
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub Repository_AsyncCallsRunAndTheirFailuresComeOutOfTheTask()
+            Dim sql = TestDatabase.Sql
+            Dim name = Guid.NewGuid().ToString()
+            sql.ExecuteStatementAsync($"INSERT INTO Properties (Name, Value) VALUES ('{name}', 'a')").Wait()
+            Assert.Equal("a", sql.RetrieveDataSetAsync($"SELECT Value FROM Properties WHERE Name='{name}'").Result.Tables(0).Rows(0)(0))
+            Dim failed = Assert.Throws(Of AggregateException)(Sub() sql.ExecuteInsertGetIdentifierAsync("INSERT INTO no_such_table VALUES (1)").Wait())
+            Assert.IsType(Of DatabaseAccessException)(failed.InnerException)
+        End Sub
+
     End Class
 
 End Namespace

@@ -120,6 +120,21 @@ Namespace Devices
         End Sub
 
         <Fact>
+        Public Sub RetiredAssets_DeleteRemovesEveryRowOfItsComputer()
+            Dim cl = NewClientAndLocation()
+            Dim computerId = cl(1) + 600000
+            Dim repo = ctx.RetiredAssets()
+            Dim first As New ManagedRetiredAsset With {.ClientId = cl(0), .LocationId = cl(1), .ComputerId = computerId, .Name = "first"}
+            repo.Create(first)
+            repo.Create(New ManagedRetiredAsset With {.ClientId = cl(0), .LocationId = cl(1), .ComputerId = computerId, .Name = "again"})
+            Dim other As New ManagedRetiredAsset With {.ClientId = cl(0), .LocationId = cl(1), .ComputerId = computerId + 1, .Name = "other"}
+            repo.Create(other)
+
+            Assert.Equal(2, repo.Delete(first))
+            Assert.Equal({other.ID}, repo.GetByClientId(cl(0)).Select(Function(a) a.ID))
+        End Sub
+
+        <Fact>
         Public Sub Tickets_AndTicketData_CreateReadUpdateDelete()
             Dim cl = NewClientAndLocation()
             Dim tickets = ctx.Tickets()

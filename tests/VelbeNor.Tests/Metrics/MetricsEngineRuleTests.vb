@@ -66,6 +66,37 @@ Namespace Metrics
         End Sub
 
         <Fact>
+        Public Sub ApplicablePolicies_AlignedOnesAreDueInEachNewClockSlot()
+            Dim host As New MetricsEngineHost
+            Dim aligned = PingPolicy("aligned", 3600)
+            aligned.IsCollectionAlignedWithClock = True
+            Dim engine = PingOnlyEngine(host, aligned, PingPolicy("elapsed", 3600))
+            Dim ups = Policy(New Common.Metrics.Templates.StandardSNMP.SystemInformation, 5, UpsId, interval:=3600)
+            ups.IsCollectionAlignedWithClock = True
+            host.NetworkDevicePolicies.Add(ups)
+            engine.CalculateComputerMetricPolicies()
+            engine.CalculateNetworkDeviceEffectiveMetrics()
+            Dim due = Function() engine.GetApplicableComputerEffectiveMetricPolicies(ComputerId).Select(Function(e) e.TargetKey).
+                Concat(engine.GetApplicableNetworkEffectiveMetricPolicies(UpsId).Select(Function(e) "ups")).ToArray()
+            Dim lastCollected = Sub(time As DateTime)
+                                    For Each e In engine.GetComputerEffectiveMetricClone()
+                                        engine.GetComputerTimeTracker(e.EffectiveMetricId).LastCollection = time
+                                    Next
+                                    For Each e In engine.GetNetworkDeviceEffectiveMetricClone()
+                                        engine.GetNetworkDeviceTimeTracker(e.EffectiveMetricId).LastCollection = time
+                                    Next
+                                End Sub
+            Assert.Equal({"aligned", "elapsed", "ups"}, due())
+
+            ' Collected a second before this hour began: only the clock-aligned ones are due again.
+            Dim hour As New DateTime((DateTime.UtcNow.Ticks \ TimeSpan.TicksPerHour) * TimeSpan.TicksPerHour, DateTimeKind.Utc)
+            lastCollected(hour.AddSeconds(-1))
+            Assert.Equal({"aligned", "ups"}, due())
+            lastCollected(hour)
+            Assert.Empty(due())
+        End Sub
+
+        <Fact>
         Public Sub OneFailingTemplateLeavesTheDevicesOtherTemplatesCollected()
             Dim host As New MetricsEngineHost
             Dim engine = NewEngine(host)

@@ -124,6 +124,14 @@ Namespace Patching
             End Try
         End Sub
 
+        <Fact>
+        Public Sub SuperVersion_MalformedTextIsRefused()
+            For Each version In {"beta", "v2", "1.x", "99999999999.1"}
+                Dim ex = Assert.Throws(Of Exception)(Function() New SuperVersion(version))
+                Assert.Equal("Error - Version must be in format a, a.b, a.b.c, etc...", ex.Message)
+            Next
+        End Sub
+
     End Class
 
 End Namespace

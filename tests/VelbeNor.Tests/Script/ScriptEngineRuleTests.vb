@@ -38,6 +38,22 @@ Public Class ScriptEngineRuleTests
     End Sub
 
     <Fact>
+    Public Sub StepsRunOnlyOnTheirOperatingSystem()
+        Dim ps = NewScript(1, S(IfStep, 1), S(ThenStep, 29, "on-any"))
+        For Each limit In {14, 28, 8}
+            ps.AddScriptStep(ThenStep, 29, "on-" & limit, "", "", "", "", 0, 0, limit)
+        Next
+        Dim unit As ScriptProcessingUnit = Nothing
+        Dim si = Start(New ScriptHost(), ps, unit, New Dictionary(Of String, String) From {{"@computerid@", "12"}}, Sub(x) x.TargetOs = "Microsoft Windows 10 Pro x64")
+        Assert.True(WaitFor(Function() si.IsFinished))
+        unit.ResetKeepRunningFlag()
+        Assert.Equal({"on-any", "on-28", "on-8"}, {"on-any", "on-14", "on-28", "on-8"}.Where(Function(t) si.ScriptLog.Contains(t)))
+
+        ' Without a computer id the script is not an agent's: every step runs.
+        Assert.Contains("on-14", Run(ps).ScriptLog)
+    End Sub
+
+    <Fact>
     Public Sub FailingStepsContinueOrEndTheScript()
         Dim ps = NewScript(1, S(IfStep, 1),
             S(ThenStep, 129, ":nowhere", "", "", "", "", 1),

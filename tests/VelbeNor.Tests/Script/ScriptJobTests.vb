@@ -109,4 +109,65 @@ Public Class ScriptJobTests
         Assert.Single(restored.ScriptLog.Split({"before"}, StringSplitOptions.None).Skip(1))
     End Sub
 
+    <Fact>
+    Public Sub ConvertFromTheOldScriptTables()
+        Dim scripts As New DataTable()
+        For Each col In {"ScriptId", "FolderId", "Name", "EditPermission", "Permission", "Notes", "ComputerScript", "LocationScript", "MaintenanceScript",
+                         "FunctionScript", "SystemScript", "ExtraDataFields", "Parameters", "Globals", "Version", "GUID", "Public"}
+            scripts.Columns.Add(col)
+        Next
+        Dim guid = System.Guid.NewGuid().ToString()
+        Dim row = scripts.Rows.Add(12, 3, "Cleanup**", "e", "v", "notes", 1, 0, 0, 0, 1, "x", "p=1", "g=2", 4, guid, 1)
+        Dim steps As New DataSet()
+        Dim stepTable = steps.Tables.Add()
+        For Each col In {"Action", "FunctionId", "Param1", "Param2", "Param3", "Param4", "Param5", "Sort", "Continue", "OSLimit"}
+            stepTable.Columns.Add(col)
+        Next
+        stepTable.Rows.Add(IfStep, 1, "", "", "", "", "", 1, 0, 0)
+        stepTable.Rows.Add(ThenStep, 29, "old step", "", "", "", "", 2, 1, 14)
+
+        Dim ps As New PackedScript()
+        Assert.True(ps.CreatePackedScriptFromOldData(row, steps, True))
+        Assert.Equal(-1, ps.ScriptId)
+        Assert.Equal({"Cleanup", "notes", "p=1", "g=2", guid, guid}, {ps.ScriptName, ps.ScriptNotes, ps.ScriptParamters, ps.ScriptGlobals, ps.ScriptGuid, ps.InternalScriptGuid})
+        Assert.Equal({True, True, True, True, False}, {ps.IsOfflineScript, ps.IsSystemScript, ps.IsPublicScript, ps.IsComputerScript, ps.IsLocationScript})
+        Assert.Equal(4, ps.ScriptVersion)
+        Dim stp = ps.GetScriptStepsForFunctionType(PackedScript.FunctionTypes.ThenSection).Single()
+        Assert.Equal("old step", stp.ParamOne)
+        Assert.Equal(14, stp.OsLimit)
+        Assert.True(stp.ContinueOnFailure)
+        Assert.Contains("old step", Run(ps).ScriptLog)
+    End Sub
+
+    <Fact>
+    Public Sub XmlExportWritesTheLtScriptsColumns()
+        Dim ps = NewScript(5, S(IfStep, 1), S(ThenStep, 29, "exported"))
+        ps.IsComputerScript = True
+        ps.ScriptNotes = "n"
+        Dim text As New Text.StringBuilder()
+        Using xw = XmlWriter.Create(text)
+            ps.GetXMLExport(xw)
+        End Using
+        Dim table = XDocument.Parse(text.ToString()).Root.Element("Table")
+        Assert.Equal({"5", "Script 5", "n", "1", "0", ps.ScriptGuid}, {"ScriptId", "ScriptName", "ScriptNotes", "ComputerScript", "LocationScript", "ScriptGuid"}.Select(Function(n) table.Element(n).Value))
+        Assert.Contains("<Param1>exported</Param1>", New PackedScript().RevertScriptEncodedColumn(table.Element("ScriptData").Value))
+    End Sub
+
+    <Fact>
+    Public Sub CreateRunningScriptThenCollectTheFinishedOnes()
+        Dim unit As New ScriptProcessingUnit(New ScriptHost())
+        Dim si = unit.CreateRunningScript(NewScript(6, S(IfStep, 1), S(ThenStep, 29, "ran")))
+        Dim finished As New List(Of ScriptInstance)
+        Assert.True(WaitFor(Function()
+                                finished.AddRange(unit.GetAndRemoveFinishedInstances())
+                                Return finished.Count > 0
+                            End Function))
+        unit.ResetKeepRunningFlag()
+        Assert.Same(si, finished.Single())
+        Assert.Equal(ScriptInstance.ScriptStates.FinishedSucceeded, si.CurrentScriptState)
+        Assert.Contains("ran", si.ScriptLog)
+        Assert.Null(si.ProcessingUnit)
+        Assert.Empty(unit.GetAndRemoveFinishedInstances())
+    End Sub
+
 End Class

@@ -36,6 +36,21 @@ Namespace Search
             Assert.False(back.RevertFromXml("<EvvaLinAbstractSearch/>"))
         End Sub
 
+        <Fact>
+        Public Sub Nodes_GiveTheirTexts()
+            Dim s As New AbstractSearch
+            s.SetAsAndSearch()
+            Dim anyOf = s.RootNode.AddOrNode()
+            Dim name = anyOf.AddEvvaLinObjectComparisonNode("Computer.General.Name", Op.TextLike, "web%")
+            Dim server = anyOf.AddEvvaLinObjectComparisonNode("Computer.OS.IsServer", Op.IsTrue, "NULL")
+            Dim drives = s.RootNode.AddAnyMeetsNodeNode("Drives")
+            Dim probe = s.RootNode.AddComparisonNode("Computer.IsProbe", EvvaLinComparer.Comparers.Equals, "true")
+            Dim negated As New AbstractSearch.AbstractSearchNode With {.NodeType = AbstractSearch.SearchType.NotNode}
+            Assert.Equal({"All Of The Following (AND):", "Any Of The Following (OR):", "Computer.General.Name Text is like web%", "Computer.OS.IsServer Is true",
+                          "Collection of Drives has item that Meets:", "Computer.IsProbe compared to true", "Not the following:"},
+                         {s.RootNode, anyOf, name, server, drives, probe, negated}.Select(Function(n) n.ToString()))
+        End Sub
+
     End Class
 
 End Namespace

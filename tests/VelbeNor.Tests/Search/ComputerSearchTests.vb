@@ -1,4 +1,5 @@
 Imports Op = VelbeNor.EvvaLinObjectModelInformation.DataTypeComparersEnum
+Imports VelbeNor.Tests.Data
 
 Namespace Search
 
@@ -41,6 +42,14 @@ Namespace Search
             either.AddEvvaLinObjectComparisonNode("Computer.Edf." & edf, Op.IsTrue, "")
             either.AddEvvaLinObjectComparisonNode("Computer.EvvaLin.Roles", Op.HasRole, role)
             Assert.Equal({q, r}, Run(target, s))
+        End Sub
+
+        <Fact>
+        Public Sub UnknownKey_IsRefused()
+            Dim s = NewSearch("Computer.General.Name", "x")
+            s.RootNode.AddEvvaLinObjectComparisonNode("Computer.No.Such", Op.Equals, "1")
+            Dim ex = Assert.Throws(Of Exception)(Function() TestDatabase.NewContext().ConvertAbstractSearchToSql(Enums.AbstractSearchTargets.Computer, s))
+            Assert.Equal("Unknown Model key:Computer.No.Such", ex.Message)
         End Sub
 
     End Class

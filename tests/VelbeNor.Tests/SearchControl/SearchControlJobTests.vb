@@ -136,6 +136,44 @@ Namespace SearchControlTests
             Ui.Close(c)
         End Sub
 
+        <Fact>
+        Public Sub FilterStringAndFilterCriteria_SetTheSearchAndGiveItBack()
+            Dim m = "scf" & Guid.NewGuid().ToString("N").Substring(0, 8)
+            Dim small = Ui.NewComputer(m & "a", "Windows 10", 4096)
+            Ui.NewComputer(m & "b", "Windows 10", 16384)
+            Dim text = $"([Computer.General.Name] Like '{m}%' And [Computer.Hardware.MemoryTotal.GB] < 8)"
+            Dim c = Ui.Open(Enums.AbstractSearchTargets.Computer)
+            c.FilterString = text
+            Assert.Equal(text, c.FilterString)
+            Assert.Contains("<lmo>LessThan</lmo><dv>8</dv><dk>8</dk>", c.GetXML())
+            Assert.Equal({small}, Ui.Run(c))
+
+            Dim criteria = c.FilterCriteria
+            c.ClearSearch()
+            Assert.Equal("", c.FilterString)
+            c.FilterCriteria = criteria
+            Assert.Equal(text, c.FilterString)
+            Assert.Equal({small}, Ui.Run(c))
+            Ui.Close(c)
+        End Sub
+
+        <Fact>
+        Public Sub RightClick_OffersRefreshThenTheHostsEntries()
+            Dim c = Ui.Open(Enums.AbstractSearchTargets.Computer)
+            Dim picked As DevExpress.Utils.Menu.DXMenuItem = Nothing
+            c.AddEntryToContextMenu("Open selected", Sub(sender, e) picked = DirectCast(sender, DevExpress.Utils.Menu.DXMenuItem))
+            Dim entries = Ui.RightClick(c)
+            Assert.Equal({"Refresh", "Open selected"}, entries.Select(Function(i) i.Text))
+            entries(1).PerformClick()
+            Assert.Equal("Open selected", picked.Caption)
+
+            Dim role = "scm" & Guid.NewGuid().ToString("N").Substring(0, 8)
+            TestDatabase.Sql.ExecuteStatement($"INSERT INTO RoleDefinitions (RoleName, RoleDetectionGuid) VALUES ('{role}', '{Guid.NewGuid()}')")
+            Ui.RightClick(c)(0).PerformClick()
+            Assert.Contains(role, Ui.ComboEntries(c, "Computer.EvvaLin.Roles").Select(Function(e) e.ToString()))
+            Ui.Close(c)
+        End Sub
+
     End Class
 
 End Namespace

@@ -148,6 +148,16 @@ Namespace SearchControlTests
             Return DirectCast(group.SubNodes.LastOrDefault(), Node)
         End Function
 
+        ''' <summary>Right-clicks the control; gives the entries of the menu that opens (found in the
+        ''' list Mono's ToolStripManager keeps of every ToolStrip).</summary>
+        Public Shared Function RightClick(control As SearchControl) As ToolStripItem()
+            Dim strips = DirectCast(GetType(ToolStripManager).GetField("toolstrips", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing), List(Of WeakReference))
+            Dim before = strips.Count
+            CallControl(control, "OnMouseClick", New MouseEventArgs(MouseButtons.Right, 1, 10, 10, 0))
+            Dim shown = strips.Skip(before).Select(Function(w) TryCast(w.Target, ContextMenuStrip)).Single(Function(m) m IsNot Nothing AndAlso m.Visible)
+            Return shown.Items.Cast(Of ToolStripItem)().ToArray()
+        End Function
+
         ''' <summary>The ids (first column) of the rows the control's SQL gives, sorted.</summary>
         Public Shared Function Run(control As SearchControl) As Integer()
             Return TestDatabase.Sql.RetrieveDataSet(control.GetSQL()).Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CInt(r(0))).OrderBy(Function(i) i).ToArray()
