@@ -61,7 +61,7 @@ Partial Public Class ManagedSqlComputerRepository
         argHelper.AddQuickSetData("Version", argComputer.Version, SqlHelper.ColumnTypes.SqlText)
         argHelper.AddQuickSetData("Comment", argComputer.Comment, SqlHelper.ColumnTypes.SqlText)
         argHelper.AddQuickSetData("ContactID", argComputer.ContactId, SqlHelper.ColumnTypes.SqlText)
-        argHelper.AddQuickSetData("WarrantyEnd", argComputer.WarrantyEnd, SqlHelper.ColumnTypes.SqlText)
+        argHelper.AddQuickSetData("WarrantyEnd", argComputer.WarrantyEnd, SqlHelper.ColumnTypes.SqlDateTime)
         argHelper.AddQuickSetData("Domain", argComputer.Domain, SqlHelper.ColumnTypes.SqlText)
         argHelper.AddQuickSetData("DNSInfo", If(argComputer.Dns Is Nothing OrElse argComputer.Dns.Count = 0, Nothing, String.Format("{0}:{1}:{2}", argComputer.Dns(0).Hostname, argComputer.Dns(0).Suffix, String.Join(";", If(argComputer.Dns(0).SearchServerOrder, New List(Of String))))), SqlHelper.ColumnTypes.SqlText)
     End Sub

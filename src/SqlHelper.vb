@@ -3,9 +3,10 @@ Imports System.Globalization
 ''' <summary>
 ''' Builds simple MySQL statements for one table from column/value pairs. Set data gives the
 ''' values of an INSERT or UPDATE and the column list of a select; where data is ANDed. Values are
-''' written by their runtime type, whatever ColumnTypes says: Nothing or DBNull as NULL, Boolean as
-''' 1/0, Date as 'yyyy-MM-dd HH:mm:ss', numbers bare and invariant, enums as their number, and
-''' anything else as an escaped quoted string. Names are backticked unless they already are.
+''' written by their runtime type, whatever ColumnTypes says: Nothing or DBNull as NULL (but a
+''' Nothing set as SqlText as '', as the text columns are NOT NULL), Boolean as 1/0, Date as
+''' 'yyyy-MM-dd HH:mm:ss', numbers bare and invariant, enums as their number, and anything else
+''' as an escaped quoted string. Names are backticked unless they already are.
 ''' </summary>
 Public Class SqlHelper
 
@@ -73,6 +74,7 @@ Public Class SqlHelper
     End Sub
 
     Public Sub AddQuickSetData(ByVal argColumn As String, ByVal argValue As Object, Optional ByVal argType As ColumnTypes = ColumnTypes.SqlText)
+        If argValue Is Nothing AndAlso argType = ColumnTypes.SqlText Then argValue = ""
         _setData.Add(New KeyValuePair(Of String, Object)(argColumn, argValue))
     End Sub
 

@@ -16,13 +16,14 @@ Public Class SqlHelperTests
         helper.AddQuickSetData("LastUpdate", New Date(2020, 12, 31, 13, 2, 3), SqlHelper.ColumnTypes.SqlDateTime)
         helper.AddQuickSetData("Kind", Sample.Second)
         helper.AddQuickSetData("Note", Nothing)
+        helper.AddQuickSetData("Due", Nothing, SqlHelper.ColumnTypes.SqlDateTime)
         helper.AddQuickSetData("`Interval`", DBNull.Value)
 
         Dim previous = CultureInfo.CurrentCulture
         CultureInfo.CurrentCulture = New CultureInfo("de-DE")
         Try
-            Assert.Equal("INSERT INTO `Possibilities` (`Name`,`Price`,`Active`,`LastUpdate`,`Kind`,`Note`,`Interval`) " &
-                         "VALUES ('O\'Brien\\x',12.5,1,'2020-12-31 13:02:03',7,NULL,NULL);",
+            Assert.Equal("INSERT INTO `Possibilities` (`Name`,`Price`,`Active`,`LastUpdate`,`Kind`,`Note`,`Due`,`Interval`) " &
+                         "VALUES ('O\'Brien\\x',12.5,1,'2020-12-31 13:02:03',7,'',NULL,NULL);",
                          helper.BuildQuickInsertSqlStatment(False, False))
         Finally
             CultureInfo.CurrentCulture = previous

@@ -52,9 +52,7 @@ Namespace Data
         End Sub
 
         Friend Shared Function NewContact(clientId As Integer, locationId As Integer) As ManagedContact
-            Return New ManagedContact With {.ClientId = clientId, .LocationId = locationId, .FirstName = "Ada", .LastName = Unique("L"),
-                .Address1 = "", .Address2 = "", .City = "", .State = "", .Zipcode = "", .Phone = "", .Cell = "", .Fax = "",
-                .Pager = "", .Email = "ada@example.com", .MSN = "", .AIM = "", .ICQ = "", .Guid = Guid.NewGuid.ToString}
+            Return New ManagedContact With {.ClientId = clientId, .LocationId = locationId, .FirstName = "Ada", .LastName = Unique("L")}
         End Function
 
         <Fact>
@@ -63,7 +61,8 @@ Namespace Data
             Dim locId = ctx.Locations.Create(New ManagedLocation With {.ClientId = clientId, .Name = "L"})
             Dim contact = NewContact(clientId, locId)
             Dim id = ctx.Contacts.Create(contact)
-            Assert.Equal("ada@example.com", ctx.Contacts.GetByContactId(id).Email)
+            Dim read = ctx.Contacts.GetByContactId(id)
+            Assert.Equal({contact.LastName, "", ""}, {read.LastName, read.Address1, read.Email})
             Assert.Equal(id, Assert.Single(ctx.Contacts.GetByClientId(clientId)).ContactId)
             Assert.Equal(id, Assert.Single(ctx.Contacts.GetByLocationId(locId)).ContactId)
             contact.City = "Oslo"

@@ -123,12 +123,12 @@ Namespace Devices
         Public Sub Tickets_AndTicketData_CreateReadUpdateDelete()
             Dim cl = NewClientAndLocation()
             Dim tickets = ctx.Tickets()
-            Dim ticket As New ManagedTicket With {.ClientId = cl(0), .LocationId = cl(1), .Subject = "printer", .CCEmail = "",
-                .RequestorEmail = "a@b.c", .GUID = Guid.NewGuid().ToString(), .Priority = 2, .DueDate = #2025-01-02 10:30:00#}
+            Dim ticket As New ManagedTicket With {.ClientId = cl(0), .LocationId = cl(1), .Subject = "printer", .Priority = 2, .DueDate = #2025-01-02 10:30:00#}
 
             Dim id = tickets.Create(ticket)
             Assert.Equal(id, ticket.TicketId)
-            Assert.Equal("printer", tickets.GetByTicketId(id).Subject)
+            Dim stored = tickets.GetByTicketId(id)
+            Assert.Equal({"printer", "", "", ""}, {stored.Subject, stored.CCEmail, stored.RequestorEmail, stored.GUID})
             Assert.Equal(#2025-01-02 10:30:00#, tickets.GetByClientId(cl(0)).Single().DueDate)
             Assert.Equal(id, tickets.GetByLocationId(cl(1)).Single().TicketId)
             Assert.Contains(tickets.GetAll(), Function(t) t.TicketId = id)
@@ -138,11 +138,11 @@ Namespace Devices
 
             Dim datas = ctx.TicketDatas()
             Dim entry As New ManagedTicketData With {.TicketId = id, .DataType = 1, .Data = "note", .Attachment = "file",
-                .Address = "a@b.c", .UserId = 3, .TicketDataDate = #2025-01-03#}
+                .UserId = 3, .TicketDataDate = #2025-01-03#}
             Dim dataId = datas.Create(entry)
             Assert.Equal(dataId, entry.TicketDataId)
             Dim read = datas.GetByTicketId(id).Single()
-            Assert.Equal({"note", "file", "a@b.c"}, {read.Data, read.Attachment, read.Address})
+            Assert.Equal({"note", "file", ""}, {read.Data, read.Attachment, read.Address})
             Assert.Contains(datas.GetAll(), Function(d) d.TicketDataId = dataId)
             entry.Data = "changed"
             Assert.Equal(1, datas.Update(entry))
@@ -159,7 +159,7 @@ Namespace Devices
             Dim name = Guid.NewGuid().ToString()
             Dim priority As New ManagedTicketPriority With {.Name = name}
             Dim status As New ManagedTicketStatus With {.Name = name}
-            Dim category As New ManagedTicketCategory With {.CategoryName = name, .Description = "d"}
+            Dim category As New ManagedTicketCategory With {.CategoryName = name}
             Assert.True(ctx.TicketPriorities().Create(priority) > 0)
             Assert.True(ctx.TicketStatuses().Create(status) > 0)
             Assert.True(ctx.TicketCategories().Create(category) > 0)
