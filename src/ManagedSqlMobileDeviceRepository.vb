@@ -110,9 +110,9 @@ Public Class ManagedSqlMobileDeviceRepository
                 ' The chain of LEFT JOINs runs from the device to its installed-app rows by
                 ' MobileId, then to the app lookup by AppId. A device with no apps still
                 ' returns one row, with every app column null.
-                sqlStatement = String.Format("SELECT `{0}`,`{1}`,`{2}` FROM `{3}` LEFT JOIN `{5}` ON `{3}`.`{4}`=`{5}`.`{6}` LEFT JOIN `{8}` ON `{5}`.`{7}`=`{8}`.`{9}` {10}", "AppName", "AppVersion", "Entered", "mobiledevices", "MobileID", "MobileAndroidInstalledApps", "MobileId", "AppId", "MobileAndroidAppLookup", "AppId", baseWhereStatement)
+                sqlStatement = String.Format("SELECT `{0}`,`{1}`,`{2}`,`{8}`.`{9}` FROM `{3}` LEFT JOIN `{5}` ON `{3}`.`{4}`=`{5}`.`{6}` LEFT JOIN `{8}` ON `{5}`.`{7}`=`{8}`.`{9}` {10}", "AppName", "AppVersion", "Entered", "mobiledevices", "MobileID", "MobileAndroidInstalledApps", "MobileId", "AppId", "MobileAndroidAppLookup", "AppId", baseWhereStatement)
             Case MobileOperatingSystem.iOS
-                sqlStatement = String.Format("SELECT `{0}`,`{1}`,`{2}` FROM `{3}` LEFT JOIN `{5}` ON `{3}`.`{4}`=`{5}`.`{6}` LEFT JOIN `{8}` ON `{5}`.`{7}`=`{8}`.`{9}` {10}", "AppName", "AppVersion", "Entered", "mobiledevices", "MobileID", "MobileIosInstalledApps", "MobileId", "AppId", "MobileIosAppLookup", "AppId", baseWhereStatement)
+                sqlStatement = String.Format("SELECT `{0}`,`{1}`,`{2}`,`{8}`.`{9}` FROM `{3}` LEFT JOIN `{5}` ON `{3}`.`{4}`=`{5}`.`{6}` LEFT JOIN `{8}` ON `{5}`.`{7}`=`{8}`.`{9}` {10}", "AppName", "AppVersion", "Entered", "mobiledevices", "MobileID", "MobileIosInstalledApps", "MobileId", "AppId", "MobileIosAppLookup", "AppId", baseWhereStatement)
         End Select
 
         ' Operating systems other than Android and iOS return Nothing rather than an empty
@@ -127,6 +127,7 @@ Public Class ManagedSqlMobileDeviceRepository
                     If IsDBNull(row("AppName")) Then Continue For
                     Dim hardware = New ManagedMobileDeviceApp
                     ' The app-less row from the LEFT JOIN is skipped above.
+                    hardware.AppId = CInt(row("AppId"))
                     If Not IsDBNull(row("AppName")) Then hardware.AppName = row("AppName")
                     If Not IsDBNull(row("AppVersion")) Then hardware.AppVersion = row("AppVersion")
                     If Not IsDBNull(row("Entered")) Then hardware.Entered = CDate(row("Entered"))
@@ -214,11 +215,12 @@ Public Class ManagedSqlMobileDeviceRepository
                     If dataSet IsNot Nothing AndAlso dataSet.Tables.Count > 0 AndAlso dataSet.Tables(0).Rows.Count > 0 Then
                         ' The stored integer is cast to the enum so that the preview shows its
                         ' name. A number with no matching member comes back as digits. If no
-                        ' row is found, execution continues to the generic query below.
+                        ' row is found, the result is "".
                         retVal = CType(dataSet.Tables(0).Rows(0).Item(0), MobileOperatingSystem).ToString()
                         Return retVal
                     End If
                 End Using
+                Return ""
             Else
                 'Select at RANDOM from all the possible values instead
                 Dim v As Array = System.Enum.GetValues(GetType(MobileOperatingSystem))
@@ -242,6 +244,7 @@ Public Class ManagedSqlMobileDeviceRepository
                         Return retVal
                     End If
                 End Using
+                Return ""
             Else
                 'Select at RANDOM from all the possible values instead
                 Dim v As Array = System.Enum.GetValues(GetType(MobileDeviceType))
@@ -263,6 +266,7 @@ Public Class ManagedSqlMobileDeviceRepository
                         Return retVal
                     End If
                 End Using
+                Return ""
             Else
                 'Select at RANDOM from all the possible values instead
                 Dim v As Array = System.Enum.GetValues(GetType(MobilePropertyStatus))

@@ -51,6 +51,7 @@ Namespace Devices
 
             Dim app = repo.GetAllInventoryApps(id, ManagedEnums.MobileOperatingSystem.Android).Single()
             Assert.Equal({"Maps", "2.1"}, {app.AppName, app.AppVersion})
+            Assert.Equal(appId, app.AppId)
             Assert.Empty(repo.GetAllInventoryApps(id, ManagedEnums.MobileOperatingSystem.iOS))
             Assert.Null(repo.GetAllInventoryApps(id, ManagedEnums.MobileOperatingSystem.Windows7))
 

@@ -84,6 +84,9 @@ Namespace Devices
             Assert.Equal("", ctx.MobileDevices().GetColumnPreviewData("edf.none" & name, mobileId))
             Assert.Equal("", ctx.NetworkDevices().GetColumnPreviewData("edf.none" & name))
             Assert.Equal("Phone", ctx.MobileDevices().GetColumnPreviewData("DeviceType.Name", mobileId))
+            For Each column In {"OS", "DeviceType.Name", "PropertyStatus.Name"}
+                Assert.Equal("", ctx.MobileDevices().GetColumnPreviewData(column, mobileId + 1000000))
+            Next
         End Sub
 
         <Fact>
