@@ -76,11 +76,19 @@ Public Class ManagedAlertTemplate
 
 #Region "Subs and Functions"
   Public Sub RetrieveFromXml(ByVal argXmlNode As XmlNode) Implements IManagedAlertTemplate.RetrieveFromXml
-    'Not Implemented
+    Dim XmlNode As XmlNode = argXmlNode.FirstChild
+    Do Until XmlNode Is Nothing
+      If XmlNode.Name = "AlertActionID" Then AlertActionID = XmlNode.InnerText
+      If XmlNode.Name = "Name" Then Name = XmlNode.InnerText
+      If XmlNode.Name = "Comment" Then Comment = XmlNode.InnerText
+      XmlNode = XmlNode.NextSibling
+    Loop
   End Sub
 
   Public Sub StoreInXml(ByVal argXmlNode As XmlNode) Implements IManagedAlertTemplate.StoreInXml
-
+    XmlHelper.ConditionalAddNameProperty(argXmlNode, "AlertActionID", AlertActionID)
+    XmlHelper.ConditionalAddNameProperty(argXmlNode, "Name", Name)
+    XmlHelper.ConditionalAddNameProperty(argXmlNode, "Comment", Comment)
   End Sub
 
   Public Function GetValueFromFieldMap(ByVal fieldMap As String, Optional context As IContext = Nothing, Optional doComparerOverride As Boolean = False) As Object Implements IManagedAlertTemplate.GetValueFromFieldMap

@@ -259,9 +259,55 @@ Public Class ManagedContact
     End Property
 
     Public Sub StoreInXml(ByVal argXmlNode As XmlNode) Implements IManagedObject.StoreInXml
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "ContactId", ContactId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "LocationId", LocationId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "ClientId", ClientId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "ExternalId", ExternalId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "ContactFlags", ContactFlags)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Guid", Guid)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "FirstName", FirstName)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "LastName", LastName)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Address1", Address1)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Address2", Address2)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "City", City)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "State", State)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Zipcode", Zipcode)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Phone", Phone)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Cell", Cell)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Fax", Fax)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Pager", Pager)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Email", Email)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "MSN", MSN)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "AIM", AIM)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "ICQ", ICQ)
     End Sub
 
     Public Sub RetrieveFromXml(ByVal argXmlNode As XmlNode) Implements IManagedObject.RetrieveFromXml
+        Dim XmlNode As XmlNode = argXmlNode.FirstChild
+        Do Until XmlNode Is Nothing
+            If XmlNode.Name = "ContactId" Then ContactId = XmlNode.InnerText
+            If XmlNode.Name = "LocationId" Then LocationId = XmlNode.InnerText
+            If XmlNode.Name = "ClientId" Then ClientId = XmlNode.InnerText
+            If XmlNode.Name = "ExternalId" Then ExternalId = XmlNode.InnerText
+            If XmlNode.Name = "ContactFlags" Then ContactFlags = XmlNode.InnerText
+            If XmlNode.Name = "Guid" Then Guid = XmlNode.InnerText
+            If XmlNode.Name = "FirstName" Then FirstName = XmlNode.InnerText
+            If XmlNode.Name = "LastName" Then LastName = XmlNode.InnerText
+            If XmlNode.Name = "Address1" Then Address1 = XmlNode.InnerText
+            If XmlNode.Name = "Address2" Then Address2 = XmlNode.InnerText
+            If XmlNode.Name = "City" Then City = XmlNode.InnerText
+            If XmlNode.Name = "State" Then State = XmlNode.InnerText
+            If XmlNode.Name = "Zipcode" Then Zipcode = XmlNode.InnerText
+            If XmlNode.Name = "Phone" Then Phone = XmlNode.InnerText
+            If XmlNode.Name = "Cell" Then Cell = XmlNode.InnerText
+            If XmlNode.Name = "Fax" Then Fax = XmlNode.InnerText
+            If XmlNode.Name = "Pager" Then Pager = XmlNode.InnerText
+            If XmlNode.Name = "Email" Then Email = XmlNode.InnerText
+            If XmlNode.Name = "MSN" Then MSN = XmlNode.InnerText
+            If XmlNode.Name = "AIM" Then AIM = XmlNode.InnerText
+            If XmlNode.Name = "ICQ" Then ICQ = XmlNode.InnerText
+            XmlNode = XmlNode.NextSibling
+        Loop
     End Sub
 
 #Region "Field Map Information"

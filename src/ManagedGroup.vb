@@ -85,9 +85,31 @@ Public Class ManagedGroup
     End Property
 
     Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
+        Dim XmlNode As Xml.XmlNode = argXmlNode.FirstChild
+        Do Until XmlNode Is Nothing
+            If XmlNode.Name = "GroupId" Then GroupId = XmlNode.InnerText
+            If XmlNode.Name = "ParentId" Then ParentId = XmlNode.InnerText
+            If XmlNode.Name = "Name" Then Name = XmlNode.InnerText
+            If XmlNode.Name = "FullName" Then FullName = XmlNode.InnerText
+            If XmlNode.Name = "GroupType" Then GroupType = XmlNode.InnerText
+            If XmlNode.Name = "Master" Then Master = XmlNode.InnerText
+            If XmlNode.Name = "Priority" Then Priority = XmlNode.InnerText
+            If XmlNode.Name = "TemplateId" Then TemplateId = XmlNode.InnerText
+            If XmlNode.Name = "AutoJoinScriptId" Then AutoJoinScriptId = XmlNode.InnerText
+            XmlNode = XmlNode.NextSibling
+        Loop
     End Sub
 
     Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "GroupId", GroupId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "ParentId", ParentId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Name", Name)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "FullName", FullName)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "GroupType", GroupType)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Master", Master)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Priority", Priority)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "TemplateId", TemplateId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "AutoJoinScriptId", AutoJoinScriptId)
     End Sub
 
 #Region "IFieldMap Functions"

@@ -67,9 +67,37 @@ Public Class ManagedLocation
     End Property
 
     Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
+        Dim XmlNode As Xml.XmlNode = argXmlNode.FirstChild
+        Do Until XmlNode Is Nothing
+            If XmlNode.Name = "LocationId" Then LocationId = XmlNode.InnerText
+            If XmlNode.Name = "ClientId" Then ClientId = XmlNode.InnerText
+            If XmlNode.Name = "ContactId" Then ContactId = XmlNode.InnerText
+            If XmlNode.Name = "Name" Then Name = XmlNode.InnerText
+            If XmlNode.Name = "Address" Then Address = XmlNode.InnerText
+            If XmlNode.Name = "City" Then City = XmlNode.InnerText
+            If XmlNode.Name = "State" Then State = XmlNode.InnerText
+            If XmlNode.Name = "Zip" Then Zip = XmlNode.InnerText
+            If XmlNode.Name = "Country" Then Country = XmlNode.InnerText
+            If XmlNode.Name = "Phone" Then Phone = XmlNode.InnerText
+            If XmlNode.Name = "Fax" Then Fax = XmlNode.InnerText
+            If XmlNode.Name = "Comments" Then Comments = XmlNode.InnerText
+            XmlNode = XmlNode.NextSibling
+        Loop
     End Sub
 
     Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "LocationId", LocationId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "ClientId", ClientId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "ContactId", ContactId)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Name", Name)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Address", Address)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "City", City)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "State", State)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Zip", Zip)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Country", Country)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Phone", Phone)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Fax", Fax)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Comments", Comments)
     End Sub
 
 #Region "IFieldMap Functions"

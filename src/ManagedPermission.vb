@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Permission entry holding ClassID, PermID and a Long Permission value. It takes part in field
-''' maps under "Permission" but not in XML, since RetrieveFromXml and StoreInXml do nothing.
+''' maps under "Permission" and in XML.
 ''' </summary>
 Public Class ManagedPermission
     Inherits ManagedObject
@@ -61,9 +61,19 @@ Public Class ManagedPermission
         End Set
     End Property
     Public Sub RetrieveFromXml(argXmlNode As System.Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
+        Dim XmlNode As System.Xml.XmlNode = argXmlNode.FirstChild
+        Do Until XmlNode Is Nothing
+            If XmlNode.Name = "ClassID" Then ClassID = XmlNode.InnerText
+            If XmlNode.Name = "PermID" Then PermID = XmlNode.InnerText
+            If XmlNode.Name = "Permission" Then Permission = XmlNode.InnerText
+            XmlNode = XmlNode.NextSibling
+        Loop
     End Sub
 
     Public Sub StoreInXml(argXmlNode As System.Xml.XmlNode) Implements IManagedObject.StoreInXml
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "ClassID", ClassID)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "PermID", PermID)
+        XmlHelper.ConditionalAddNameProperty(argXmlNode, "Permission", Permission)
     End Sub
 
     ''' <summary>

@@ -68,17 +68,64 @@ Public Class ManagedUser
  Private Const FieldMapBase As String = "User"
 
  ''' <summary>
- ''' Loading from XML does nothing, so every property keeps the value it held before the call.
+ ''' Reads the direct children by name; a missing element leaves its property unchanged. The id
+ ''' lists are read from their comma-separated text.
  ''' </summary>
  Public Sub RetrieveFromXml(argXmlNode As System.Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
-
+  Dim XmlNode As System.Xml.XmlNode = argXmlNode.FirstChild
+  Do Until XmlNode Is Nothing
+   If XmlNode.Name = "UserID" Then UserID = CInt(XmlNode.InnerText)
+   If XmlNode.Name = "Name" Then Name = XmlNode.InnerText
+   If XmlNode.Name = "Email" Then Email = XmlNode.InnerText
+   If XmlNode.Name = "Flags" Then Flags = CInt(XmlNode.InnerText)
+   If XmlNode.Name = "AuditLevel" Then AuditLevel = CInt(XmlNode.InnerText)
+   If XmlNode.Name = "CommandLevel" Then CommandLevel = CInt(XmlNode.InnerText)
+   If XmlNode.Name = "GroupSecurity" Then GroupSecurity = CInt(XmlNode.InnerText)
+   If XmlNode.Name = "TicketLevel" Then TicketLevel = CInt(XmlNode.InnerText)
+   If XmlNode.Name = "OpenTickets" Then OpenTickets = CInt(XmlNode.InnerText)
+   If XmlNode.Name = "NewTickets" Then NewTickets = CInt(XmlNode.InnerText)
+   If XmlNode.Name = "RegionID" Then RegionID = CInt(XmlNode.InnerText)
+   If XmlNode.Name = "Manager" Then Manager = CBool(XmlNode.InnerText)
+   If XmlNode.Name = "LoginReport" Then LoginReport = CBool(XmlNode.InnerText)
+   If XmlNode.Name = "LogoutReport" Then LogoutReport = CBool(XmlNode.InnerText)
+   If XmlNode.Name = "TicketRouter" Then TicketRouter = CBool(XmlNode.InnerText)
+   If XmlNode.Name = "MapiProfile" Then MapiProfile = XmlNode.InnerText
+   If XmlNode.Name = "LimitAddress" Then LimitAddress = XmlNode.InnerText
+   If XmlNode.Name = "LastDate" Then LastDate = CDate(XmlNode.InnerText)
+   If XmlNode.Name = "LastUser" Then LastUser = XmlNode.InnerText
+   If XmlNode.Name = "Groups" Then Groups = SqlHelper.CSVToIntegerList(XmlNode.InnerText)
+   If XmlNode.Name = "PreferredClients" Then PreferredClients = SqlHelper.CSVToIntegerList(XmlNode.InnerText)
+   If XmlNode.Name = "UserClasses" Then UserClasses = SqlHelper.CSVToIntegerList(XmlNode.InnerText)
+   XmlNode = XmlNode.NextSibling
+  Loop
  End Sub
 
  ''' <summary>
- ''' Nothing is written, so XML holds no user data to reload.
+ ''' One element per property; the id lists are written as comma-separated text.
  ''' </summary>
  Public Sub StoreInXml(argXmlNode As System.Xml.XmlNode) Implements IManagedObject.StoreInXml
-
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "UserID", UserID)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "Name", Name)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "Email", Email)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "Flags", Flags)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "AuditLevel", AuditLevel)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "CommandLevel", CommandLevel)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "GroupSecurity", GroupSecurity)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "TicketLevel", TicketLevel)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "OpenTickets", OpenTickets)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "NewTickets", NewTickets)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "RegionID", RegionID)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "Manager", Manager)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "LoginReport", LoginReport)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "LogoutReport", LogoutReport)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "TicketRouter", TicketRouter)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "MapiProfile", MapiProfile)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "LimitAddress", LimitAddress)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "LastDate", LastDate)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "LastUser", LastUser)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "Groups", SqlHelper.IntegerListToCSV(Groups))
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "PreferredClients", SqlHelper.IntegerListToCSV(PreferredClients))
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "UserClasses", SqlHelper.IntegerListToCSV(UserClasses))
  End Sub
 
  ''' <summary>

@@ -90,11 +90,19 @@ Public Class ManagedUserClass
  Private Const FieldMapBase As String = "UserClass"
 #Region "IManagedObject"
  Public Sub RetrieveFromXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.RetrieveFromXml
-
+  Dim XmlNode As Xml.XmlNode = argXmlNode.FirstChild
+  Do Until XmlNode Is Nothing
+   If XmlNode.Name = "UserClassID" Then UserClassID = XmlNode.InnerText
+   If XmlNode.Name = "UserClassName" Then UserClassName = XmlNode.InnerText
+   If XmlNode.Name = "UserClassPermission" Then UserClassPermission = Numerics.BigInteger.Parse(XmlNode.InnerText)
+   XmlNode = XmlNode.NextSibling
+  Loop
  End Sub
 
  Public Sub StoreInXml(argXmlNode As Xml.XmlNode) Implements IManagedObject.StoreInXml
-
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "UserClassID", UserClassID)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "UserClassName", UserClassName)
+  XmlHelper.ConditionalAddNameProperty(argXmlNode, "UserClassPermission", UserClassPermission)
  End Sub
 
  Public Shadows Function GetFieldMapInformation(fieldMap As String, dataContext As IContext) As IFieldMapInformation Implements IManagedObject.GetFieldMapInformation

@@ -177,6 +177,36 @@ Namespace Data
             Assert.Null(ctx.AlertTemplates.GetByAlertActionId(id))
         End Sub
 
+        Private Shared Function XmlCopy(Of T As {IManagedObject, New})(source As T) As T
+            Dim doc As New Xml.XmlDocument
+            Dim root = doc.AppendChild(doc.CreateElement("Root"))
+            source.StoreInXml(root)
+            Dim copy As New T
+            copy.RetrieveFromXml(root)
+            Return copy
+        End Function
+
+        <Fact>
+        Public Sub CoreRecords_XmlRoundTrip()
+            Dim c = XmlCopy(New ManagedContact With {.ContactId = 4, .ClientId = 2, .LocationId = 3, .FirstName = "Ada", .LastName = "Lovelace", .Email = "a@b.c", .ContactFlags = 8})
+            Assert.Equal(New Object() {4, 2, 3, "Ada", "Lovelace", "a@b.c", 8}, {c.ContactId, c.ClientId, c.LocationId, c.FirstName, c.LastName, c.Email, c.ContactFlags})
+            Dim l = XmlCopy(New ManagedLocation With {.LocationId = 5, .ClientId = 2, .Name = "Main", .City = "Oslo"})
+            Assert.Equal(New Object() {5, 2, "Main", "Oslo"}, {l.LocationId, l.ClientId, l.Name, l.City})
+            Dim g = XmlCopy(New ManagedGroup With {.GroupId = 6, .ParentId = 1, .Name = "Servers", .FullName = "All.Servers", .Priority = 5})
+            Assert.Equal(New Object() {6, 1, "Servers", "All.Servers", 5}, {g.GroupId, g.ParentId, g.Name, g.FullName, g.Priority})
+            Dim u = XmlCopy(New ManagedUser With {.UserID = 7, .Name = "tech", .Manager = True, .LastDate = #2020-12-31 13:02:03#,
+                .Groups = New List(Of Integer) From {3, 9}, .UserClasses = New List(Of Integer) From {2}})
+            Assert.Equal(New Object() {7, "tech", True, #2020-12-31 13:02:03#}, {u.UserID, u.Name, u.Manager, u.LastDate})
+            Assert.Equal({3, 9}, u.Groups)
+            Assert.Equal({2}, u.UserClasses)
+            Dim uc = XmlCopy(New ManagedUserClass With {.UserClassID = 8, .UserClassName = "Techs", .UserClassPermission = BigInteger.Pow(2, 64) + 5})
+            Assert.Equal(New Object() {8, "Techs", BigInteger.Pow(2, 64) + 5}, {uc.UserClassID, uc.UserClassName, uc.UserClassPermission})
+            Dim p = XmlCopy(New ManagedPermission With {.ClassID = 2, .PermID = 11, .Permission = 1L << 40})
+            Assert.Equal(New Object() {2, 11, 1L << 40}, {p.ClassID, p.PermID, p.Permission})
+            Dim a = XmlCopy(New ManagedAlertTemplate With {.AlertActionID = 12, .Name = "Default", .Comment = "mail"})
+            Assert.Equal(New Object() {12, "Default", "mail"}, {a.AlertActionID, a.Name, a.Comment})
+        End Sub
+
         Public Class NamedRow
             <Column(ColumnName:="Name")> Public Property Title As String
             <Column> Public Property Score As Integer?
