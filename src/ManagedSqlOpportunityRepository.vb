@@ -41,7 +41,10 @@ Public Class ManagedSqlOpportunityRepository
     End Function
 
     Public Function GetByOpportunityId(ID As Integer) As ManagedOpportunity Implements IManagedOpportunityRepository.GetByOpportunityId
-        Using ds As DataSet = _sqlRepository.RetrieveDataSet(SqlHelper.BuildSelectStatement("Opportunities", String.Format("OpportunityId={0}", ID), "OpportunityData"))
+        Dim helper As New SqlHelper("Opportunities")
+        helper.AddQuickSetData("OpportunityData", Nothing, SqlHelper.ColumnTypes.SqlText)
+        helper.AddQuickWhereData("OpportunityId", ID, SqlHelper.ColumnTypes.SqlInteger)
+        Using ds As DataSet = _sqlRepository.RetrieveDataSet(helper.BuildQuickSelectStatmenet())
             If Not SqlHelper.IsDataSetPopulated(ds) Then Return Nothing
             Dim xmlDoc As New XmlDocument()
             xmlDoc.LoadXml(ds.Tables(0).Rows(0)(0).ToString)
