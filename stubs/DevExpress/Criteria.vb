@@ -30,9 +30,9 @@ Namespace DevExpress.Data.Filtering
             Return LegacyToString()
         End Function
 
-        ''' <summary>Empty text gives Nothing; a ? takes the next parameter.</summary>
-        Public Shared Function Parse(criteria As String, ParamArray parameters As Object()) As CriteriaOperator
-            Return New CriteriaParser(criteria, parameters).ParseAll()
+        ''' <summary>Empty text gives Nothing; a ? reads as no value.</summary>
+        Public Shared Function Parse(criteria As String) As CriteriaOperator
+            Return New CriteriaParser(criteria).ParseAll()
         End Function
 
         Public Shared Sub RegisterCustomFunction(customFunction As ICustomFunctionOperator)

@@ -6,7 +6,7 @@
 '   Group17(a, b)      a group whose type is not And/Or, or with fewer than two operands
 '   HasRole(Path, 'k') any other name: a Custom function, name first as an OperandValue, the
 '                      quoted literals as ConstantValues; bare paths may hold dots, @x reads as x
-'   literals: 'it''s', 12, 12L, 1.5, 1.5m, True, #2024-01-31T00:00:00.0000000#, {guid}, ? (no value)
+'   literals: 'it''s', 12, 1.5, 1.5m, True, #2024-01-31T00:00:00.0000000#, {guid}, ? (no value)
 Imports System.Globalization
 Imports DevExpress.Data.Filtering.Helpers
 
@@ -14,14 +14,11 @@ Namespace DevExpress.Data.Filtering
 
     Friend Class CriteriaParser
         Private ReadOnly _text As String
-        Private ReadOnly _parameters As Object()
         Private _pos As Integer
-        Private _nextParameter As Integer
         Private _literalsAsConstants As Boolean
 
-        Friend Sub New(text As String, parameters As Object())
+        Friend Sub New(text As String)
             _text = If(text, String.Empty)
-            _parameters = If(parameters, New Object() {})
         End Sub
 
         Friend Function ParseAll() As CriteriaOperator
@@ -62,8 +59,8 @@ Namespace DevExpress.Data.Filtering
             If TryKeyword("Like") Then
                 type = BinaryOperatorType.Like
             Else
-                Dim symbols = {"==", "<>", "!=", ">=", "<=", "=", ">", "<"}
-                Dim types = {BinaryOperatorType.Equal, BinaryOperatorType.NotEqual, BinaryOperatorType.NotEqual, BinaryOperatorType.GreaterOrEqual,
+                Dim symbols = {"<>", ">=", "<=", "=", ">", "<"}
+                Dim types = {BinaryOperatorType.NotEqual, BinaryOperatorType.GreaterOrEqual,
                              BinaryOperatorType.LessOrEqual, BinaryOperatorType.Equal, BinaryOperatorType.Greater, BinaryOperatorType.Less}
                 Dim found = Array.FindIndex(symbols, Function(s) String.CompareOrdinal(_text, _pos, s, 0, s.Length) = 0)
                 If found < 0 Then Return left
@@ -121,12 +118,7 @@ Namespace DevExpress.Data.Filtering
                     Return Literal(value)
                 Case "?"c
                     _pos += 1
-                    Dim value As Object = Nothing
-                    If _nextParameter < _parameters.Length Then
-                        value = _parameters(_nextParameter)
-                        _nextParameter += 1
-                    End If
-                    Return Literal(value)
+                    Return Literal(Nothing)
             End Select
             If Char.IsDigit(c) OrElse (c = "-"c AndAlso _pos + 1 < _text.Length AndAlso Char.IsDigit(_text(_pos + 1))) Then Return ParseNumber()
             Dim ident = ReadIdentifier()
@@ -154,8 +146,6 @@ Namespace DevExpress.Data.Filtering
             Dim inv = CultureInfo.InvariantCulture
             Select Case suffix
                 Case "m"c : _pos += 1 : Return Literal(Decimal.Parse(digits, NumberStyles.Float, inv))
-                Case "l"c : _pos += 1 : Return Literal(Long.Parse(digits, inv))
-                Case "f"c : _pos += 1 : Return Literal(Single.Parse(digits, NumberStyles.Float, inv))
             End Select
             Dim whole As Integer
             If Integer.TryParse(digits, NumberStyles.AllowLeadingSign, inv, whole) Then Return Literal(whole)
@@ -315,12 +305,8 @@ Namespace DevExpress.Data.Filtering.Helpers
                 text = If(CBool(value), "True", "False")
             ElseIf TypeOf value Is Integer Then
                 text = CInt(value).ToString(inv)
-            ElseIf TypeOf value Is Long Then
-                text = CLng(value).ToString(inv) & "L"
             ElseIf TypeOf value Is Decimal Then
                 text = CDec(value).ToString(inv) & "m"
-            ElseIf TypeOf value Is Single Then
-                text = CSng(value).ToString("R", inv) & "f"
             ElseIf TypeOf value Is Double Then
                 text = CDbl(value).ToString("R", inv)
                 If text.IndexOfAny({"."c, "E"c}) < 0 Then text &= ".0"

@@ -108,7 +108,8 @@ Namespace DevExpress.XtraEditors.Repository
         End Function
     End Class
 
-    ''' <summary>A list bound to DataSource: shows DisplayMember, gives ValueMember.</summary>
+    ''' <summary>The settings of a list bound to DataSource; the control fills them but never
+    ''' uses the item as an editor.</summary>
     Public Class RepositoryItemLookUpEdit
         Inherits RepositoryItem
 
@@ -118,16 +119,6 @@ Namespace DevExpress.XtraEditors.Repository
         Public ReadOnly Property Columns As New List(Of LookUpColumnInfo)
         Public Property ValueMember As String
         Public Property DisplayMember As String
-
-        Friend Overrides Function CreateEditor(value As Object) As Control
-            Dim combo As New ComboBox() With {.DropDownStyle = ComboBoxStyle.DropDownList, .DisplayMember = DisplayMember, .ValueMember = ValueMember, .DataSource = DataSource}
-            If value IsNot Nothing Then combo.SelectedValue = value
-            Return combo
-        End Function
-
-        Friend Overrides Function GetEditValue(editor As Control) As Object
-            Return DirectCast(editor, ComboBox).SelectedValue
-        End Function
     End Class
 
 End Namespace

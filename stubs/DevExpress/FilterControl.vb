@@ -1,7 +1,8 @@
 ' Stand-in for DevExpress.XtraEditors.FilterControl (with FilterChangedEventArgs and
 ' FilterChangedAction): a plain WinForms control that draws the filter tree as lines of text,
-' opens the property, clause and group menus and a value editor on a click, and applies what the
-' user picks. Written from the callers in src/EvvaLinXpress/Control, not from the real library.
+' opens the group menu and a value editor on a click (the control opens its own property and
+' clause menus), and applies what the user picks. Written from the callers in
+' src/EvvaLinXpress/Control, not from the real library.
 Imports DevExpress.Data.Filtering
 Imports DevExpress.Data.Filtering.Helpers
 Imports DevExpress.LookAndFeel
@@ -206,22 +207,6 @@ Namespace DevExpress.XtraEditors
             Dim menu As New DXPopupMenu()
             Dim menuType As FilterControlMenuType
             Select Case type
-                Case ElementType.Property, ElementType.FieldName
-                    If Not TypeOf node Is ClauseNode Then Return
-                    For Each column In FilterColumns
-                        menu.Items.Add(New DXMenuItem(column.ColumnCaption, AddressOf OnPropertyClick) With {.Tag = column})
-                    Next
-                    menuType = FilterControlMenuType.Property
-                Case ElementType.Operation
-                    Dim clause = TryCast(node, ClauseNode)
-                    If clause Is Nothing Then Return
-                    Dim prop = _model.FilterProperties.GetProperty(clause.FirstOperand)
-                    For Each operation As ClauseType In [Enum].GetValues(GetType(ClauseType))
-                        If _model.IsValidClause(prop, operation) Then
-                            menu.Items.Add(New DXMenuItem(_model.GetMenuStringByType(operation), AddressOf OnClauseClick) With {.Tag = operation})
-                        End If
-                    Next
-                    menuType = FilterControlMenuType.Clause
                 Case ElementType.Group
                     For Each groupType As GroupType In [Enum].GetValues(GetType(GroupType))
                         menu.Items.Add(New DXMenuItem(_model.GetMenuStringByType(groupType), AddressOf OnGroupClick) With {.Tag = groupType})
