@@ -641,14 +641,14 @@ Public Class MetricsEngine
 
         For Each emp As EffectiveMetricPolicy In effectiveMetricPolicyList
             Try
-            template = GetMetricTemplate(emp.TemplateGuid)
-            If template IsNot Nothing Then
-                store = GetNetworkDataStore(deviceId, emp.TemplateGuid)
-                template.ConvertCollectedDataToRecords(emp.TargetKey, allGatherResults, store)
-                EngineHost.SaveNetworkDeviceCollectedData(deviceId, emp, store, template)
+                template = GetMetricTemplate(emp.TemplateGuid)
+                If template IsNot Nothing Then
+                    store = GetNetworkDataStore(deviceId, emp.TemplateGuid)
+                    template.ConvertCollectedDataToRecords(emp.TargetKey, allGatherResults, store)
+                    EngineHost.SaveNetworkDeviceCollectedData(deviceId, emp, store, template)
 
-                template.UpdateMetricObjectModelValues(emp.TargetKey, emp.ConfigurationMetdata, store)
-            End If
+                    template.UpdateMetricObjectModelValues(emp.TargetKey, emp.ConfigurationMetdata, store)
+                End If
             Catch ex As Exception
                 SafeLogDebugMessage($"Metric Engine Error Processing Post Collection: {ex.Message}")
             End Try

@@ -53,6 +53,7 @@ Namespace Metrics
 
             Dim keys = template.GetAvailableCharts(store, True).Select(Function(c) c.ChartKey).ToList()
             Assert.Equal({"PingHistory:lo", "ConnectivityHistory:lo", "PingHistory:down", "ConnectivityHistory:down"}, keys)
+            Assert.Empty(template.GetAvailableCharts(Nothing, True))
             Dim chart = template.GetChartInformation("ConnectivityHistory:lo", store, Date.Now.AddHours(-1), Date.Now.AddHours(1))
             Assert.Equal(75.0, chart.DataSeries.Single().Points.Single().Value)
             Assert.Empty(template.GetChartInformation("PingHistory:lo", store, Date.Now.AddHours(1), Date.Now.AddHours(2)).DataSeries(0).Points)

@@ -268,24 +268,26 @@ Namespace Common.Metrics.Templates.ComputerTemplates
         Public Function GetAvailableCharts(ByVal dataStore As Interfaces.Consumers.Metrics.IMetricDataStore, ByVal includeSpecficCharts As Boolean) As List(Of Interfaces.Consumers.Metrics.IMetricAvailableChart) Implements Interfaces.Consumers.Metrics.IMetricTemplate.GetAvailableCharts
             Dim returnCharts As List(Of Interfaces.Consumers.Metrics.IMetricAvailableChart) = New List(Of Interfaces.Consumers.Metrics.IMetricAvailableChart)
             ' One pair of charts per pinged target; the key after the colon selects its records.
-            For Each record As Interfaces.Consumers.Metrics.IMetricVirtualRecord In dataStore.GetMostRecentVirtualRecords()
-            returnCharts.AddRange({
-                New Interfaces.Classes.Metrics.MetricAvailableChart With {
-                    .ChartCategory = CHART_CATEGORY_PING,
-                    .ChartName = "Ping History",
-                    .IsDefault = True,
-                    .ChartGroupName = CHART_CATEGORY_PING,
-                    .ChartKey = CHART_KEY_PING_HISTORY & ":" & record.RecordKey
-                    },
-                New Interfaces.Classes.Metrics.MetricAvailableChart With {
-                    .ChartCategory = CHART_CATEGORY_PING,
-                    .ChartName = "Connectivity History",
-                    .IsDefault = True,
-                    .ChartGroupName = CHART_CATEGORY_PING,
-                    .ChartKey = CHART_KEY_CONNECTIVITY_HISTORY & ":" & record.RecordKey
-                    }
-            })
-            Next
+            If dataStore IsNot Nothing Then
+                For Each record As Interfaces.Consumers.Metrics.IMetricVirtualRecord In dataStore.GetMostRecentVirtualRecords()
+                    returnCharts.AddRange({
+                        New Interfaces.Classes.Metrics.MetricAvailableChart With {
+                            .ChartCategory = CHART_CATEGORY_PING,
+                            .ChartName = "Ping History",
+                            .IsDefault = True,
+                            .ChartGroupName = CHART_CATEGORY_PING,
+                            .ChartKey = CHART_KEY_PING_HISTORY & ":" & record.RecordKey
+                            },
+                        New Interfaces.Classes.Metrics.MetricAvailableChart With {
+                            .ChartCategory = CHART_CATEGORY_PING,
+                            .ChartName = "Connectivity History",
+                            .IsDefault = True,
+                            .ChartGroupName = CHART_CATEGORY_PING,
+                            .ChartKey = CHART_KEY_CONNECTIVITY_HISTORY & ":" & record.RecordKey
+                            }
+                    })
+                Next
+            End If
             Return returnCharts
         End Function
 
