@@ -68,7 +68,7 @@ Namespace EvvaLinXpress.Control
                             If pv IsNot Nothing Then
                                 propertyvalue = String.Format(",'{0}','{1}'", pv.Key.Replace("'", "''"), pv.Value.Replace("'", "''"))
                             Else
-                                propertyvalue = String.Format(",'{0}'", CType(icn.AdditionalOperands(0), OperandValue).Value.ToString)
+                                propertyvalue = String.Format(",'{0}'", CType(icn.AdditionalOperands(0), OperandValue).Value.ToString.Replace("'", "''"))
                             End If
                         End If
                         Return CriteriaOperator.Parse(String.Format("{0}({1}{2})", methodname, propertyname, propertyvalue))
@@ -81,7 +81,7 @@ Namespace EvvaLinXpress.Control
                             If pv IsNot Nothing Then
                                 propertyvalue = String.Format(",'{0}', '{1}'", pv.Key.Replace("'", "''"), pv.Value.Replace("'", "''"))
                             Else
-                                propertyvalue = String.Format(",'{0}'", CType(icn.AdditionalOperands(0), OperandValue).Value.ToString)
+                                propertyvalue = String.Format(",'{0}'", CType(icn.AdditionalOperands(0), OperandValue).Value.ToString.Replace("'", "''"))
                             End If
                         End If
                         Return CriteriaOperator.Parse(String.Format("{0}({1}{2})", methodname, propertyname, propertyvalue))

@@ -67,6 +67,23 @@ Namespace SearchControlTests
         End Sub
 
         <Fact>
+        Public Sub HasRole_ATypedRoleNameWithAQuote_KeepsItsClause()
+            Dim m = Marker(), c As SearchControl = Nothing
+            Dim root = OpenOn(m, c)
+            Dim clause = Ui.AddCondition(c, root)
+            Ui.PickProperty(c, clause, "Computer.EvvaLin.Roles")
+            Ui.PickOperation(c, clause, Comparer.HasRole)
+            ' Typed into the value editor, as when the role list is not to be had.
+            Ui.EnterValue(clause, m & "'s")
+            Assert.Contains($"<lmo>HasRole</lmo><dv>{m}'s</dv>", c.GetXML())
+            Assert.Contains("IFNULL(crd1.RoleDefinitionId,0) >0", c.GetSQL())
+            Ui.PickOperation(c, clause, Comparer.NotHasRole)
+            Assert.Contains($"<lmo>NotHasRole</lmo><dv>{m}'s</dv>", c.GetXML())
+            Assert.Contains("IFNULL(crd1.RoleDefinitionId,0) =0", c.GetSQL())
+            Ui.Close(c)
+        End Sub
+
+        <Fact>
         Public Sub CollectionMatches_ListsTheCatalogsCollections_AndOffersOnlyThatCollectionsFields()
             Dim m = Marker(), c As SearchControl = Nothing
             Dim ntfs = Ui.NewComputer(m & "n", "Windows 10")
