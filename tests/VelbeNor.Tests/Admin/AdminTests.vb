@@ -104,7 +104,7 @@ Namespace Admin
             repository.AssignUserClassPluginPermmission(New Dictionary(Of Integer, IManagedUserClass) From {{classId, userClass}})
             Assert.Equal(5L, userClass.UserClassPluginPermission(enabled))
             Assert.False(userClass.UserClassPluginPermission.ContainsKey(other))
-            repository.AssignUserClassPluginPermmission(New Dictionary(Of Integer, IManagedUserClass))
+            Assert.Null(Record.Exception(Sub() repository.AssignUserClassPluginPermmission(New Dictionary(Of Integer, IManagedUserClass))))
 
             Dim pm As New PermissionsManager(userId, repository)
             Assert.True(pm.PluginAccess(enabled))

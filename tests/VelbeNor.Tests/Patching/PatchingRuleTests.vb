@@ -39,15 +39,16 @@ Namespace Patching
 
         <Theory>
         <InlineData(Basics.AdvancedInstructionTypes.RunBatchFile, "Result of Batch File: hello")>
-        <InlineData(Basics.AdvancedInstructionTypes.RunPowershell, "Result of Powershell File: Error: script type PowerShell ")>
-        <InlineData(Basics.AdvancedInstructionTypes.RunPowershellBypass, "Result of Powershell Bypass File: Error: script type PowerShellBypass ")>
-        <InlineData(Basics.AdvancedInstructionTypes.RunVBScript, "Result of VB Script File: Error: script type VisualBasic ")>
+        <InlineData(Basics.AdvancedInstructionTypes.RunPowershell, "Result of Powershell File: Error: script type PowerShell cannot run on this machine")>
+        <InlineData(Basics.AdvancedInstructionTypes.RunPowershellBypass, "Result of Powershell Bypass File: Error: script type PowerShellBypass cannot run on this machine")>
+        <InlineData(Basics.AdvancedInstructionTypes.RunVBScript, "Result of VB Script File: Error: script type VisualBasic cannot run on this machine")>
         <InlineData(Basics.AdvancedInstructionTypes.RunRemoteAgentScript, "")>
         Public Sub Instruction_EachTypeGoesToItsScriptRunner(type As Basics.AdvancedInstructionTypes, expected As String)
             Dim instruction As New Basics.AdvancedInstruction With {.InstructionType = type, .InstructionSupport = "echo hello"}
             Dim log As New Text.StringBuilder()
             Assert.True(RunAdvancedInstruction(instruction, New PatchingHost(), Nothing, log, Nothing))
-            Assert.StartsWith(expected, log.ToString())
+            ' The remote-agent branch runs nothing and writes nothing.
+            Assert.Equal(expected, log.ToString().TrimEnd())
         End Sub
 
         <Fact>

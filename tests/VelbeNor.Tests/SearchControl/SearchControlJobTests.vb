@@ -110,6 +110,13 @@ Namespace SearchControlTests
 
         <Fact>
         Public Sub LoadXML_PutsASavedSearchBackOnScreen_ClearSearchAndUpdateTargetType()
+            ' Of two lab computers on Darwin with no drives, contact or server OS, only the one
+            ' without the Mail role meets a clause of the saved search.
+            Dim m = "lab" & Guid.NewGuid().ToString("N").Substring(0, 8), mail = "0f8fad5b-d9cb-469f-a165-70867728950e"
+            TestDatabase.Sql.ExecuteStatement($"INSERT INTO RoleDefinitions (RoleName, RoleDetectionGuid) SELECT 'Mail', '{mail}' FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM RoleDefinitions WHERE RoleDetectionGuid = '{mail}')")
+            Dim withMail = Ui.NewComputer(m & "a", "Darwin")
+            Dim without = Ui.NewComputer(m & "b", "Darwin")
+            TestDatabase.Sql.ExecuteStatement($"INSERT INTO ComputerRoleDefinitions (ComputerID, RoleDefinitionID, Type) SELECT {withMail}, RoleDefinitionID, 1 FROM RoleDefinitions WHERE RoleDetectionGuid = '{mail}'")
             Dim c = Ui.Open(Enums.AbstractSearchTargets.Computer)
             c.LoadXML(Saved)
             Assert.Equal(Saved, c.GetXML())
@@ -120,7 +127,7 @@ Namespace SearchControlTests
             c.ClearSearch()
             c.LoadXML(doc)
             Assert.Equal(Saved, c.GetXML())
-            TestDatabase.Sql.RetrieveDataSet(c.GetSQL())
+            Assert.Equal({without}, Ui.Run(c).Intersect({withMail, without}))
 
             c.UpdateTargetType(Enums.AbstractSearchTargets.Computer)
             Assert.Equal(Saved, c.GetXML())

@@ -122,11 +122,15 @@ Namespace SearchControlTests
 
         <Fact>
         Public Sub DateConditionWithoutValue_SavesNull_AndItsSqlRuns()
-            Dim c = Ui.Open(Enums.AbstractSearchTargets.Computer)
-            Dim clause = Ui.AddCondition(c, Ui.Root(c))
+            Dim m = Marker(), c As SearchControl = Nothing
+            Ui.NewComputer(m & "n", "Windows 10")
+            Dim root = OpenOn(m, c)
+            Dim clause = Ui.AddCondition(c, root)
             Ui.PickProperty(c, clause, "Computer.EvvaLin.LastContactDate")
             Assert.Contains("<lmo>Equals</lmo><dv>NULL</dv><dk>NULL</dk>", c.GetXML())
-            TestDatabase.Sql.RetrieveDataSet(c.GetSQL())
+            ' The SQL compares with DATE('NULL'), which is NULL: no computer comes back, not even one
+            ' never contacted.
+            Assert.Empty(Ui.Run(c))
             Ui.Close(c)
         End Sub
 
