@@ -7,25 +7,6 @@ Namespace Data
         Private ReadOnly ctx As ManagedSqlContext = TestDatabase.NewContext()
 
         <Fact>
-        Public Sub Update_ChangesOnlyItsOwnRow_AndCreateWritesBackTheId()
-            Dim loc1 As New ManagedLocation With {.Name = "one"}, loc2 As New ManagedLocation With {.Name = "two"}
-            ctx.Locations.Create(loc1) : ctx.Locations.Create(loc2)
-            loc1.City = "Oslo"
-            Assert.Equal(1, ctx.Locations.Update(loc1))
-            Assert.Equal("two", ctx.Locations.GetLocationById(loc2.LocationId).Name)
-
-            Dim g1 As New ManagedGroup With {.Name = "one"}, g2 As New ManagedGroup With {.Name = "two"}
-            ctx.Groups.Create(g1) : ctx.Groups.Create(g2)
-            Assert.Equal(1, ctx.Groups.Update(g1))
-            Assert.Equal("two", ctx.Groups.GetGroupById(g2.GroupId).Name)
-
-            Dim u1 As New ManagedUser With {.Name = "one" & Guid.NewGuid.ToString}, u2 As New ManagedUser With {.Name = "two" & Guid.NewGuid.ToString}
-            u1.UserID = ctx.Users.Create(u1) : u2.UserID = ctx.Users.Create(u2)
-            Assert.Equal(1, ctx.Users.Update(u1))
-            Assert.Equal(u2.Name, ctx.Users.GetUser(u2.UserID).Name)
-        End Sub
-
-        <Fact>
         Public Sub Client_KeepsItsPermissionsThroughLoadAndSave()
             Dim id = ctx.Clients.Create(New ManagedClient With {.Name = "perm"})
             TestDatabase.Sql.ExecuteStatement($"UPDATE Clients SET Permissions=42 WHERE ClientID={id}")

@@ -38,12 +38,15 @@ Namespace Data
         <Fact>
         Public Sub Locations_CrudAndByClient()
             Dim clientId = ctx.Clients.Create(New ManagedClient With {.Name = Unique("LocClient")})
+            Dim other As New ManagedLocation With {.Name = "other"}
+            ctx.Locations.Create(other)
             Dim loc As New ManagedLocation With {.ClientId = clientId, .Name = "Main office", .City = "Oslo"}
-            loc.LocationId = ctx.Locations.Create(loc)
+            ctx.Locations.Create(loc)
             Dim read = ctx.Locations.GetLocationById(loc.LocationId)
             Assert.Equal("Main office", read.Name)
             read.City = "Bergen"
-            ctx.Locations.Update(read)
+            Assert.Equal(1, ctx.Locations.Update(read))
+            Assert.Equal("other", ctx.Locations.GetLocationById(other.LocationId).Name)
             Dim byClient = ctx.Locations.GetAllClientLocations(clientId)
             Assert.Equal("Bergen", Assert.Single(byClient).City)
             Assert.Contains(ctx.Locations.GetAll(), Function(l) l.LocationId = loc.LocationId)
@@ -123,11 +126,14 @@ Namespace Data
 
         <Fact>
         Public Sub GroupsUsersUserClassesAndPermissions()
+            Dim otherGroup As New ManagedGroup With {.Name = "other"}
+            ctx.Groups.Create(otherGroup)
             Dim group As New ManagedGroup With {.Name = "Servers", .FullName = "Servers", .Priority = 5}
-            group.GroupId = ctx.Groups.Create(group)
+            ctx.Groups.Create(group)
             Assert.Equal(5, ctx.Groups.GetGroupById(group.GroupId).Priority)
             group.Name = "Renamed"
-            ctx.Groups.Update(group)
+            Assert.Equal(1, ctx.Groups.Update(group))
+            Assert.Equal("other", ctx.Groups.GetGroupById(otherGroup.GroupId).Name)
             Assert.Contains(ctx.Groups.GetAll(), Function(g) g.GroupId = group.GroupId AndAlso g.Name = "Renamed")
 
             Dim userClass As New ManagedUserClass With {.UserClassName = "Techs", .UserClassPermission = BigInteger.Pow(2, 64) + 5}
@@ -137,6 +143,11 @@ Namespace Data
             Dim user As New ManagedUser With {.Name = Unique("user"), .Email = "u@example.com", .UserClasses = New List(Of Integer) From {userClass.UserClassID},
                 .Groups = New List(Of Integer) From {group.GroupId}, .Manager = True, .LastDate = #2020-01-01#}
             user.UserID = ctx.Users.Create(user)
+            Dim otherUser As New ManagedUser With {.Name = Unique("other")}
+            otherUser.UserID = ctx.Users.Create(otherUser)
+            user.Email = "v@example.com"
+            Assert.Equal(1, ctx.Users.Update(user))
+            Assert.Equal(otherUser.Name, ctx.Users.GetUser(otherUser.UserID).Name)
             Assert.Equal(user.UserID, ctx.Users.GetUser(user.Name).UserID)
             Assert.True(ctx.Users.GetUser(user.UserID).Manager)
             Assert.Equal({group.GroupId}, ctx.Users.GetUser(user.UserID).Groups)

@@ -88,6 +88,7 @@ Namespace Metrics
             Dim store = Collect(template, data, "1.1", "1.2", "1.3")
             Assert.Equal({80, 24, 50}, {"1.1", "1.2", "1.3"}.Select(Function(k) Om(store, $"SupplyLevel.{k}.Percent")))
             Assert.Equal({24, "Cyan Toner", 3, True}, {"LowestPercent", "LowestPercentName", "ResourceCount", "HasColor"}.Select(Function(n) Om(store, "SupplyLevel." & n)))
+            Assert.Equal({"CurrentLevels", "UnitHistory:1.1", "UnitHistory:1.2", "UnitHistory:1.3"}, template.GetAvailableCharts(store, True).Select(Function(c) c.ChartKey))
             Dim chart = template.GetChartInformation("CurrentLevels", store, Date.MinValue, Date.MaxValue)
             Assert.Equal({Drawing.Color.Green, Drawing.Color.Red, Drawing.Color.Yellow}, chart.DataSeries.Single().Points.Select(Function(p) p.Color))
         End Sub

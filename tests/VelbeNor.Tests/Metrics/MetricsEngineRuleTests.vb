@@ -41,16 +41,6 @@ Namespace Metrics
         End Sub
 
         <Fact>
-        Public Sub DuplicatePoliciesMergeAtTheShorterIntervalAndUnknownTemplatesAreSkipped()
-            Dim host As New MetricsEngineHost
-            Dim unknown = PingPolicy("x", 60)
-            unknown.TemplateGuid = Guid.NewGuid()
-            Dim engine = PingOnlyEngine(host, PingPolicy("lo", 300), PingPolicy("lo", 60), unknown)
-            engine.CalculateComputerMetricPolicies()
-            Assert.Equal(60, engine.GetComputerEffectiveMetricClone().Single().SampleIntervalInSeconds)
-        End Sub
-
-        <Fact>
         Public Sub PassesCollectOnlyDueAndSynchronizedPolicies()
             Dim host As New MetricsEngineHost
             Dim aligned = PingPolicy("aligned", 3600)
@@ -73,16 +63,6 @@ Namespace Metrics
             host.Snmp.SetValue(UpsId, ".1.3.6.1.2.1.33.1.2.1.0", "n/a")
             engine.DoMetricEngineProcessing()
             Assert.Equal("ups-01", Om(engine.GetNetworkDataStore(UpsId, New Common.Metrics.Templates.StandardSNMP.SystemInformation().TemplateGuid), "SystemInformation.Name"))
-        End Sub
-
-        <Fact>
-        Public Sub PrinterWithoutSupplyRowsGetsNoEffectivePolicy()
-            Dim host As New MetricsEngineHost
-            Dim engine = NewEngine(host)
-            host.NetworkDevicePolicies.Add(Policy(New Common.Metrics.Templates.StandardSNMP.StandardPrinterInkLevels, 5, 99))
-            engine.CalculateNetworkDeviceEffectiveMetrics()
-            Assert.DoesNotContain(engine.GetNetworkDeviceEffectiveMetricClone(), Function(e) e.TargetId = 99)
-            Assert.Equal(2, engine.GetNetworkDeviceEffectiveMetricClone().Where(Function(e) e.TargetId = PrinterId).Count())
         End Sub
     End Class
 

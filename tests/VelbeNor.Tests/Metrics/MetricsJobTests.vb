@@ -51,28 +51,22 @@ Namespace Metrics
     Public Class MetricsJobTests
 
         <Fact>
-        Public Sub InitializeRegistersTheSixTemplatesForTheQueries()
-            Dim engine As New MetricsEngine
-            engine.InitializeMetricsEngine()
-            Dim names = {New PingMetricTemplate, New DriveMetricTemplate, New StandardPrinterInkLevels, New ProcessMetricTemplate,
-                         New SystemInformation, New StandardUpsInformationTemplate}.
-                Select(Function(t) engine.GetMetricTemplate(t.TemplateGuid).StorageTableName)
-            Assert.Equal({"Ping", "Drive", "SupplyLevels", "Process", "SystemInformation", "UPSInformation"}, names)
-            Dim printer = engine.GetMetricTemplate(StandardPrinterInkLevels.MyGuid)
-            Assert.Equal("CurrentLevels", printer.GetAvailableCharts(engine.GetNetworkDataStore(PrinterId, printer.TemplateGuid), True).Single().ChartKey)
-            Assert.Equal(13, engine.GetMetricTemplate(New StandardUpsInformationTemplate().TemplateGuid).GetCustomVirtualValues().Count)
-            Assert.Null(engine.GetMetricTemplate(Guid.NewGuid()))
-        End Sub
-
-        <Fact>
         Public Sub PolicySyncRegistersEffectivePoliciesPerTargetKey()
             Dim host As New MetricsEngineHost
             Dim engine = NewEngine(host)
+            ' A second policy for a target merges at the shorter interval; one of an unknown template
+            ' and a printer without supply rows get no effective policy.
+            host.ComputerPolicies.Add(Policy(New PingMetricTemplate, 1, ComputerId, "lo", "{""Remote Address"": ""127.0.0.1""}", 60))
+            Dim unknown = Policy(New PingMetricTemplate, 1, ComputerId, "x")
+            unknown.TemplateGuid = Guid.NewGuid()
+            host.ComputerPolicies.Add(unknown)
+            host.NetworkDevicePolicies.Add(Policy(New StandardPrinterInkLevels, 5, 99))
             engine.CalculateComputerMetricPolicies()
             engine.CalculateNetworkDeviceEffectiveMetrics()
 
             Dim computerKeys = engine.GetComputerEffectiveMetricClone().Select(Function(e) e.TargetKey).ToList()
-            Assert.Contains("lo", computerKeys)
+            Assert.Equal(60, engine.GetComputerEffectiveMetricClone().Single(Function(e) e.TargetKey = "lo").SampleIntervalInSeconds)
+            Assert.DoesNotContain("x", computerKeys)
             Assert.Contains("sleep", computerKeys)
             Assert.Contains("/", computerKeys)
             Assert.Equal({"7:1.1", "7:1.2", "8:0", "8:0"}, engine.GetNetworkDeviceEffectiveMetricClone().Select(Function(e) e.TargetId & ":" & e.TargetKey))

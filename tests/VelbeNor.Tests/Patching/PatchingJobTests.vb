@@ -135,17 +135,6 @@ Namespace Patching
         End Sub
 
         <Fact>
-        Public Sub OperatingSystemCheck_UsesTheHostsSystem()
-            Dim host As New PatchingHost With {.BitSize = 64, .IsServer = False, .OperatingSystemVersion = New Version(10, 0, 19045)}
-            Dim sd = NewDefinition("/bin/true", "")
-            sd.ApplicableOperatingSystemBits = SoftwareDefinition.FLAG_OS_BIT_SIZE_64
-            sd.ApplicableOperatingSystemClasses = SoftwareDefinition.FLAG_OS_CLASS_TEN
-            Dim log As New Text.StringBuilder()
-            Assert.True(ValidateApplicableOperatingSystems(sd, host, log))
-            Assert.Contains("Success: All Operating System Requirements have been met.", log.ToString())
-        End Sub
-
-        <Fact>
         Public Sub RunStep_DownloadsRunsAndConfirmsTheInstall()
             Using f As New InstallFixture()
                 Dim log As New Text.StringBuilder()

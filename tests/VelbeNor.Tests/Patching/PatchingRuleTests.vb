@@ -17,9 +17,11 @@ Namespace Patching
         Public Sub OsCheck_EachVersionLandsInItsOwnClass(version As String, classFlag As Integer)
             Dim host As New PatchingHost With {.BitSize = 32, .OperatingSystemVersion = New Version(version)}
             Dim sd As New SoftwareDefinition With {.ApplicableOperatingSystemClasses = classFlag}
-            Assert.True(ValidateApplicableOperatingSystems(sd, host, New Text.StringBuilder()))
-            sd.ApplicableOperatingSystemClasses = &H3F And Not classFlag
             Dim log As New Text.StringBuilder()
+            Assert.True(ValidateApplicableOperatingSystems(sd, host, log))
+            Assert.EndsWith("Success: All Operating System Requirements have been met." & Environment.NewLine, log.ToString())
+            sd.ApplicableOperatingSystemClasses = &H3F And Not classFlag
+            log.Clear()
             Assert.False(ValidateApplicableOperatingSystems(sd, host, log))
             Assert.Contains("Failure:", log.ToString())
         End Sub
