@@ -80,8 +80,15 @@ Public Class AlertTemplateFactory
         Dim templates = _cache
 
         If templates Is Nothing OrElse refreshCache Then
-            templates = _repo.GetAlertTemplates()
-            _cache = templates
+            Dim loaded = _repo.GetAlertTemplates()
+            If loaded IsNot Nothing Then
+                templates = loaded
+                _cache = loaded
+            End If
+        End If
+
+        If templates Is Nothing Then
+            Return Nothing
         End If
 
         If templates.ContainsKey(AlertActionID) = False Then
@@ -132,9 +139,9 @@ Friend Class AlertTemplateRepo
     End Sub
 
     ''' <summary>
-    ''' Never returns Nothing. An empty result or a database error gives an empty or partly filled
-    ''' read-only dictionary. Only DatabaseAccessException is caught; any other exception
-    ''' propagates.
+    ''' Returns Nothing after a database error, so that the caller does not keep an empty result.
+    ''' An empty result gives an empty read-only dictionary. Only DatabaseAccessException is
+    ''' caught; any other exception propagates.
     ''' </summary>
     Public Function GetAlertTemplates() As IReadOnlyDictionary(Of Integer, IAlertTemplate) Implements IAlertTemplateRepo.GetAlertTemplates
         Dim templates As IDictionary(Of Int32, IAlertTemplate) = New Dictionary(Of Int32, IAlertTemplate)
@@ -168,6 +175,7 @@ Friend Class AlertTemplateRepo
             End Using
         Catch sqle As EvvaLin.Interfaces.DatabaseAccessException
             LogException(sqle, "Error retrieving alert templates")
+            Return Nothing
         End Try
 
         Return New ReadOnlyDictionary(Of Int32, IAlertTemplate)(templates)

@@ -225,6 +225,11 @@ Namespace Admin
             Assert.Equal("low space", template.Comment)
             Assert.Equal(guid, template.Guid)
             Assert.Null(factory.GetAlertTemplateByID(-1))
+            ' A refresh that fails keeps the templates read before.
+            Dim refused As New EvvaLinConnectionSettings With {.ServerName = TestDatabase.Settings.ServerName, .Port = TestDatabase.Settings.Port,
+                .Database = TestDatabase.Settings.Database, .Username = "no_such_user", .Password = "wrong"}
+            Assert.Equal("Disk", New AlertTemplateFactory(TestDatabase.Factory, refused, New ListLogger).GetAlertTemplateByID(id, True).Name)
+            Assert.Equal("Disk", factory.GetAlertTemplateByID(id).Name)
 
             Assert.Equal(ManagedEnums.AlertSeverityProper.Error, GetAlertSeverityProper(ManagedEnums.AlertSeverity.Error))
             Assert.Equal(ManagedEnums.AlertSeverity.Error2, GetAlertSeverity(GetAlertSeverityProper(ManagedEnums.AlertSeverity.Error)))
