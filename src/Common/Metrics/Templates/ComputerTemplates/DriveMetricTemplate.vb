@@ -318,13 +318,13 @@ Namespace Common.Metrics.Templates.ComputerTemplates
                 spaceUsed = Convert.ToUInt64(resultRecord.DataValues(COLUMN_NAME_SPACE_USED))
                 dataStore.UpdateObjectModelValue(New MetricObjectModelValue With {
                                                     .ObjectModelKey = String.Format("{0}.{1}.DriveSize", METRIC_TABLE_NAME, resultRecord.RecordKey),
-                                                    .ValueType = IMetricObjectModelValue.ValueTypes.Integer32,
+                                                    .ValueType = IMetricObjectModelValue.ValueTypes.Long,
                                                     .Value = driveSize
                                                 })
 
                 dataStore.UpdateObjectModelValue(New MetricObjectModelValue With {
                                                     .ObjectModelKey = String.Format("{0}.{1}.SpaceUsed", METRIC_TABLE_NAME, resultRecord.RecordKey),
-                                                    .ValueType = IMetricObjectModelValue.ValueTypes.Integer32,
+                                                    .ValueType = IMetricObjectModelValue.ValueTypes.Long,
                                                     .Value = spaceUsed
                                                 })
 
@@ -332,7 +332,7 @@ Namespace Common.Metrics.Templates.ComputerTemplates
                 ' above capacity throws instead of going negative.
                 dataStore.UpdateObjectModelValue(New MetricObjectModelValue With {
                                                    .ObjectModelKey = String.Format("{0}.{1}.SpaceFree", METRIC_TABLE_NAME, resultRecord.RecordKey),
-                                                   .ValueType = IMetricObjectModelValue.ValueTypes.Integer32,
+                                                   .ValueType = IMetricObjectModelValue.ValueTypes.Long,
                                                    .Value = driveSize - spaceUsed
                                                })
 
