@@ -458,7 +458,7 @@ Namespace Common.Metrics.Templates.ComputerTemplates
                                                  .Value = vr.DataValues(COLUMN_NAME_PID)})
 
                     dataStore.UpdateObjectModelValue(New MetricObjectModelValue() With {.ObjectModelKey = String.Format("{0}.{1}.IsProcessSuspended", METRIC_SHORT_NAME, vr.RecordKey),
-                                                 .ValueType = IMetricObjectModelValue.ValueTypes.Long,
+                                                 .ValueType = IMetricObjectModelValue.ValueTypes.String,
                                                  .Value = vr.DataValues(COLUMN_NAME_IS_PROCESS_SUS)})
 
                     dataStore.UpdateObjectModelValue(New MetricObjectModelValue() With {.ObjectModelKey = String.Format("{0}.{1}.User", METRIC_SHORT_NAME, vr.RecordKey),
@@ -510,15 +510,15 @@ Namespace Common.Metrics.Templates.ComputerTemplates
                                                  .Value = vr.DataValues(COLUMN_NAME_PEAK_WORKING_SET_64)})
 
                     dataStore.UpdateObjectModelValue(New MetricObjectModelValue() With {.ObjectModelKey = String.Format("{0}.{1}.PrivateMemorySize", METRIC_SHORT_NAME, vr.RecordKey),
-                                                 .ValueType = IMetricObjectModelValue.ValueTypes.Int,
+                                                 .ValueType = IMetricObjectModelValue.ValueTypes.Long,
                                                  .Value = vr.DataValues(COLUMN_NAME_PRIVATE_MEM_SIZE_64)})
 
                     dataStore.UpdateObjectModelValue(New MetricObjectModelValue() With {.ObjectModelKey = String.Format("{0}.{1}.VirtualMemoryUsage", METRIC_SHORT_NAME, vr.RecordKey),
-                                                 .ValueType = IMetricObjectModelValue.ValueTypes.Int,
+                                                 .ValueType = IMetricObjectModelValue.ValueTypes.Long,
                                                  .Value = vr.DataValues(COLUMN_NAME_VIRT_MEM_USAGE_64)})
 
                     dataStore.UpdateObjectModelValue(New MetricObjectModelValue() With {.ObjectModelKey = String.Format("{0}.{1}.PeakVirtualMemoryUsage", METRIC_SHORT_NAME, vr.RecordKey),
-                                                 .ValueType = IMetricObjectModelValue.ValueTypes.Int,
+                                                 .ValueType = IMetricObjectModelValue.ValueTypes.Long,
                                                  .Value = vr.DataValues(COLUMN_NAME_PEAK_VIRT_MEM_USAGE_64)})
                 Next
             End If
