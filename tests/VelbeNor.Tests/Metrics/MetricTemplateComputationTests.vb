@@ -91,6 +91,8 @@ Namespace Metrics
             Assert.Equal({"CurrentLevels", "UnitHistory:1.1", "UnitHistory:1.2", "UnitHistory:1.3"}, template.GetAvailableCharts(store, True).Select(Function(c) c.ChartKey))
             Dim chart = template.GetChartInformation("CurrentLevels", store, Date.MinValue, Date.MaxValue)
             Assert.Equal({Drawing.Color.Green, Drawing.Color.Red, Drawing.Color.Yellow}, chart.DataSeries.Single().Points.Select(Function(p) p.Color))
+            ' "Some remaining" (-3) of a known capacity is an approximate half, not a negative percentage.
+            Assert.Equal(50, Om(Collect(template, Snmp(T & ".6.1.1", "Black Toner", T & ".8.1.1", 100, T & ".9.1.1", -3), "1.1"), "SupplyLevel.1.1.Percent"))
         End Sub
 
         <Fact>

@@ -494,7 +494,7 @@ Public Class StandardPrinterInkLevels
 
 #Region " Helpers "
     ''' <summary>
-    ''' UnitPercent is 0 unless capacity is known or approximated. AdditionalText shows either
+    ''' UnitPercent is 0 unless level and capacity are known or approximated. AdditionalText shows either
     ''' "level / capacity" or the reason the amount is unknown.
     ''' </summary>
     Private Class SupplyPercentageInfo
@@ -556,20 +556,20 @@ Public Class StandardPrinterInkLevels
 
     ''' <summary>
     ''' Integer division truncates toward zero, so level 37 of capacity 150 gives 3700 \ 150 = 24. A
-    ''' capacity of -2 paired with a level of -3 is shown as 50 % "Approximate Amount". Any other
-    ''' non-positive capacity, including the -1 stored when the OID was absent, gives 0 % "Unknown
-    ''' Amount".
+    ''' level of -3 paired with a capacity of -2 or a positive capacity is shown as 50 % "Approximate
+    ''' Amount". Any other negative level, or any other non-positive capacity, including the -1 stored
+    ''' when the OID was absent, gives 0 % "Unknown Amount".
     ''' </summary>
     Private Function CalculateSupplyPercentage(unitLevel As Integer, maxCapacity As Integer) As SupplyPercentageInfo
         Dim ToReturn As New SupplyPercentageInfo
         ToReturn.UnitPercent = 0
         ToReturn.AdditionalText = "Unknown Amount"
-        If (maxCapacity > 0) Then
+        If (maxCapacity > 0 AndAlso unitLevel >= 0) Then
             ' 100 * unitLevel is Integer arithmetic, so a level above 21,474,836 raises
             ' OverflowException rather than wrapping.
             ToReturn.UnitPercent = (100 * unitLevel) \ maxCapacity
             ToReturn.AdditionalText = $"{unitLevel} / {maxCapacity}"
-        ElseIf (maxCapacity = -2 AndAlso unitLevel = -3) Then
+        ElseIf ((maxCapacity = -2 OrElse maxCapacity > 0) AndAlso unitLevel = -3) Then
             ToReturn.UnitPercent = 50
             ToReturn.AdditionalText = "Approximate Amount"
         End If
