@@ -213,9 +213,9 @@ Public Class ManagedComputerDriveInformation
             End If
             Dim total As Integer = 0
             For Each drive In Drives
-                ' Only drives flagged Missing are considered here. A present drive with a CDFS
-                ' or DVDFS file system is not counted.
-                If (drive.Missing) Then
+                ' Only drives that are not flagged Missing are considered here, as in the
+                ' other figures except MissingCount.
+                If Not drive.Missing Then
                     ' The file-system match is an exact string comparison against the two
                     ' names shown.
                     If ((drive.FileSystem = "CDFS") OrElse (drive.FileSystem = "DVDFS")) Then

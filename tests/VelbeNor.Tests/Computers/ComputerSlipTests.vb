@@ -75,8 +75,10 @@ Namespace Computers
             Assert.False(New ManagedComputer With {.Flags = 1024}.IsProbe)
 
             c.DriveInformation.Drives = {New ManagedComputerDrive With {.Letter = "C:", .Size = 100, .Internal = True, .SSD = True},
-                                         New ManagedComputerDrive With {.Letter = "D:", .Size = 50, .Internal = True}}
+                                         New ManagedComputerDrive With {.Letter = "D:", .Size = 50, .Internal = True},
+                                         New ManagedComputerDrive With {.Letter = "E:", .FileSystem = "CDFS"}}
             Assert.Equal(100L, c.DriveInformation.SystemSize)
+            Assert.Equal(1, c.DriveInformation.OpticalCount)
             Assert.Equal(50L, c.DriveInformation.DataSize)
             Assert.True(c.DriveInformation.IsSystemDriveSSD)
 
