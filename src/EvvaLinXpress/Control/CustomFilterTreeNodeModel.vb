@@ -43,7 +43,7 @@ Namespace EvvaLinXpress.Control
         Public Overloads Property FilterCriteria() As CriteriaOperator
             Get
                 If RootNode Is Nothing Then
-                    Throw New Exception
+                    Throw New System.InvalidOperationException
                 End If
                 Return ToCriteria(RootNode)
             End Get
