@@ -182,13 +182,13 @@ Namespace EvvaLinXpress.Control
     End Sub
 
     ''' <summary>
-    ''' Operand count for a custom operator reached through a field change: none for IsTrue, one for
-    ''' every other value.
+    ''' Operand count for a custom operator reached through a field change: none for IsTrue and
+    ''' IsAssigned, one for every other value.
     ''' </summary>
     Private Sub CustomValidateAdditionalOperands()
 
       Select Case CInt(Me.Operation)
-        Case ClauseTypeEnumHelper.IsTrue
+        Case ClauseTypeEnumHelper.IsTrue, ClauseTypeEnumHelper.IsAssigned
           FilterControlHelpers.ForceAdditionalParamsCount(AdditionalOperands, 0)
         Case Else
           FilterControlHelpers.ForceAdditionalParamsCount(AdditionalOperands, 1)
@@ -227,7 +227,7 @@ Namespace EvvaLinXpress.Control
     End Function
 
     Public Shadows Function AddEditableElement(operation As ElementType, text As String) As NodeEditableElement Implements ICustomNode.AddEditableElement
-      MyBase.AddEditableElement(operation, text)
+      Return MyBase.AddEditableElement(operation, text)
     End Function
 
     ''' <summary>
