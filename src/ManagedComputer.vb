@@ -944,7 +944,7 @@ Partial Public Class ManagedComputer
             ' VirusScannerId first, so the string is only examined when a scanner is recorded.
             ' With no scanner, the result is Nothing even if a date string is stored. Non-numeric
             ' text or an out-of-range month or day throws when the Date is built.
-            If VirusScannerId > 0 AndAlso VirusDefintionFileEncodedDate.Length >= 8 Then
+            If VirusScannerId > 0 AndAlso VirusDefintionFileEncodedDate IsNot Nothing AndAlso VirusDefintionFileEncodedDate.Length >= 8 Then
                 Return New Date(
                     CInt(VirusDefintionFileEncodedDate.Substring(0, 4)),
                     CInt(VirusDefintionFileEncodedDate.Substring(4, 2)),
@@ -1063,8 +1063,8 @@ Partial Public Class ManagedComputer
     Public ReadOnly Property OSVersionNumeric As Double Implements IManagedComputer.OSVersionNumeric
         Get
             ' The two parts are joined as text and parsed back. Major 6 with minor 3 gives 6.3.
-            ' CDbl parses with the current culture.
-            Return CDbl(String.Format("{0}.{1}", OSMajorVersion, OSMinorVersion))
+            ' The text is parsed with the invariant culture.
+            Return Double.Parse(String.Format("{0}.{1}", OSMajorVersion, OSMinorVersion), System.Globalization.CultureInfo.InvariantCulture)
         End Get
     End Property
 

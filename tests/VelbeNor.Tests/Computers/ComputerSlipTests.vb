@@ -83,6 +83,15 @@ Namespace Computers
             Assert.True(c.DriveInformation.IsSystemDriveSSD)
 
             Assert.Equal("", c.GetValueFromFieldMap("Computer.Edf.any"))
+
+            ' The version number does not depend on the culture's decimal separator.
+            Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Try
+                Assert.Equal(6.3, New ManagedComputer With {.OSMajorVersion = 6, .OSMinorVersion = 3}.OSVersionNumeric)
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = culture
+            End Try
         End Sub
 
     End Class
