@@ -72,7 +72,7 @@ Public Class ManagedComputerNetworkCardInformation
    Using ncEnum = NetworkCards.GetEnumerator()
     While ncEnum.MoveNext()
      Dim thisMac As IManagedComputerNetworkCard = ncEnum.Current()
-     If Not macList.Contains(thisMac.MAC) AndAlso thisMac.MAC.Length > 0 Then
+     If Not String.IsNullOrEmpty(thisMac.MAC) AndAlso Not macList.Contains(thisMac.MAC) Then
       macList.Add(thisMac.MAC, thisMac.MAC)
      End If
     End While
