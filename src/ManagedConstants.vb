@@ -945,6 +945,7 @@ Public NotInheritable Class ManagedConstants
     ''' it keeps the same list for the life of the AppDomain.
     ''' </summary>
     Private Shared _operatingSystemList As List(Of String)
+    Private Shared ReadOnly _operatingSystemListLock As New Object()
 
     ''' <summary>
     ''' Returns the 25 labels below in the order they are added. Every call returns the same
@@ -953,34 +954,36 @@ Public NotInheritable Class ManagedConstants
     Public Shared Function GetOperatingSystems() As List(Of String)
         ' The list is built only while the field is still Nothing. Once it is set, later calls
         ' skip this block and return the list they got before.
-        If _operatingSystemList Is Nothing Then
-            _operatingSystemList = New List(Of String)()
-            _operatingSystemList.Add(LT_OS_HYPERV_SERVER_2012)
-            _operatingSystemList.Add(LT_OS_HYPERV_SERVER_2012_R2)
-            _operatingSystemList.Add(LT_OS_SERVER_2012_R2)
-            _operatingSystemList.Add(LT_OS_SERVER_2012)
-            _operatingSystemList.Add(LT_OS_WINDOWS_8_1)
-            _operatingSystemList.Add(LT_OS_WINDOWS_8_1_64BIT)
-            _operatingSystemList.Add(LT_OS_WINDOWS_8)
-            _operatingSystemList.Add(LT_OS_WINDOWS_8_64BIT)
-            _operatingSystemList.Add(LT_OS_WINDOWS_7)
-            _operatingSystemList.Add(LT_OS_WINDOWS_7_64BIT)
-            _operatingSystemList.Add(LT_OS_HYPERV_SERVER_2008)
-            _operatingSystemList.Add(LT_OS_HYPERV_SERVER_2008_R2)
-            _operatingSystemList.Add(LT_OS_HYPERV_SERVER_2008_64BIT)
-            _operatingSystemList.Add(LT_OS_HYPERV_SERVER_2008_R2_64BIT)
-            _operatingSystemList.Add(LT_OS_SERVER_2008)
-            _operatingSystemList.Add(LT_OS_SERVER_2008_R2)
-            _operatingSystemList.Add(LT_OS_SERVER_2008_64BIT)
-            _operatingSystemList.Add(LT_OS_SERVER_2008_R2_64BIT)
-            _operatingSystemList.Add(LT_OS_SERVER_2003)
-            _operatingSystemList.Add(LT_OS_SERVER_2003_64BIT)
-            _operatingSystemList.Add(LT_OS_VISTA)
-            _operatingSystemList.Add(LT_OS_VISTA_64BIT)
-            _operatingSystemList.Add(LT_OS_XP)
-            _operatingSystemList.Add(LT_OS_XP_64BIT)
-            _operatingSystemList.Add(LT_OS_NT)
-        End If
+        SyncLock _operatingSystemListLock
+            If _operatingSystemList Is Nothing Then
+                _operatingSystemList = New List(Of String)()
+                _operatingSystemList.Add(LT_OS_HYPERV_SERVER_2012)
+                _operatingSystemList.Add(LT_OS_HYPERV_SERVER_2012_R2)
+                _operatingSystemList.Add(LT_OS_SERVER_2012_R2)
+                _operatingSystemList.Add(LT_OS_SERVER_2012)
+                _operatingSystemList.Add(LT_OS_WINDOWS_8_1)
+                _operatingSystemList.Add(LT_OS_WINDOWS_8_1_64BIT)
+                _operatingSystemList.Add(LT_OS_WINDOWS_8)
+                _operatingSystemList.Add(LT_OS_WINDOWS_8_64BIT)
+                _operatingSystemList.Add(LT_OS_WINDOWS_7)
+                _operatingSystemList.Add(LT_OS_WINDOWS_7_64BIT)
+                _operatingSystemList.Add(LT_OS_HYPERV_SERVER_2008)
+                _operatingSystemList.Add(LT_OS_HYPERV_SERVER_2008_R2)
+                _operatingSystemList.Add(LT_OS_HYPERV_SERVER_2008_64BIT)
+                _operatingSystemList.Add(LT_OS_HYPERV_SERVER_2008_R2_64BIT)
+                _operatingSystemList.Add(LT_OS_SERVER_2008)
+                _operatingSystemList.Add(LT_OS_SERVER_2008_R2)
+                _operatingSystemList.Add(LT_OS_SERVER_2008_64BIT)
+                _operatingSystemList.Add(LT_OS_SERVER_2008_R2_64BIT)
+                _operatingSystemList.Add(LT_OS_SERVER_2003)
+                _operatingSystemList.Add(LT_OS_SERVER_2003_64BIT)
+                _operatingSystemList.Add(LT_OS_VISTA)
+                _operatingSystemList.Add(LT_OS_VISTA_64BIT)
+                _operatingSystemList.Add(LT_OS_XP)
+                _operatingSystemList.Add(LT_OS_XP_64BIT)
+                _operatingSystemList.Add(LT_OS_NT)
+            End If
+        End SyncLock
         Return _operatingSystemList
     End Function
 
