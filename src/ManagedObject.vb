@@ -57,6 +57,9 @@ Public Class ManagedObject
             Dim cfCall As ContextAccessFunctions = MyPropertyManager.GetCustomAttribute(Of ContextAccessFunctions)(myPi)
             If (cfCall IsNot Nothing) Then
                 If (cfCall.ContextFunctionCall <> "") Then
+                    If (dataContext Is Nothing) Then
+                        Throw New Exception(String.Format("Field map {0} - field {1} needs a data context to load", originalFieldMap, fieldName))
+                    End If
                     Dim contextMethod As Reflection.MethodInfo = dataContext.GetType.GetMethod(cfCall.Context)
                     Dim contextCall As Object = contextMethod.Invoke(dataContext, Nothing)
                     Dim functionMethod As Reflection.MethodInfo = contextCall.GetType.GetMethod(cfCall.ContextFunctionCall)
@@ -217,8 +220,8 @@ Public Class ManagedObject
             Return GetFieldMapInformationFromProperty(myPi, dataContext, originalObject)
         Else
             Dim returnValue As Object = myPi.GetValue(Me)
-            ' Intermediate lazy loading here always calls the function with no arguments, whatever
-            ' MyContextCallData says, and the loaded value is not stored back on this object.
+            ' Intermediate lazy loading here passes the argument that MyContextCallData names, as
+            ' the value walk does, and the loaded value is not stored back on this object.
             If (returnValue Is Nothing) Then
                 Dim cfCall As ContextAccessFunctions = MyPropertyManager.GetCustomAttribute(Of ContextAccessFunctions)(myPi)
                 If (cfCall IsNot Nothing) Then
@@ -226,7 +229,14 @@ Public Class ManagedObject
                         Dim contextMethod As Reflection.MethodInfo = dataContext.GetType.GetMethod(cfCall.Context)
                         Dim contextCall As Object = contextMethod.Invoke(dataContext, Nothing)
                         Dim functionMethod As Reflection.MethodInfo = contextCall.GetType.GetMethod(cfCall.ContextFunctionCall)
-                        returnValue = functionMethod.Invoke(contextCall, Nothing)
+                        Select Case cfCall.MyContextCallData
+                            Case ContextAccessFunctions.ContextCallData.NoneNeeded
+                                returnValue = functionMethod.Invoke(contextCall, Nothing)
+                            Case ContextAccessFunctions.ContextCallData.ManagedObjectId
+                                returnValue = functionMethod.Invoke(contextCall, New Object() {CType(Me, IManagedObject).MspObjectId})
+                            Case ContextAccessFunctions.ContextCallData.ManagedObjectInstance
+                                returnValue = functionMethod.Invoke(contextCall, New Object() {Me})
+                        End Select
                     End If
                 End If
             End If

@@ -50,6 +50,8 @@ Namespace Computers
 
             Assert.Equal("`Web`", c.GetValueFromFieldMap("Computer.DetectedRoleNames", ctx))
             Assert.Equal("gpu", c.GetValueFromFieldMap("Computer.VideoCardInformation.VideoCards", ctx)(0).VideoProcessor)
+            ' The metadata walk loads an unloaded list by the computer's id, as the value walk does.
+            Assert.NotNull(c.GetFieldMapInformation("Computer.Processes(1).Name", ctx))
             Assert.Equal("svc", c.GetValueFromFieldMap("Computer.Processes", ctx)(0).Name)
         End Sub
 
