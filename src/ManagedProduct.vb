@@ -131,8 +131,8 @@ Public Class ManagedProduct
             ' Routes through ProductId so that both ProductId and MspObjectId are raised on a real
             ' change.
             If ProductId = value Then Return
-            NotifyPropertyChanged("MspObjectId")
             ProductId = value
+            NotifyPropertyChanged("MspObjectId")
         End Set
     End Property
 
@@ -144,8 +144,8 @@ Public Class ManagedProduct
             ' This uses string =, unlike the ProductName setter. It compares text and treats
             ' Nothing and "" as equal, so swapping one for the other returns here unchanged.
             If ProductName = value Then Return
-            NotifyPropertyChanged("MspObjectName")
             ProductName = value
+            NotifyPropertyChanged("MspObjectName")
 
         End Set
     End Property
