@@ -317,12 +317,12 @@ Partial Public Class ManagedSqlComputerRepository
                     software.LastUpdate = Convert.ToDateTime(row.Item("Last_date"))
                     ' Size is in bytes. The / operator yields a Double, and CInt rounds half to
                     ' even: 1536 bytes is 1.5 KB and becomes 2, while 2560 bytes is 2.5 and also
-                    ' becomes 2. CInt(row("Size")) needs the byte count to fit in an Integer,
-                    ' which is at most 2,147,483,647.
-                    software.SizeKB = CInt(CInt(row("Size")) / 1024)
+                    ' becomes 2. CLng(row("Size")) reads byte counts beyond Integer range,
+                    ' which ends at 2,147,483,647.
+                    software.SizeKB = CInt(CLng(row("Size")) / 1024)
                     ' 157286400 / 1048576 gives 150 MB. Any size of 524288 bytes or less rounds to
                     ' 0.
-                    software.SizeMB = CInt(CInt(row("Size")) / 1048576)
+                    software.SizeMB = CInt(CLng(row("Size")) / 1048576)
                     software.SoftwareName = row("Name").ToString
                     software.UninstallMethod = row("Uninstall").ToString
                     software.Version = row("Version").ToString

@@ -60,11 +60,12 @@ Namespace Computers
             Dim ctx = TestDatabase.NewContext()
             Dim id = ComputerJobTests.NewComputer(ctx).ComputerId
             ctx.Computers().SaveAllInventoryChassis(id, {New ManagedComputerChassis With {.Manufacturer = "Lenovo", .ChassisType = "Desktop"}})
-            Sql.ExecuteStatement($"INSERT INTO Software (ComputerID, Name) VALUES ({id}, 'app');" &
+            Sql.ExecuteStatement($"INSERT INTO Software (ComputerID, Name, Size) VALUES ({id}, 'app', 3221225472);" &
                 $"INSERT INTO Inv_OperatingSystem (ComputerID, SystemDrive) VALUES ({id}, 'C:')")
             Dim c = ctx.Computers().GetByComputerId(id)
 
-            Assert.Equal("app", c.GetValueFromFieldMap("Computer.SoftwareInformation.InstalledSoftware", ctx)(0).SoftwareName)
+            Dim software = c.GetValueFromFieldMap("Computer.SoftwareInformation.InstalledSoftware", ctx)(0)
+            Assert.Equal({"app", "3072"}, {software.SoftwareName, CStr(software.SizeMB)})
             Assert.Equal("Lenovo", c.GetValueFromFieldMap("Computer.Chassis.Manufacturer", ctx))
             Assert.Equal("Desktop", c.GetValueFromFieldMap("Computer.Chassis.ChassisType", ctx))
             Assert.Equal("C", c.GetValueFromFieldMap("Computer.OSDriveLetter", ctx))
