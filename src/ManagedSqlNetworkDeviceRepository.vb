@@ -213,7 +213,7 @@ Public Class ManagedSqlNetworkDeviceRepository
         If argRow.Table.Columns.Contains("MAC") Then
             argDevice.MAC = argRow("MAC").ToString()
         End If
-        If argRow.Table.Columns.Contains("LastContact") Then
+        If argRow.Table.Columns.Contains("LastContact") AndAlso Not IsDBNull(argRow("LastContact")) Then
             argDevice.LastContact = Convert.ToDateTime(argRow("LastContact"))
         End If
         If argRow.Table.Columns.Contains("IPAddress") Then
