@@ -25,7 +25,7 @@ Public Class ScriptFunctionScriptMath
                 Dim vB As Double = 1
                 Double.TryParse(vvA, vA)
                 Double.TryParse(vvB, vB)
-                ' An operator outside 0 to 9 leaves the result at 0 and still reports success.
+                ' An operator outside 0 to 9 reports failure and sets no variables.
                 Select Case parameters.ProcessedParameters(1)
                     Case "0"
                         vResult = vA + vB
@@ -51,6 +51,8 @@ Public Class ScriptFunctionScriptMath
                         vResult = Math.Max(vA, vB)
                     Case "9"
                         vResult = Math.Min(vA, vB)
+                    Case Else
+                        Return ScriptFunctionResult.CreateFailureResult(String.Format("`{0}` is not a valid operator", parameters.ProcessedParameters(1)))
                 End Select
                 scriptInstance.SetInternalVariableValue("%mathresult%", vResult.ToString())
                 If parameters.ProcessedParameters(3).Length > 0 Then
