@@ -35,9 +35,9 @@ Public Class ScriptParameters
       If (Me.OriginalParameters.Count > i) Then
         Dim tmpConvert = si.DoVariableReplacements(Me.OriginalParameters.Item(i))
         ' Adds rather than sets, so ProcessedParameters must start empty for its indices to
-        ' match OriginalParameters. The first replacement's output is replaced again, so a
-        ' variable name left in a substituted value is also resolved.
-        Me.ProcessedParameters.Add(si.DoVariableReplacements(tmpConvert))
+        ' match OriginalParameters. Replacement runs once, so a substituted value is kept
+        ' as it is.
+        Me.ProcessedParameters.Add(tmpConvert)
       End If
     Next
   End Sub
