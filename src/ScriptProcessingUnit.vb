@@ -628,6 +628,7 @@ Public Class ScriptProcessingUnit
           End If
           ' If we have been paused by the calling thread, stop pulling new instances
           If _isPaused Then Exit While
+          ProcessNewInstances()
           currentScript = DequeueActiveInstance()
         End While
       Else

@@ -160,6 +160,20 @@ Public Class ScriptEngineRuleTests
     End Sub
 
     <Fact>
+    Public Sub NewScriptStartsWhileAnotherLoops()
+        Dim unit As ScriptProcessingUnit = Nothing
+        Dim host As New ScriptHost()
+        Dim looping = Start(host, NewScript(1, S(IfStep, 1), S(ThenStep, 139, ":loop"), S(ThenStep, 29, "tick"), S(ThenStep, 129, ":loop")), unit)
+        Assert.True(WaitFor(Function() looping.ScriptLog.Contains("tick")))
+        Dim quick = Start(host, NewScript(2, S(IfStep, 1), S(ThenStep, 29, "quick")), unit)
+        Dim started = WaitFor(Function() quick.IsFinished, 5)
+        looping.KillInstance = True
+        Assert.True(WaitFor(Function() looping.IsFinished))
+        unit.ResetKeepRunningFlag()
+        Assert.True(started)
+    End Sub
+
+    <Fact>
     Public Sub RestoredFinishedStepMovesOn()
         Dim ps = NewScript(1, S(IfStep, 1), S(ThenStep, 29, "first-step"), S(ThenStep, 29, "second-step"))
         Dim si As New ScriptInstance(ps)
