@@ -95,6 +95,7 @@ Public Class SuperVersion
         Dim maxSuperVersionNumberCount As Integer
         Dim superVersionNumberCount As Integer = 0
         Dim versionCheck As SuperVersion = CType(obj, SuperVersion)
+        If versionCheck Is Nothing Then Return 1
         Dim currentDifference As Integer
         Dim thisVersionPart, otherVersionPart As Integer
         ' Parts missing from the shorter version count as 0, so 1.2 compares equal to 1.2.0.
