@@ -261,7 +261,7 @@ Public Class TrackableThread
             Try
                 ' Oldest events come first, indented under the three-space headers.
                 For Each evt As ThreadEvent In q
-                    sb.AppendLine(String.Format("      {0}: {1}", evt.Timestamp.ToString("MM/dd/yyyy hh:mm:ss.fff"), evt.Message))
+                    sb.AppendLine(String.Format("      {0}: {1}", evt.Timestamp.ToString("MM/dd/yyyy hh:mm:ss.fff tt"), evt.Message))
                 Next
                 Return
             Catch ex As Exception
@@ -337,11 +337,12 @@ Public Class TrackableThread
 
     Public Overridable Sub AbortThread()
         ' try to kill if still alive
-        If (Me.myThread IsNot Nothing) Then
+        Dim threadToAbort As Thread = Me.myThread
+        If (threadToAbort IsNot Nothing) Then
             ' The injected abort is rethrown past the worker loop's Catch, so the OnThreadExit at
             ' the end of that loop is skipped; the call below sets the ended flag and removes the
             ' instance instead.
-            myThread.Abort()
+            threadToAbort.Abort()
             Me.myThread = Nothing
         End If
         ' Just in case
@@ -434,6 +435,7 @@ Public Class TrackableWorkerThread : Inherits TrackableThread
                 _methodToRun.Invoke()
             Catch ex As Exception
                 ' Oh well
+                AddEvent(ThreadEventLevels.Critical, "Error Occurred: " & ex.Message)
             End Try
 
         End While
