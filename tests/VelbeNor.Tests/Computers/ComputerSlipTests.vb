@@ -50,6 +50,8 @@ Namespace Computers
 
             Assert.Equal("`Web`", c.GetValueFromFieldMap("Computer.DetectedRoleNames", ctx))
             Assert.Equal("gpu", c.GetValueFromFieldMap("Computer.VideoCardInformation.VideoCards", ctx)(0).VideoProcessor)
+            ' The metadata walk loads an unloaded list by the computer's id, as the value walk does.
+            Assert.NotNull(c.GetFieldMapInformation("Computer.Processes(1).Name", ctx))
             Assert.Equal("svc", c.GetValueFromFieldMap("Computer.Processes", ctx)(0).Name)
         End Sub
 
@@ -58,11 +60,12 @@ Namespace Computers
             Dim ctx = TestDatabase.NewContext()
             Dim id = ComputerJobTests.NewComputer(ctx).ComputerId
             ctx.Computers().SaveAllInventoryChassis(id, {New ManagedComputerChassis With {.Manufacturer = "Lenovo", .ChassisType = "Desktop"}})
-            Sql.ExecuteStatement($"INSERT INTO Software (ComputerID, Name) VALUES ({id}, 'app');" &
+            Sql.ExecuteStatement($"INSERT INTO Software (ComputerID, Name, Size) VALUES ({id}, 'app', 3221225472);" &
                 $"INSERT INTO Inv_OperatingSystem (ComputerID, SystemDrive) VALUES ({id}, 'C:')")
             Dim c = ctx.Computers().GetByComputerId(id)
 
-            Assert.Equal("app", c.GetValueFromFieldMap("Computer.SoftwareInformation.InstalledSoftware", ctx)(0).SoftwareName)
+            Dim software = c.GetValueFromFieldMap("Computer.SoftwareInformation.InstalledSoftware", ctx)(0)
+            Assert.Equal({"app", "3072"}, {software.SoftwareName, CStr(software.SizeMB)})
             Assert.Equal("Lenovo", c.GetValueFromFieldMap("Computer.Chassis.Manufacturer", ctx))
             Assert.Equal("Desktop", c.GetValueFromFieldMap("Computer.Chassis.ChassisType", ctx))
             Assert.Equal("C", c.GetValueFromFieldMap("Computer.OSDriveLetter", ctx))
@@ -75,12 +78,23 @@ Namespace Computers
             Assert.False(New ManagedComputer With {.Flags = 1024}.IsProbe)
 
             c.DriveInformation.Drives = {New ManagedComputerDrive With {.Letter = "C:", .Size = 100, .Internal = True, .SSD = True},
-                                         New ManagedComputerDrive With {.Letter = "D:", .Size = 50, .Internal = True}}
+                                         New ManagedComputerDrive With {.Letter = "D:", .Size = 50, .Internal = True},
+                                         New ManagedComputerDrive With {.Letter = "E:", .FileSystem = "CDFS"}}
             Assert.Equal(100L, c.DriveInformation.SystemSize)
+            Assert.Equal(1, c.DriveInformation.OpticalCount)
             Assert.Equal(50L, c.DriveInformation.DataSize)
             Assert.True(c.DriveInformation.IsSystemDriveSSD)
 
             Assert.Equal("", c.GetValueFromFieldMap("Computer.Edf.any"))
+
+            ' The version number does not depend on the culture's decimal separator.
+            Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Try
+                Assert.Equal(6.3, New ManagedComputer With {.OSMajorVersion = 6, .OSMinorVersion = 3}.OSVersionNumeric)
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = culture
+            End Try
         End Sub
 
     End Class
