@@ -5,7 +5,7 @@
 -- Columns whose readers take the value as it comes (CInt, CStr, Convert.To*) are NOT NULL with a
 -- default; text read through ToString may be NULL (a Nothing property is written as NULL).
 
--- == issue 3: core ==
+-- == core ==
 
 CREATE TABLE Clients (
   ClientID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
@@ -227,7 +227,7 @@ CREATE TABLE AlertTemplate (
   Guid VARCHAR(36) NOT NULL DEFAULT (UUID())
 );
 
--- == issue 4: computers ==
+-- == computers ==
 
 -- Flags, TotalMemory, ClientId, LocationId and ContactId are read with CLng or as they come, so a
 -- computer is written with them set. DNSInfo holds 'host:suffix:server1;server2'; VirusDefs
@@ -534,7 +534,7 @@ CREATE TABLE cim_processorfamily (
   Value VARCHAR(255) DEFAULT ''
 );
 
--- == issue 5: devices and tickets ==
+-- == devices and tickets ==
 
 -- Mobile devices: one row per device, details in mobiledeviceinfo (may be missing).
 CREATE TABLE mobiledevices (
@@ -754,9 +754,9 @@ CREATE TABLE groupagents (
   KEY (GroupId)
 );
 
--- == issue 6: search ==
+-- == search ==
 
--- == issue 8: scripts ==
+-- == scripts ==
 -- A script per row (PackedScript). LicenseData and ScriptData hold the gzipped, for a licensed
 -- script also encrypted, XML as ASCII text, read back as bytes; the INSERT leaves ScriptId out
 -- for a new script.
@@ -805,7 +805,7 @@ CREATE TABLE EventLogs (
 );
 
 
--- == issue 11: permissions and configuration ==
+-- == permissions and configuration ==
 CREATE TABLE usersec (
   UserID INT NOT NULL,
   ClientID INT NOT NULL DEFAULT 0,

@@ -2,7 +2,7 @@ Imports VelbeNor.Tests.Data
 
 Namespace Devices
 
-    ''' <summary>Issue 5 jobs 1-6 through ManagedSqlContext, each on rows it makes itself.</summary>
+    ''' <summary>The device and ticket jobs through ManagedSqlContext, each on rows it makes itself.</summary>
     Public Class DeviceJobTests
         Private ReadOnly ctx As ManagedSqlContext = TestDatabase.NewContext()
         Private ReadOnly sql As ManagedSqlRepository = TestDatabase.Sql

@@ -2,7 +2,7 @@ Imports VelbeNor.Tests.Data
 
 Namespace Devices
 
-    ''' <summary>Issue 5 job 7 (field maps and XML), then the slips mended on the device and ticket paths.</summary>
+    ''' <summary>The device field maps and XML, then the slips mended on the device and ticket paths.</summary>
     Public Class DeviceSlipTests
         Private ReadOnly ctx As ManagedSqlContext = TestDatabase.NewContext()
         Private ReadOnly sql As ManagedSqlRepository = TestDatabase.Sql

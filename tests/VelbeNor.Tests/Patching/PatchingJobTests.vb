@@ -5,7 +5,7 @@ Imports VelbeNor.Hosts.Patching
 
 Namespace Patching
 
-    ''' <summary>One test for each patching job of the issue, through the library's own entry points.</summary>
+    ''' <summary>One test for each patching job, through the library's own entry points.</summary>
     Public Class PatchingJobTests
 
         <Fact>

@@ -7,7 +7,7 @@ Imports Ui = VelbeNor.Tests.SearchControlTests.SearchUi
 
 Namespace SearchControlTests
 
-    ''' <summary>Issue 7 jobs: the search control in a Form, worked through its own menus.</summary>
+    ''' <summary>The search control's jobs: the control in a Form, worked through its own menus.</summary>
     <Collection("SearchControl")>
     Public Class SearchControlJobTests
 
