@@ -69,7 +69,7 @@ Namespace EvvaLinXpress.Control
                 FilterCriteria = CriteriaFromString(value)
                 ' Listeners are notified only after FilterCriteria has rebuilt the tree from the
                 ' string.
-                ModelChanged(New DevExpress.XtraEditors.FilterChangedEventArgs(CType(1, DevExpress.XtraEditors.FilterChangedAction), Nothing))
+                ModelChanged(New DevExpress.XtraEditors.FilterChangedEventArgs(DevExpress.XtraEditors.FilterChangedAction.RebuildWholeTree, Nothing))
             End Set
         End Property
 

@@ -33,7 +33,7 @@ Namespace EvvaLinXpress.Control
                     If operationType = ClauseTypeEnumHelper.NotBeginsWith Then
                         ' Negates a function over the property and the first additional operand,
                         ' so at least one additional operand must exist.
-                        Return Not CType(New FunctionOperator(CType(48, FunctionOperatorType), New CriteriaOperator() {icn.FirstOperand, icn.AdditionalOperands(0)}), CriteriaOperator)
+                        Return Not New FunctionOperator(FunctionOperatorType.StartsWith, New CriteriaOperator() {icn.FirstOperand, icn.AdditionalOperands(0)})
                     ElseIf operationType = ClauseTypeEnumHelper.IsTrue Then
                         Dim crit As New FunctionOperator
                         crit.OperatorType = FunctionOperatorType.Custom
