@@ -7,7 +7,7 @@ Public Class ScriptFunctionMatchGoto
     Inherits ScriptFunctionBase
 
     Public Sub New()
-        MyBase.New(184)
+        MyBase.New(PackedScript.FunctionIdentifiers.MatchGoto)
     End Sub
 
     ''' <summary>

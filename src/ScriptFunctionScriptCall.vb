@@ -6,7 +6,7 @@ Public Class ScriptFunctionScriptCall
     Inherits ScriptFunctionBase
 
     Public Sub New()
-        MyBase.New(238)
+        MyBase.New(PackedScript.FunctionIdentifiers.ScriptCall)
     End Sub
 
     Public Overrides Function ExecuteScriptFunction(ByVal host As IScriptProcessingUnitHost,

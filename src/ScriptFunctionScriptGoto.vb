@@ -7,7 +7,7 @@ Public Class ScriptFunctionScriptGoto
     Inherits ScriptFunctionBase
 
     Public Sub New()
-        MyBase.New(129)
+        MyBase.New(PackedScript.FunctionIdentifiers.ScriptGoto)
     End Sub
 
     Public Overrides Function ExecuteScriptFunction(ByVal host As IScriptProcessingUnitHost,

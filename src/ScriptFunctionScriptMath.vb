@@ -7,7 +7,7 @@ Public Class ScriptFunctionScriptMath
     Inherits ScriptFunctionBase
 
     Public Sub New()
-        MyBase.New(101)
+        MyBase.New(PackedScript.FunctionIdentifiers.ScriptMath)
     End Sub
 
     Public Overrides Function ExecuteScriptFunction(ByVal host As IScriptProcessingUnitHost,

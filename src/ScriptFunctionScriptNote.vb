@@ -7,7 +7,7 @@ Public Class ScriptFunctionScriptNote
     Inherits ScriptFunctionBase
 
     Public Sub New()
-        MyBase.New(139)
+        MyBase.New(PackedScript.FunctionIdentifiers.ScriptNote)
     End Sub
 
     Public Overrides Function ExecuteScriptFunction(ByVal host As IScriptProcessingUnitHost, 

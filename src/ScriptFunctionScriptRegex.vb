@@ -9,7 +9,7 @@ Public Class ScriptFunctionScriptRegex
     Inherits ScriptFunctionBase
 
     Public Sub New()
-        MyBase.New(102)
+        MyBase.New(PackedScript.FunctionIdentifiers.ScriptRegex)
     End Sub
 
     Public Overrides Function _

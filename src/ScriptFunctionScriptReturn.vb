@@ -6,7 +6,7 @@ Public Class ScriptFunctionScriptReturn
     Inherits ScriptFunctionBase
 
     Public Sub New()
-        MyBase.New(239)
+        MyBase.New(PackedScript.FunctionIdentifiers.ScriptReturn)
     End Sub
 
     Public Overrides Function ExecuteScriptFunction(ByVal host As IScriptProcessingUnitHost, ByVal scriptInstance As IScriptInstance, ByVal parameters As ScriptParameters, ByVal token As String) As ScriptFunctionResult

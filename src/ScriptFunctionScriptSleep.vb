@@ -8,7 +8,7 @@ Public Class ScriptFunctionScriptSleep
     End Class
 
     Public Sub New()
-        MyBase.New(21)
+        MyBase.New(PackedScript.FunctionIdentifiers.ScriptSleep)
     End Sub
 
     ''' <summary>

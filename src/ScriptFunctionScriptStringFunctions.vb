@@ -9,7 +9,7 @@ Public Class ScriptFunctionScriptStringFunctions
     Inherits ScriptFunctionBase
 
     Public Sub New()
-        MyBase.New(171)
+        MyBase.New(PackedScript.FunctionIdentifiers.ScriptStringFunctions)
     End Sub
 
     Public Overrides Function ExecuteScriptFunction(ByVal host As IScriptProcessingUnitHost,

@@ -6,7 +6,7 @@ Public Class ScriptFunctionSetResumeState
     Inherits ScriptFunctionBase
 
     Public Sub New()
-        MyBase.New(257)
+        MyBase.New(PackedScript.FunctionIdentifiers.SetResumeState)
 
     End Sub
 

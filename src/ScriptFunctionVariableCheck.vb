@@ -6,7 +6,7 @@ Public Class ScriptFunctionVariableCheck
     Inherits ScriptFunctionBase
 
     Public Sub New()
-        MyBase.New(70)
+        MyBase.New(PackedScript.FunctionIdentifiers.VariableCheck)
 
     End Sub
 

@@ -832,7 +832,7 @@ Public Class ScriptInstance
         For n As Integer = 0 To _stepList.Count() - 1
             ' Label steps are function 139 with ParamOne starting with ":". Matching ignores case,
             ' and the first match wins.
-            If _stepList(n).FunctionId = 139 Then
+            If _stepList(n).FunctionId = PackedScript.FunctionIdentifiers.ScriptNote Then
                 If _stepList(n).ParamOne.StartsWith(":") Then
                     If _stepList(n).ParamOne.ToLower() = label.ToLower() Then
                         Return n

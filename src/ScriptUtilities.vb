@@ -13,7 +13,7 @@ Public Class ScriptUtilities
     Public Shared Function ConvertScriptRegsitryParameterToCommandRegistryParameter(ByVal parameter As String, ByVal ScriptInstance As IScriptInstance) As String
         ' added step 14 implement Clean_Dir - a  variable is created
         ' if the name contains a slash, rather than a backslash, look for a last backslash
-        If ScriptInstance.CurrentFunctionId = 14 AndAlso Not parameter.IndexOf(":") > -1 Then
+        If ScriptInstance.CurrentFunctionId = PackedScript.FunctionIdentifiers.RegistryDeleteKey AndAlso Not parameter.IndexOf(":") > -1 Then
             ' For function 14 the trailing backslash moves behind the value name, so
             ' "HKLM\Software\App\" becomes "HKLM\Software:App\".
             If parameter.EndsWith("\") Then
@@ -287,7 +287,7 @@ Public Class ScriptUtilities
     Private Shared Function IsScriptFuncionDisabled(ByVal filterCode As Integer) As Boolean
 
         ' disabled when the high bit is set, or for the obsolete Win9x filter (24)
-        Return (filterCode And &H80000000) <> 0 OrElse filterCode = 24
+        Return (filterCode And PackedScript.DISABLED_SCRIPT_FLAG) <> 0 OrElse filterCode = 24
 
     End Function
 
