@@ -238,11 +238,11 @@ Public Class PatchJob
     ''' </summary>
     Public Function GetOperationTypeDisplayText() As String
         Select Case Me.OperationType
-            Case 3
+            Case PatchJobOperationType.Both
                 Return "Install/Uninstall"
-            Case 1
+            Case PatchJobOperationType.Installation
                 Return "Install"
-            Case 2
+            Case PatchJobOperationType.Uninstallation
                 Return "Uninstall"
             Case Else
                 Return "N/A"
@@ -254,11 +254,11 @@ Public Class PatchJob
     ''' </summary>
     Public Function GetPatchJobTypeDisplayText() As String
         Select Case Me.JobType
-            Case 1 ' Manual
+            Case PatchJobType.Manual
                 Return "Manual"
-            Case 2 ' Automatic
+            Case PatchJobType.Automatic
                 Return "Policy"
-            Case 3
+            Case PatchJobType.DaytimePatching
                 Return "Policy (Daytime Patching)"
             Case Else ' Unknown
                 Return "Error"
@@ -268,13 +268,13 @@ Public Class PatchJob
 
     Public Shared Function GetPatchJobScriptTypeDisplayText(scriptType As Integer) As String
         Select Case scriptType
-            Case 1
+            Case PatchJobScriptType.PrePatch
                 Return "Pre-Patch"
-            Case 2
+            Case PatchJobScriptType.PostPatch
                 Return "Post-Patch"
-            Case 3
+            Case PatchJobScriptType.PreReboot
                 Return "Pre-Reboot"
-            Case 4
+            Case PatchJobScriptType.PostReboot
                 Return "Post-Reboot"
         End Select
 
@@ -286,9 +286,9 @@ Public Class PatchJob
     ''' </summary>
     Public Function GetPatchJobPolicyTypeDisplayText() As String
         Select Case Me.PolicyType
-            Case 1
+            Case PatchJobPolicyType.Microsoft
                 Return "Microsoft"
-            Case 2
+            Case PatchJobPolicyType.ThirdParty
                 Return "Third Party"
             Case Else
                 Return "N/A"
