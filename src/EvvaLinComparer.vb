@@ -25,8 +25,7 @@ Public Class EvvaLinComparer
 #Region "Definitions"
 
     ''' <summary>
-    ''' These integers are repeated as literals in _comparerLookupDictionary and travel as
-    ''' compareType Integers, so existing values must not change.
+    ''' These integers travel as compareType Integers, so existing values must not change.
     ''' </summary>
     Public Enum Comparers As Integer
         <EvvaLinComparer.Localization("ComparerData", "Exists")>
@@ -324,10 +323,14 @@ Public Class EvvaLinComparer
         Return _comparerLookupDictionary
     End Function
     ''' <summary>
-    ''' Keys repeat the Comparers integers as literals. A new or renumbered comparer needs a
-    ''' matching entry here, and the codes must stay unique for ConvertTextComparerToEnum.
+    ''' Keys are the Comparers values. A new comparer needs a matching entry here, and the codes
+    ''' must stay unique for ConvertTextComparerToEnum.
     ''' </summary>
-    Private Shared _comparerLookupDictionary As New Dictionary(Of Integer, String) From {{0, "ex"}, {12, "mi"}, {1, "eq"}, {2, "ne"}, {4, "lt"}, {13, "le"}, {3, "gt"}, {14, "ge"}, {5, "ct"}, {9, "nc"}, {7, "in"}, {15, "ni"}, {6, "at"}, {8, "bt"}, {10, "rl"}, {11, "nr"}, {16, "sb"}, {17, "nx"}}
+    Private Shared _comparerLookupDictionary As New Dictionary(Of Integer, String) From {{CInt(Comparers.Exists), "ex"}, {CInt(Comparers.Missing), "mi"}, {CInt(Comparers.Equals), "eq"}, {CInt(Comparers.NotEquals), "ne"},
+        {CInt(Comparers.LessThan), "lt"}, {CInt(Comparers.LessThanOrEqual), "le"}, {CInt(Comparers.GreaterThan), "gt"}, {CInt(Comparers.GreaterThanOrEqual), "ge"},
+        {CInt(Comparers.Contains), "ct"}, {CInt(Comparers.NotContains), "nc"}, {CInt(Comparers.InSet), "in"}, {CInt(Comparers.NotInSet), "ni"},
+        {CInt(Comparers.Anything), "at"}, {CInt(Comparers.Between), "bt"}, {CInt(Comparers.RegexLike), "rl"}, {CInt(Comparers.NotRegexLike), "nr"},
+        {CInt(Comparers.StateBased), "sb"}, {CInt(Comparers.NeverMatch), "nx"}}
 
     ''' <summary>
     ''' An id with no entry throws instead of returning a default code.
