@@ -554,7 +554,7 @@ Public Class MetricsEngine
         SyncLock _lockObject
             For Each emp As EffectiveMetricPolicy In _networkDeviceEffectivePolicyList
 
-                If emp.TargetType = 5 AndAlso emp.TargetId = deviceId Then
+                If emp.TargetType = IMetricTemplate.TemplateTargetTypes.Network AndAlso emp.TargetId = deviceId Then
                     If emp.IsValidForCollection() Then
                         mtt = GetNetworkDeviceTimeTracker(emp.EffectiveMetricId)
 

@@ -101,7 +101,7 @@ Namespace Common.Metrics.Templates.ComputerTemplates
 
         Public ReadOnly Property AppliesToType As Integer Implements IMetricTemplate.AppliesToType
             Get
-                Return 1
+                Return ManagedConstants.ManagedTypeComputer
             End Get
         End Property
 

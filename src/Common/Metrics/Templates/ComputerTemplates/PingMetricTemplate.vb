@@ -111,7 +111,7 @@ Namespace Common.Metrics.Templates.ComputerTemplates
 
         Public ReadOnly Property AppliesToType As Integer Implements Interfaces.Consumers.Metrics.IMetricTemplate.AppliesToType
             Get
-                Return 1
+                Return ManagedConstants.ManagedTypeComputer
             End Get
         End Property
 

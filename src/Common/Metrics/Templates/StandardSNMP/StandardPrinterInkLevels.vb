@@ -101,7 +101,7 @@ Public Class StandardPrinterInkLevels
 
     Public ReadOnly Property AppliesToType As Integer Implements EvvaLin.Interfaces.Consumers.Metrics.IMetricTemplate.AppliesToType
         Get
-            Return 5
+            Return ManagedConstants.ManagedTypeNetworkDevice
         End Get
     End Property
 

@@ -109,7 +109,7 @@ Namespace Common.Metrics.Templates.StandardSNMP
 
         Public ReadOnly Property AppliesToType As Integer Implements IMetricTemplate.AppliesToType
             Get
-                Return 5
+                Return ManagedConstants.ManagedTypeNetworkDevice
             End Get
         End Property
 
@@ -356,9 +356,9 @@ Namespace Common.Metrics.Templates.StandardSNMP
             AddValueIfExists(currentRecord, collectedData, UPS_IDENT_AGENTSOFTWAREVERSION_OID, UPS_IDENT_AGENTSOFTWAREVERSION_DESC, "")
             AddValueIfExists(currentRecord, collectedData, UPS_IDENT_NAME_OID, UPS_IDENT_NAME_DESC, "")
             AddValueIfExists(currentRecord, collectedData, UPS_IDENT_ATTACHEDDEVICES_OID, UPS_IDENT_ATTACHEDDEVICES_DESC, "")
-            ' The default of 1 matches Unknown in the status enum, so a missing status reading is
-            ' published as "Unknown" rather than failing the cast.
-            AddValueIfExists(currentRecord, collectedData, UPS_BATTERY_BATTERYSTATUS_OID, UPS_BATTERY_BATTERYSTATUS_DESC, 1)
+            ' The default is Unknown in the status enum, so a missing status reading is published as
+            ' "Unknown" rather than failing the cast.
+            AddValueIfExists(currentRecord, collectedData, UPS_BATTERY_BATTERYSTATUS_OID, UPS_BATTERY_BATTERYSTATUS_DESC, CInt(_upsBattery_BatteryStatusMapping.Unknown))
             ' A missing numeric reading is stored as 0. This cannot be told apart from a real
             ' zero, such as zero seconds on battery.
             AddValueIfExists(currentRecord, collectedData, UPS_BATTERY_SECONDSONBATTERY_OID, UPS_BATTERY_SECONDSONBATTERY_DESC, 0)

@@ -71,7 +71,7 @@ Namespace Common.Metrics.Templates.StandardSNMP
 
         Public ReadOnly Property AppliesToType As Integer Implements IMetricTemplate.AppliesToType
             Get
-                Return 5
+                Return ManagedConstants.ManagedTypeNetworkDevice
             End Get
         End Property
 
