@@ -344,10 +344,10 @@ Partial Public Class ManagedSqlComputerRepository
             ' argTargetId > 0.
             If argTargetId > Nothing Then
                 ' FORM = 1 is the filter that every extra-field query in this class uses.
-                sqlStatement = String.Format("SELECT Value FROM ExtraFieldData LEFT JOIN extraField ON ExtraFieldData.ExtraFieldId=ExtraField.Id WHERE `extrafield`.`FORM`={0} AND `extrafield`.`Name` LIKE '{1}' AND `extrafielddata`.`ID` = {2};", 1, edfName, argTargetId)
+                sqlStatement = String.Format("SELECT Value FROM ExtraFieldData LEFT JOIN extraField ON ExtraFieldData.ExtraFieldId=ExtraField.Id WHERE `extrafield`.`FORM`={0} AND `extrafield`.`Name` LIKE '{1}' AND `extrafielddata`.`ID` = {2};", ManagedConstants.ManagedTypeComputer, edfName, argTargetId)
             Else
                 ' With no target, ORDER BY RAND() LIMIT 1 picks one random field value.
-                sqlStatement = String.Format("SELECT Value FROM ExtraFieldData LEFT JOIN extraField ON ExtraFieldData.ExtraFieldId=ExtraField.Id WHERE FORM={0} AND Name LIKE '{1}' ORDER BY RAND() LIMIT 1;", 1, edfName)
+                sqlStatement = String.Format("SELECT Value FROM ExtraFieldData LEFT JOIN extraField ON ExtraFieldData.ExtraFieldId=ExtraField.Id WHERE FORM={0} AND Name LIKE '{1}' ORDER BY RAND() LIMIT 1;", ManagedConstants.ManagedTypeComputer, edfName)
             End If
 
             Using dataSet As DataSet = _sqlRepository.RetrieveDataSet(sqlStatement)

@@ -193,9 +193,9 @@ Public Class ManagedSqlMobileDeviceRepository
         ' found, the result is "".
         If (argColumnName.ToLower.StartsWith("edf") = True) Then
             If argTargetId > 0 Then
-                sqlStatement = String.Format("SELECT Value FROM ExtraFieldData LEFT JOIN extraField ON ExtraFieldData.ExtraFieldId=ExtraField.Id WHERE `extrafield`.`FORM`={0} AND `extrafield`.`Name` LIKE '{1}' AND `extrafielddata`.`ID` = {2};", 8, argColumnName.Substring(4).Replace("\", "\\").Replace("'", "''"), argTargetId)
+                sqlStatement = String.Format("SELECT Value FROM ExtraFieldData LEFT JOIN extraField ON ExtraFieldData.ExtraFieldId=ExtraField.Id WHERE `extrafield`.`FORM`={0} AND `extrafield`.`Name` LIKE '{1}' AND `extrafielddata`.`ID` = {2};", ManagedConstants.ManagedTypeMobileDevice, argColumnName.Substring(4).Replace("\", "\\").Replace("'", "''"), argTargetId)
             Else
-                sqlStatement = String.Format("SELECT Value FROM ExtraFieldData LEFT JOIN extraField ON ExtraFieldData.ExtraFieldId=ExtraField.Id WHERE FORM={0} AND Name LIKE '{1}' ORDER BY RAND() LIMIT 1", 8, argColumnName.Substring(4).Replace("\", "\\").Replace("'", "''"))
+                sqlStatement = String.Format("SELECT Value FROM ExtraFieldData LEFT JOIN extraField ON ExtraFieldData.ExtraFieldId=ExtraField.Id WHERE FORM={0} AND Name LIKE '{1}' ORDER BY RAND() LIMIT 1", ManagedConstants.ManagedTypeMobileDevice, argColumnName.Substring(4).Replace("\", "\\").Replace("'", "''"))
             End If
 
             Using dataSet = _sqlRepository.RetrieveDataSet(sqlStatement)

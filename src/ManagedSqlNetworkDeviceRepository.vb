@@ -249,9 +249,9 @@ Public Class ManagedSqlNetworkDeviceRepository
             Dim sql As String
             Dim likeValue As String = argColumnName.Substring(4).Replace("\", "\\").Replace("'", "''")
             If argTargetId > 0 Then
-                sql = String.Format("SELECT Value FROM ExtraFieldData LEFT JOIN extraField ON ExtraFieldData.ExtraFieldId=ExtraField.Id WHERE `extrafield`.`FORM`={0} AND `extrafield`.`Name` LIKE '{1}' AND `extrafielddata`.`ID` = {2};", 5, likeValue, argTargetId)
+                sql = String.Format("SELECT Value FROM ExtraFieldData LEFT JOIN extraField ON ExtraFieldData.ExtraFieldId=ExtraField.Id WHERE `extrafield`.`FORM`={0} AND `extrafield`.`Name` LIKE '{1}' AND `extrafielddata`.`ID` = {2};", ManagedConstants.ManagedTypeNetworkDevice, likeValue, argTargetId)
             Else
-                sql = String.Format("SELECT Value FROM ExtraFieldData LEFT JOIN extraField ON ExtraFieldData.ExtraFieldId=ExtraField.Id WHERE FORM={0} AND Name LIKE '{1}' ORDER BY RAND() LIMIT 1", 5, likeValue)
+                sql = String.Format("SELECT Value FROM ExtraFieldData LEFT JOIN extraField ON ExtraFieldData.ExtraFieldId=ExtraField.Id WHERE FORM={0} AND Name LIKE '{1}' ORDER BY RAND() LIMIT 1", ManagedConstants.ManagedTypeNetworkDevice, likeValue)
             End If
             Using dSet = _sqlRepository.RetrieveDataSet(sql)
                 If (dSet IsNot Nothing) AndAlso (dSet.Tables.Count > 0) AndAlso (dSet.Tables(0).Rows.Count > 0) Then
