@@ -226,7 +226,7 @@ Friend Class ManagedSqlClientRepository
                 ' supplied.
                 If _sqlRepository IsNot Nothing Then
                     ' retrieve the extra data fields from the db
-                    Dim edfCmd As String = String.Format("SELECT LTGuid,Name,Section,Fill,FType,UnEditable FROM ExtraField WHERE FORM= 3")
+                    Dim edfCmd As String = "SELECT LTGuid,Name,Section,Fill,FType,UnEditable FROM ExtraField WHERE FORM= 3"
                     Using edfDs As DataSet = _sqlRepository.RetrieveDataSet(edfCmd)
                         If SqlHelper.IsDataSetPopulated(edfDs) Then
                             For Each edfrow As DataRow In edfDs.Tables(0).Rows

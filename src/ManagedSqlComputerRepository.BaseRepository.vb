@@ -446,7 +446,7 @@ Partial Public Class ManagedSqlComputerRepository
         Dim efKeyValuePair As KeyValuePair(Of String, String)
 
         ' Extra field data is in a form
-        sqlStatement = String.Format("SELECT LTGuid,Name FROM ExtraField WHERE FORM= 1")
+        sqlStatement = "SELECT LTGuid,Name FROM ExtraField WHERE FORM= 1"
 
         Using dataSet As DataSet = _sqlRepository.RetrieveDataSet(sqlStatement)
             If SqlHelper.IsDataSetPopulated(dataSet) Then
@@ -2760,7 +2760,7 @@ Partial Public Class ManagedSqlComputerRepository
                 ' and the client and location entries are added.
                 If _sqlRepository IsNot Nothing Then
                     ' Add in the dynamic EDFs
-                    sqlStatement = String.Format("SELECT LTGuid,Name,Section,Fill,FType,UnEditable FROM ExtraField WHERE FORM= 1")
+                    sqlStatement = "SELECT LTGuid,Name,Section,Fill,FType,UnEditable FROM ExtraField WHERE FORM= 1"
                     ' Columns are read by position: 0 LTGuid, 1 Name, 2 Section, 3 Fill, 4 FType,
                     ' 5 UnEditable.
                     Using dataSetForEdf As DataSet = _sqlRepository.RetrieveDataSet(sqlStatement)

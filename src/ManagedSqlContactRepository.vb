@@ -199,7 +199,7 @@ Public Class ManagedSqlContactRepository
         Dim retval As New List(Of KeyValuePair(Of String, String))
         ' This uses the same form filter as the extra-field part of
         ' GetObjectModelLookupInformation, so these keys match the lookup keys there.
-        Dim sql As String = String.Format("SELECT LTGuid,Name FROM ExtraField WHERE FORM= 13")
+        Dim sql As String = "SELECT LTGuid,Name FROM ExtraField WHERE FORM= 13"
         Using dataset As DataSet = _sqlRepository.RetrieveDataSet(sql)
             If (SqlHelper.IsDataSetPopulated(dataset)) Then
                 For Each dtrow As DataRow In dataset.Tables(0).Rows
@@ -330,7 +330,7 @@ Public Class ManagedSqlContactRepository
                 '*************************************************************************************************************************
 
                 '*** ADD EXTRA FIELDS
-                Dim sqlExtraField As String = String.Format("SELECT LTGuid,Name,Section,Fill,FType,UnEditable FROM ExtraField WHERE FORM= 13")
+                Dim sqlExtraField As String = "SELECT LTGuid,Name,Section,Fill,FType,UnEditable FROM ExtraField WHERE FORM= 13"
                 ' The column positions used below follow this SELECT: 0 LTGuid, 1 Name, 2 Section,
                 ' 3 Fill, 4 FType, 5 UnEditable. Reordering the list shifts every dtrow(n) read.
                 Using dataset As DataSet = _sqlRepository.RetrieveDataSet(sqlExtraField)

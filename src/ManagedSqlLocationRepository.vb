@@ -230,7 +230,7 @@ Public Class ManagedSqlLocationRepository
 
                 ' The loop reads by index, so this column order matters: 0 LTGuid, 1 Name, 2
                 ' Section, 3 Fill, 4 FType, 5 UnEditable.
-                sql_query = String.Format("SELECT LTGuid,Name,Section,Fill,FType,UnEditable FROM ExtraField WHERE FORM= 2")
+                sql_query = "SELECT LTGuid,Name,Section,Fill,FType,UnEditable FROM ExtraField WHERE FORM= 2"
 
                 Using ds = _db.RetrieveDataSet(sql_query)
 

@@ -570,7 +570,7 @@ Public Class ManagedSqlNetworkDeviceRepository
                                                   String.Empty, "NetworkDevices.ModelName", _
                                                   "The Model Name of the Network Device", String.Empty)
 
-            Dim sql As String = String.Format("SELECT LTGuid,Name,Section,Fill,FType,UnEditable FROM ExtraField WHERE FORM= 5")
+            Dim sql As String = "SELECT LTGuid,Name,Section,Fill,FType,UnEditable FROM ExtraField WHERE FORM= 5"
 
             Using dSet = _sqlRepository.RetrieveDataSet(sql)
                 If SqlHelper.IsDataSetPopulated(dSet) Then

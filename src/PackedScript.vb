@@ -250,7 +250,7 @@ Public Class PackedScript
             Try
                 Select Case Me.FunctionId
                     Case FunctionIdentifiers.InitialIfTrue
-                        Return String.Format("If True")
+                        Return "If True"
                     Case FunctionIdentifiers.ProcessKill
                         Return String.Format("Terminate Process {0}", Me.ParamOne)
                     Case FunctionIdentifiers.FileDelete

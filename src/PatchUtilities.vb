@@ -179,19 +179,19 @@ Public Module PatchUtilities
     ''' first disallowed one and writes a Failure line to progressLog.
     ''' </summary>
     Public Function ValidateApplicableOperatingSystems(sd As SoftwareDefinition, patchingHost As IPatchingHost, progressLog As System.Text.StringBuilder) As Boolean
-        progressLog.AppendLine(String.Format("Validating Applicable Operating System Requirements"))
+        progressLog.AppendLine("Validating Applicable Operating System Requirements")
 
         ' Check bitness against allowed values
         Select Case patchingHost.GetOperatingSystemBitSize()
             Case 32
                 If Not sd.IsOsBitSizeAllowed(SoftwareDefinition.OperatingSystemBitSizes.x32) Then
-                    progressLog.AppendLine(String.Format("Failure: 32 bit operating systems not allowed"))
+                    progressLog.AppendLine("Failure: 32 bit operating systems not allowed")
 
                     Return False
                 End If
             Case 64
                 If Not sd.IsOsBitSizeAllowed(SoftwareDefinition.OperatingSystemBitSizes.x64) Then
-                    progressLog.AppendLine(String.Format("Failure: 64 bit operating systems not allowed"))
+                    progressLog.AppendLine("Failure: 64 bit operating systems not allowed")
 
                     Return False
                 End If
@@ -200,13 +200,13 @@ Public Module PatchUtilities
         ' Check server validity
         If patchingHost.IsOperatingSystemServer() Then
             If Not sd.IsOsTypeAllowed(SoftwareDefinition.OperatingSystemTypes.Server) Then
-                progressLog.AppendLine(String.Format("Failure: Windows servers are not allowed"))
+                progressLog.AppendLine("Failure: Windows servers are not allowed")
 
                 Return False
             End If
         Else
             If Not sd.IsOsTypeAllowed(SoftwareDefinition.OperatingSystemTypes.WindowsWorkstation) Then
-                progressLog.AppendLine(String.Format("Failure: Windows workstations are not allowed"))
+                progressLog.AppendLine("Failure: Windows workstations are not allowed")
 
                 Return False
             End If
@@ -221,42 +221,42 @@ Public Module PatchUtilities
         If detectedVersion >= WINDOWS_TEN_VERSION Then
             ' Windows 10/2016
             If Not sd.IsOsClassAllowed(SoftwareDefinition.OperatingSystemVersionClasses.Windows10Server2016) Then
-                progressLog.AppendLine(String.Format("Failure: Windows 10 is not allowed"))
+                progressLog.AppendLine("Failure: Windows 10 is not allowed")
 
                 Return False
             End If
         ElseIf detectedVersion >= WINDOWS_EIGHT_ONE_VERSION Then
             ' Windows 8.1/2012R2
             If Not sd.IsOsClassAllowed(SoftwareDefinition.OperatingSystemVersionClasses.Windows81Server2012R2) Then
-                progressLog.AppendLine(String.Format("Failure: Windows 8.1/2012R2 is not allowed"))
+                progressLog.AppendLine("Failure: Windows 8.1/2012R2 is not allowed")
 
                 Return False
             End If
         ElseIf detectedVersion >= WINDOWS_EIGHT_VERSION Then
             ' Windows 8/2012
             If Not sd.IsOsClassAllowed(SoftwareDefinition.OperatingSystemVersionClasses.Windows8Server2012) Then
-                progressLog.AppendLine(String.Format("Failure: Windows 8/2012 is not allowed"))
+                progressLog.AppendLine("Failure: Windows 8/2012 is not allowed")
 
                 Return False
             End If
         ElseIf detectedVersion >= WINDOWS_SEVEN_VERSION Then
             ' Windows 7/2008-2R
             If Not sd.IsOsClassAllowed(SoftwareDefinition.OperatingSystemVersionClasses.Windows7Server2008R2) Then
-                progressLog.AppendLine(String.Format("Failure: Windows 7/2008R2 is not allowed"))
+                progressLog.AppendLine("Failure: Windows 7/2008R2 is not allowed")
 
                 Return False
             End If
         ElseIf detectedVersion >= WINDOWS_VISTA_VERSION Then
             ' Windows Vista/2008
             If Not sd.IsOsClassAllowed(SoftwareDefinition.OperatingSystemVersionClasses.WindowsVistaServer2008) Then
-                progressLog.AppendLine(String.Format("Failure: Vista/2008 is not allowed"))
+                progressLog.AppendLine("Failure: Vista/2008 is not allowed")
 
                 Return False
             End If
         Else
             ' Windows XP/2003
             If Not sd.IsOsClassAllowed(SoftwareDefinition.OperatingSystemVersionClasses.WindowsXPServer2003) Then
-                progressLog.AppendLine(String.Format("Failure: XP/2003 is not allowed"))
+                progressLog.AppendLine("Failure: XP/2003 is not allowed")
 
                 Return False
             End If
@@ -278,7 +278,7 @@ Public Module PatchUtilities
         Dim cleanUrl As String
         If varList Is Nothing Then varList = New Dictionary(Of String, String)
 
-        progressLog.AppendLine(String.Format("Downloading required files"))
+        progressLog.AppendLine("Downloading required files")
         For Each nextDownload In definitionBasics.DownloadFiles
             cleanUrl = patchingHost.ExpandEnvironment(CheckForReplacementVariables(nextDownload.FileLocation, varList))
             If downloadedFileHash.Contains(cleanUrl) Then
@@ -286,7 +286,7 @@ Public Module PatchUtilities
             Else
                 progressLog.AppendLine(String.Format("   Attempting to download from {0}", nextDownload.DownloadUrl))
                 If patchingHost.DownloadFile(nextDownload.DownloadUrl, cleanUrl) = True Then
-                    progressLog.AppendLine(String.Format("      Succeeded"))
+                    progressLog.AppendLine("      Succeeded")
                     If Not downloadedFileHash.ContainsKey(cleanUrl) Then
                         downloadedFileHash.Add(cleanUrl, nextDownload.DownloadUrl)
                     End If
@@ -307,7 +307,7 @@ Public Module PatchUtilities
                         End If
                     End If
                 Else
-                    progressLog.AppendLine(String.Format("      Failed"))
+                    progressLog.AppendLine("      Failed")
                     If Not failedDownloadHash.Contains(cleanUrl) Then
                         failedDownloadHash.Add(cleanUrl, nextDownload.DownloadUrl)
                     End If
@@ -317,13 +317,13 @@ Public Module PatchUtilities
 
         ' Nothing is executed unless every required file is present.
         If failedDownloadHash.Count > 0 Then
-            progressLog.AppendLine(String.Format("Failed to get required files - exiting"))
+            progressLog.AppendLine("Failed to get required files - exiting")
             Return False
         End If
 
         If definitionBasics.PreInstruction.InstructionType <> SoftwareDefinition.DefinitionBasics.AdvancedInstructionTypes.DoNothing Then
             If RunAdvancedInstruction(definitionBasics.PreInstruction, patchingHost, spu, progressLog, varList) = False Then
-                progressLog.AppendLine(String.Format("Pre-Command advanced execution failed - exiting"))
+                progressLog.AppendLine("Pre-Command advanced execution failed - exiting")
                 Return False
             End If
         End If
@@ -362,7 +362,7 @@ Public Module PatchUtilities
             End If
 
             If RunAdvancedInstruction(definitionBasics.PostInstruction, patchingHost, spu, progressLog, varList) = False Then
-                progressLog.AppendLine(String.Format("Post-Command advanced execution failed - exiting"))
+                progressLog.AppendLine("Post-Command advanced execution failed - exiting")
                 Return False
             End If
         End If
