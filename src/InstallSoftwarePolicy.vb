@@ -64,7 +64,7 @@ Public Class InstallSoftwarePolicy
     Public Shared Sub AddNodeAndData(ByVal nodeName As String, ByVal nodeValue As String, ByVal parentNode As XmlElement, ByVal doc As XmlDocument)
         Dim newElem As XmlElement = doc.CreateElement(nodeName)
         newElem.InnerText = nodeValue
-        parentNode.AppendChild(CType(newElem, XmlNode))
+        parentNode.AppendChild(newElem)
     End Sub
 
     Public Property UpdateMode() As Integer

@@ -931,7 +931,7 @@ Partial Public Class ManagedComputer
         Dim first As Boolean = True
         For Each role As IManagedDetectedRole In DetectedRoles
             If Not first Then result.Append(",")
-            result.Append(String.Format("{0}", role.RoleGuid))
+            result.Append(role.RoleGuid)
             first = False
         Next
         Return result.ToString

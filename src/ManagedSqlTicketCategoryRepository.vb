@@ -91,7 +91,7 @@ Public Class ManagedSqlTicketCategoryRepository
     End Function
 
     Private Sub AddQuickSetData(helper As SqlHelper, ticketCategory As IManagedTicketCategory)
-        helper.AddQuickSetData("ID", CInt(ticketCategory.Id), SqlHelper.ColumnTypes.SqlText)
+        helper.AddQuickSetData("ID", ticketCategory.Id, SqlHelper.ColumnTypes.SqlText)
         helper.AddQuickSetData("CategoryName", ticketCategory.CategoryName, SqlHelper.ColumnTypes.SqlText)
         helper.AddQuickSetData("Description", ticketCategory.Description, SqlHelper.ColumnTypes.SqlText)
     End Sub

@@ -89,7 +89,7 @@ Public Class ManagedSqlTicketPriorityRepository
     ''' below.
     ''' </summary>
     Private Sub AddQuickSetData(helper As SqlHelper, ticketPriority As IManagedTicketPriority)
-        helper.AddQuickSetData("Priority", CInt(ticketPriority.Id), SqlHelper.ColumnTypes.SqlText)
+        helper.AddQuickSetData("Priority", ticketPriority.Id, SqlHelper.ColumnTypes.SqlText)
         helper.AddQuickSetData("Name", ticketPriority.Name, SqlHelper.ColumnTypes.SqlText)
     End Sub
 

@@ -85,7 +85,7 @@ Public Class ManagedSqlTicketStatusRepository
     ''' select list in GetAll and the mapper.
     ''' </summary>
     Private Sub AddQuickSetData(helper As SqlHelper, ticketStatus As IManagedTicketStatus)
-        helper.AddQuickSetData("TicketStatusId", CInt(ticketStatus.Id), SqlHelper.ColumnTypes.SqlText)
+        helper.AddQuickSetData("TicketStatusId", ticketStatus.Id, SqlHelper.ColumnTypes.SqlText)
         helper.AddQuickSetData("TicketStatus", ticketStatus.Name, SqlHelper.ColumnTypes.SqlText)
     End Sub
 

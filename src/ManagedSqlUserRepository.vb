@@ -161,32 +161,32 @@ Public Class ManagedSqlUserRepository
     ''' therefore fails the whole read.
     ''' </summary>
     Private Function GetUserFromRow(argRow As DataRow) As IManagedUser
-        Dim retval As New ManagedUser
+        Dim retval As IManagedUser = New ManagedUser
 
-        CType(retval, IManagedUser).UserID = Convert.ToInt32(argRow("UserID"))
+        retval.UserID = Convert.ToInt32(argRow("UserID"))
         ' Users left with no class by the class repository's delete hold "0," here.
-        CType(retval, IManagedUser).UserClasses = SqlHelper.CSVToIntegerList(Convert.ToString(argRow("ClientID")))
-        CType(retval, IManagedUser).Name = Convert.ToString(argRow("Name"))
-        CType(retval, IManagedUser).Email = Convert.ToString(argRow("Email"))
-        CType(retval, IManagedUser).PreferredClients = SqlHelper.CSVToIntegerList(Convert.ToString(argRow("Permissions")))
-        CType(retval, IManagedUser).Flags = Convert.ToInt32(argRow("Flags"))
-        CType(retval, IManagedUser).TicketLevel = Convert.ToInt32(argRow("TicketLevel"))
-        CType(retval, IManagedUser).OpenTickets = Convert.ToInt32(argRow("OpenTickets"))
-        CType(retval, IManagedUser).NewTickets = Convert.ToInt32(argRow("NewTickets"))
-        CType(retval, IManagedUser).Groups = SqlHelper.CSVToIntegerList(Convert.ToString(argRow("Secondary")))
-        CType(retval, IManagedUser).MapiProfile = Convert.ToString(argRow("MapiProfile"))
-        CType(retval, IManagedUser).CommandLevel = Convert.ToInt32(argRow("CommandLevel"))
+        retval.UserClasses = SqlHelper.CSVToIntegerList(Convert.ToString(argRow("ClientID")))
+        retval.Name = Convert.ToString(argRow("Name"))
+        retval.Email = Convert.ToString(argRow("Email"))
+        retval.PreferredClients = SqlHelper.CSVToIntegerList(Convert.ToString(argRow("Permissions")))
+        retval.Flags = Convert.ToInt32(argRow("Flags"))
+        retval.TicketLevel = Convert.ToInt32(argRow("TicketLevel"))
+        retval.OpenTickets = Convert.ToInt32(argRow("OpenTickets"))
+        retval.NewTickets = Convert.ToInt32(argRow("NewTickets"))
+        retval.Groups = SqlHelper.CSVToIntegerList(Convert.ToString(argRow("Secondary")))
+        retval.MapiProfile = Convert.ToString(argRow("MapiProfile"))
+        retval.CommandLevel = Convert.ToInt32(argRow("CommandLevel"))
         ' Any nonzero value reads as True.
-        CType(retval, IManagedUser).Manager = Convert.ToInt32(argRow("Manager")) <> 0
-        CType(retval, IManagedUser).LoginReport = Convert.ToInt32(argRow("LoginReport")) <> 0
-        CType(retval, IManagedUser).LogoutReport = Convert.ToInt32(argRow("LogoutReport")) <> 0
-        CType(retval, IManagedUser).AuditLevel = Convert.ToInt32(argRow("AuditLevel"))
-        CType(retval, IManagedUser).TicketRouter = Convert.ToInt32(argRow("TicketRouter")) <> 0
-        CType(retval, IManagedUser).LastDate = Convert.ToDateTime(argRow("Last_date"))
-        CType(retval, IManagedUser).LastUser = Convert.ToString(argRow("Last_User"))
-        CType(retval, IManagedUser).RegionID = Convert.ToInt32(argRow("RegionID"))
-        CType(retval, IManagedUser).GroupSecurity = Convert.ToInt32(argRow("GroupSecurity"))
-        CType(retval, IManagedUser).LimitAddress = Convert.ToString(argRow("LimitAddress"))
+        retval.Manager = Convert.ToInt32(argRow("Manager")) <> 0
+        retval.LoginReport = Convert.ToInt32(argRow("LoginReport")) <> 0
+        retval.LogoutReport = Convert.ToInt32(argRow("LogoutReport")) <> 0
+        retval.AuditLevel = Convert.ToInt32(argRow("AuditLevel"))
+        retval.TicketRouter = Convert.ToInt32(argRow("TicketRouter")) <> 0
+        retval.LastDate = Convert.ToDateTime(argRow("Last_date"))
+        retval.LastUser = Convert.ToString(argRow("Last_User"))
+        retval.RegionID = Convert.ToInt32(argRow("RegionID"))
+        retval.GroupSecurity = Convert.ToInt32(argRow("GroupSecurity"))
+        retval.LimitAddress = Convert.ToString(argRow("LimitAddress"))
 
         Return retval
     End Function

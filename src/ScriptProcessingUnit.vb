@@ -403,7 +403,7 @@ Public Class ScriptProcessingUnit
     ' Measured against UtcNow, so ScriptStartTime must be in UTC for the elapsed seconds to be
     ' right.
     Dim tempTime = DateTime.UtcNow - si.ScriptStartTime
-    sb.Append(String.Format("T: {0}", CType(tempTime.TotalSeconds, Object)))
+    sb.Append(String.Format("T: {0}", tempTime.TotalSeconds))
     si.AddScriptLogMessage(sb.ToString)
   End Sub
 

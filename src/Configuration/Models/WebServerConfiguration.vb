@@ -133,7 +133,7 @@ Namespace Configuration.Models
         ''' </summary>
         Public Overrides Function ToString() As String
             If String.IsNullOrWhiteSpace(FriendlyName) Then
-                Return CStr(ServerId).ToString
+                Return CStr(ServerId)
             Else
                 If IsGlobal() Then
                     Return FriendlyName

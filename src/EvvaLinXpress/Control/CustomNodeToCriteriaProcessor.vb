@@ -139,12 +139,12 @@ Namespace EvvaLinXpress.Control
             ' A group of a different type stays as a single nested operand instead of being
             ' flattened.
             If Not ReferenceEquals(leftGroupOper, Nothing) _
-                AndAlso CType(leftGroupOper.OperatorType, Integer) <> CInt(opType) Then
+                AndAlso CType(leftGroupOper.OperatorType, Integer) <> opType Then
                 leftGroupOper = Nothing
             End If
             Dim rightGroupOper As GroupOperator = TryCast(right, GroupOperator)
             If Not ReferenceEquals(rightGroupOper, Nothing) _
-                AndAlso CType(rightGroupOper.OperatorType, Integer) <> CInt(opType) Then
+                AndAlso CType(rightGroupOper.OperatorType, Integer) <> opType Then
                 rightGroupOper = Nothing
             End If
 

@@ -261,7 +261,7 @@ Namespace EvvaLinXpress.Control
                     'Pull the focussed Group Node to check for the type to match against the property heirarchy from the field
                     Dim focusedGroupNode As GroupNode = TryCast(FocusInfo.Node.ParentNode, GroupNode)
                     If IsPropertyFilterNeeded(focusedGroupNode) Then
-                        If fullHeirarchy(1) = CStr(GroupTypeEnumHelper.GetMenuStringByGroupType(focusedGroupNode.NodeType)) Then
+                        If fullHeirarchy(1) = GroupTypeEnumHelper.GetMenuStringByGroupType(focusedGroupNode.NodeType) Then
                             BuildSubMenus(dxSubMenuItem, fullHeirarchy.GetRange(1, fullHeirarchy.Count - 1), col)
                         End If
                     Else
@@ -377,7 +377,7 @@ Namespace EvvaLinXpress.Control
                     If IsPropertyFilterNeeded(focusedGroupNode) Then
                         ' Unlike BuildSubMenu, which compares only the second level, this also
                         ' accepts group menu strings that span several levels.
-                        If IsGroupHierarchyMatch(fullHeirarchy, CStr(GroupTypeEnumHelper.GetMenuStringByGroupType(focusedGroupNode.NodeType))) Then
+                        If IsGroupHierarchyMatch(fullHeirarchy, GroupTypeEnumHelper.GetMenuStringByGroupType(focusedGroupNode.NodeType)) Then
                             BuildBarMenuSubMenus(dxSubMenuItem, fullHeirarchy.GetRange(1, fullHeirarchy.Count - 1), col)
                         End If
                     Else
@@ -492,7 +492,7 @@ Namespace EvvaLinXpress.Control
             Dim re As String = "^(.*?)(?=\.)"
             Dim result = Regex.Match(s, re)
 
-            Return CStr(result.Value)
+            Return result.Value
         End Function
 
         Private Function GetRepoItemForType(lmoi As EvvaLinObjectModelInformation) As RepositoryItem
@@ -907,7 +907,7 @@ Namespace EvvaLinXpress.Control
 
             For i As Integer = 0 To fo.Operands.Count - 1
                 If TypeOf fo.Operands(i) Is OperandProperty Then
-                    Dim lo As String = CStr(CType(fo.Operands(i), OperandProperty).PropertyName)
+                    Dim lo As String = CType(fo.Operands(i), OperandProperty).PropertyName
 
                     ' A property unknown to the lookup is named "Unknown".
                     asn.EvvaLinObjectName = If(_objectLookup.ContainsKey(lo), _objectLookup(lo).ObjectModelText, "Unknown")
@@ -921,7 +921,7 @@ Namespace EvvaLinXpress.Control
                             ' parse, the catch falls back to Equals.
                             ltComparer = DirectCast([Enum].Parse(GetType(EvvaLinObjectModelInformation.DataTypeComparersEnum), ro.Value.ToString()), EvvaLinObjectModelInformation.DataTypeComparersEnum)
                         Else
-                            asn.DataKey = CStr(If(ro.Value IsNot Nothing, ro.Value.ToString(), Nothing))
+                            asn.DataKey = If(ro.Value IsNot Nothing, ro.Value.ToString(), Nothing)
                             asn.DataValue = asn.DataKey
                         End If
                     Catch ex As Exception
@@ -935,10 +935,10 @@ Namespace EvvaLinXpress.Control
                     ' text land in the right slots whichever order they arrive in.
                     Select Case ltComparer
                         Case EvvaLinObjectModelInformation.DataTypeComparersEnum.HasRole, EvvaLinObjectModelInformation.DataTypeComparersEnum.NotHasRole
-                            If IsGuid(CType(co, OperandValue).Value.ToString()) Then
-                                asn.DataKey = CType(co, OperandValue).Value.ToString()
+                            If IsGuid(co.Value.ToString()) Then
+                                asn.DataKey = co.Value.ToString()
                             Else
-                                asn.DataValue = CType(co, OperandValue).Value.ToString()
+                                asn.DataValue = co.Value.ToString()
                             End If
                         Case Else
                             'This is bad, use constant value
@@ -998,8 +998,8 @@ Namespace EvvaLinXpress.Control
             ' name back through GetGroupTypeByMenuString, so menu strings must round-trip to the
             ' same group type.
             If (node.NodeType = AbstractSearch.SearchType.AnyMeetsNode) Then
-                node.EvvaLinObjectName = CStr(GroupTypeEnumHelper.GetMenuStringByGroupType(CInt(go.OperatorType)))
-                node.EvvaLinObjectKey = CStr(GroupTypeEnumHelper.GetMenuStringByGroupType(CInt(go.OperatorType)))
+                node.EvvaLinObjectName = GroupTypeEnumHelper.GetMenuStringByGroupType(CInt(go.OperatorType))
+                node.EvvaLinObjectKey = GroupTypeEnumHelper.GetMenuStringByGroupType(CInt(go.OperatorType))
             End If
             node.ChildrenNodes = New List(Of AbstractSearch.AbstractSearchNode)
 
