@@ -684,15 +684,15 @@ Public Class ManagedComputerMemorySlotInformation
             ' The -1 start survives when the list is empty or every Speed is Nothing, so -1
             ' means no speed was reported. A slot with speed 0 does replace it, so all-zero
             ' speeds give 0.
-            Dim total As Long = -1
+            Dim maxSpeed As Long = -1
             For Each slot In MemorySlots
                 ' A Nothing Speed makes this comparison unknown, which If treats as false, so
                 ' such slots are skipped. Example: speeds 2400, Nothing, 0 and 2133 give 2400.
-                If slot.Speed > total Then
-                    total = slot.Speed
+                If slot.Speed > maxSpeed Then
+                    maxSpeed = slot.Speed
                 End If
             Next
-            Return total
+            Return maxSpeed
         End Get
     End Property
 
@@ -707,21 +707,21 @@ Public Class ManagedComputerMemorySlotInformation
             End If
             ' The -1 here marks that no positive speed has been seen yet. It is also what the
             ' property returns when no slot has a speed above 0.
-            Dim total As Long = -1
+            Dim minSpeed As Long = -1
             For Each slot In MemorySlots
                 ' Zero and Nothing speeds are skipped so that empty slots cannot become the
                 ' minimum. Example: speeds 2400, Nothing, 0 and 2133 give 2133.
                 If slot.Speed > 0 Then
-                    If total = -1 Then
-                        total = slot.Speed
+                    If minSpeed = -1 Then
+                        minSpeed = slot.Speed
                     Else
-                        If (slot.Speed < total) Then
-                            total = slot.Speed
+                        If (slot.Speed < minSpeed) Then
+                            minSpeed = slot.Speed
                         End If
                     End If
                 End If
             Next
-            Return total
+            Return minSpeed
         End Get
     End Property
 

@@ -71,9 +71,9 @@ Public Class ManagedComputerNetworkCardInformation
    Dim macList As New Hashtable
    Using ncEnum = NetworkCards.GetEnumerator()
     While ncEnum.MoveNext()
-     Dim thisMac As IManagedComputerNetworkCard = ncEnum.Current()
-     If Not String.IsNullOrEmpty(thisMac.MAC) AndAlso Not macList.Contains(thisMac.MAC) Then
-      macList.Add(thisMac.MAC, thisMac.MAC)
+     Dim thisCard As IManagedComputerNetworkCard = ncEnum.Current()
+     If Not String.IsNullOrEmpty(thisCard.MAC) AndAlso Not macList.Contains(thisCard.MAC) Then
+      macList.Add(thisCard.MAC, thisCard.MAC)
      End If
     End While
    End Using

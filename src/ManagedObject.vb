@@ -290,19 +290,19 @@ Public Class ManagedObject
     Protected Function GetStaticFieldMapNamesForType(typeName As String) As List(Of String)
         Dim ret As New List(Of String)
 
-        For Each pi In MyPropertyManager.PropertyDictionary.Keys
-            Dim usage As UsageInformationAttribute = MyPropertyManager.GetCustomAttribute(Of UsageInformationAttribute)(MyPropertyManager.PropertyDictionary(pi))
+        For Each propertyName In MyPropertyManager.PropertyDictionary.Keys
+            Dim usage As UsageInformationAttribute = MyPropertyManager.GetCustomAttribute(Of UsageInformationAttribute)(MyPropertyManager.PropertyDictionary(propertyName))
             If (usage Is Nothing OrElse usage.MyUsage <> UsageInformationAttribute.Usage.Invisible) Then
-                If (GetType(IManagedObject).IsAssignableFrom(MyPropertyManager.PropertyDictionary(pi).PropertyType)) Then
-                    Dim baseFm As String = String.Format("{0}.{1}", typeName, pi)
+                If (GetType(IManagedObject).IsAssignableFrom(MyPropertyManager.PropertyDictionary(propertyName).PropertyType)) Then
+                    Dim baseFm As String = String.Format("{0}.{1}", typeName, propertyName)
                     ' A value of an IManagedObject-typed property must also be a ManagedObject, or
                     ' this assignment fails.
-                    Dim managed As ManagedObject = MyPropertyManager.PropertyDictionary(pi).GetValue(Me)
+                    Dim managed As ManagedObject = MyPropertyManager.PropertyDictionary(propertyName).GetValue(Me)
                     If (managed IsNot Nothing) Then
                         ret.AddRange(managed.GetStaticFieldMapNamesForType(baseFm))
                     End If
                 Else
-                    ret.Add(String.Format("{0}.{1}", typeName, pi))
+                    ret.Add(String.Format("{0}.{1}", typeName, propertyName))
                 End If
             End If
         Next

@@ -266,22 +266,22 @@ Public Class ManagedPossibility
         ' For Each over an XmlNode walks its child nodes. Names not listed are ignored, and if a
         ' name repeats, the last node wins. Each value goes through its setter, so loading raises
         ' PropertyChanged.
-        For Each attr As XmlNode In argXmlNode
+        For Each childNode As XmlNode In argXmlNode
             ' CInt on text rounds a fraction to even ("2.5" gives 2) and throws
             ' InvalidCastException on empty or non-numeric text.
-            If attr.Name = "PossibilityId" Then PossibilityId = CInt(attr.InnerText)
-            If attr.Name = "TargetType" Then TargetType = CInt(attr.InnerText)
-            If attr.Name = "TargetId" Then TargetId = CInt(attr.InnerText)
-            If attr.Name = "ProductId" Then ProductId = CInt(attr.InnerText)
-            If attr.Name = "Importance" Then Importance = CInt(attr.InnerText)
-            If attr.Name = "Quantity" Then Quantity = CInt(attr.InnerText)
-            If attr.Name = "PossibilityName" Then PossibilityName = attr.InnerText
-            If attr.Name = "PossibilityText" Then PossibilityText = attr.InnerText
-            If attr.Name = "LastQuoteId" Then LastQuoteId = CInt(attr.InnerText)
-            If attr.Name = "LastUpdate" Then LastUpdate = CDate(attr.InnerText)
-            If attr.Name = "LastQuoteDate" Then LastQuoteDate = CDate(attr.InnerText)
-            If attr.Name = "LastQuotePrice" Then LastQuotePrice = CDbl(attr.InnerText)
-            If attr.Name = "LastQuoteQuantity" Then LastQuoteQuantity = CInt(attr.InnerText)
+            If childNode.Name = "PossibilityId" Then PossibilityId = CInt(childNode.InnerText)
+            If childNode.Name = "TargetType" Then TargetType = CInt(childNode.InnerText)
+            If childNode.Name = "TargetId" Then TargetId = CInt(childNode.InnerText)
+            If childNode.Name = "ProductId" Then ProductId = CInt(childNode.InnerText)
+            If childNode.Name = "Importance" Then Importance = CInt(childNode.InnerText)
+            If childNode.Name = "Quantity" Then Quantity = CInt(childNode.InnerText)
+            If childNode.Name = "PossibilityName" Then PossibilityName = childNode.InnerText
+            If childNode.Name = "PossibilityText" Then PossibilityText = childNode.InnerText
+            If childNode.Name = "LastQuoteId" Then LastQuoteId = CInt(childNode.InnerText)
+            If childNode.Name = "LastUpdate" Then LastUpdate = CDate(childNode.InnerText)
+            If childNode.Name = "LastQuoteDate" Then LastQuoteDate = CDate(childNode.InnerText)
+            If childNode.Name = "LastQuotePrice" Then LastQuotePrice = CDbl(childNode.InnerText)
+            If childNode.Name = "LastQuoteQuantity" Then LastQuoteQuantity = CInt(childNode.InnerText)
         Next
     End Sub
 

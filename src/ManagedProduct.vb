@@ -167,18 +167,18 @@ Public Class ManagedProduct
 
     Public Sub RetrieveFromXml(argXmlNode As XmlNode) Implements IManagedObject.RetrieveFromXml
 
-        For Each attr As XmlNode In argXmlNode
+        For Each childNode As XmlNode In argXmlNode
             ' CInt throws InvalidCastException on empty or non-numeric text and rounds a fraction
             ' to even.
-            If attr.Name = "ProductId" Then ProductId = CInt(attr.InnerText)
-            If attr.Name = "VendorId" Then VendorId = CInt(attr.InnerText)
-            If attr.Name = "ProductName" Then ProductName = attr.InnerText
-            If attr.Name = "ProductDescription" Then ProductDescription = attr.InnerText
+            If childNode.Name = "ProductId" Then ProductId = CInt(childNode.InnerText)
+            If childNode.Name = "VendorId" Then VendorId = CInt(childNode.InnerText)
+            If childNode.Name = "ProductName" Then ProductName = childNode.InnerText
+            If childNode.Name = "ProductDescription" Then ProductDescription = childNode.InnerText
             ' CDbl reads the text with the current culture's number format, so a decimal separator
             ' written under one culture may parse differently under another.
-            If attr.Name = "Price" Then Price = CDbl(attr.InnerText)
-            If attr.Name = "ProductSku" Then ProductSku = attr.InnerText
-            If attr.Name = "ProductType" Then ProductType = CInt(attr.InnerText)
+            If childNode.Name = "Price" Then Price = CDbl(childNode.InnerText)
+            If childNode.Name = "ProductSku" Then ProductSku = childNode.InnerText
+            If childNode.Name = "ProductType" Then ProductType = CInt(childNode.InnerText)
         Next
 
     End Sub

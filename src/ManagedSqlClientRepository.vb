@@ -243,17 +243,17 @@ Friend Class ManagedSqlClientRepository
                                 Dim desc As String = ""
                                 Dim relatedTable As String = ""
                                 Dim fieldAccess As String = ""
-                                Dim dt As EvvaLinObjectModelInformation.DataTypeEnum = Nothing
+                                Dim dataType As EvvaLinObjectModelInformation.DataTypeEnum = Nothing
 
                                 ' FType 0 and any unknown value are text, 1 is boolean, and 2 is a
                                 ' list stored as text.
                                 Select Case edfrow(4).ToString
                                     Case "0"
-                                        dt = EvvaLinObjectModelInformation.DataTypeEnum.TypeText
+                                        dataType = EvvaLinObjectModelInformation.DataTypeEnum.TypeText
                                     Case "1"
-                                        dt = EvvaLinObjectModelInformation.DataTypeEnum.TypeBoolean
+                                        dataType = EvvaLinObjectModelInformation.DataTypeEnum.TypeBoolean
                                     Case "2"
-                                        dt = EvvaLinObjectModelInformation.DataTypeEnum.TypeText
+                                        dataType = EvvaLinObjectModelInformation.DataTypeEnum.TypeText
                                         Dim listitems As String()
                                         ' Fill holds the list items separated by ~, optionally
                                         ' followed by | and a description. Only the part before
@@ -284,18 +284,18 @@ Friend Class ManagedSqlClientRepository
                                         End If
 
                                     Case Else
-                                        dt = EvvaLinObjectModelInformation.DataTypeEnum.TypeText
+                                        dataType = EvvaLinObjectModelInformation.DataTypeEnum.TypeText
                                 End Select
                                 ' For any field type, the description is the text between the
                                 ' first and second | of Fill: Red~Blue|Pick one gives Pick one.
-                                Dim intArray = edfrow(3).ToString.Split("|"c)
-                                If intArray.Count > 1 Then
-                                    desc = intArray(1)
+                                Dim fillParts = edfrow(3).ToString.Split("|"c)
+                                If fillParts.Count > 1 Then
+                                    desc = fillParts(1)
                                 End If
                                 ' Keyed by LTGuid rather than by name, so two fields with the same
                                 ' section and name still get separate entries.
                                 AddModelInformation(_clientObjectModelLookup, "Client.Edf." & edfrow(0).ToString,
-                       fieldmap, "", dt, collectionNode, relatedTable, fieldAccess, desc, "")
+                       fieldmap, "", dataType, collectionNode, relatedTable, fieldAccess, desc, "")
                             Next
                         End If
                     End Using

@@ -28,8 +28,8 @@ Public Class CustomCriteriaToTreeProcessor : Inherits CriteriaToTreeProcessor
         If GroupTypeEnumHelper.IsValidType(operatorType) Then
             ' Model is a non-public property, read through reflection. If the property is absent,
             ' GetValue throws; if it is not a WinFilterTreeNodeModel, the node gets Nothing.
-            Dim factoryMethod = Factory.GetType().GetProperty("Model", BindingFlags.NonPublic Or BindingFlags.Instance)
-            Dim model As WinFilterTreeNodeModel = TryCast(factoryMethod.GetValue(Factory, Nothing), WinFilterTreeNodeModel)
+            Dim modelProperty = Factory.GetType().GetProperty("Model", BindingFlags.NonPublic Or BindingFlags.Instance)
+            Dim model As WinFilterTreeNodeModel = TryCast(modelProperty.GetValue(Factory, Nothing), WinFilterTreeNodeModel)
             Dim newNode = New CustomGroupNode(model)
             newNode.NodeType = theOperator.OperatorType
             Dim node As CustomGroupNode = newNode
@@ -74,8 +74,8 @@ Public Class CustomCriteriaToTreeProcessor : Inherits CriteriaToTreeProcessor
                                                                         BindingFlags.Public Or BindingFlags.Instance, Nothing, _
                                                                         New Type() {GetType(FunctionOperator)}, Nothing)
         If theOperator.OperatorType = FunctionOperatorType.Custom Then
-            Dim factoryMethod = Factory.GetType().GetProperty("Model", BindingFlags.NonPublic Or BindingFlags.Instance)
-            Dim model As WinFilterTreeNodeModel = TryCast(factoryMethod.GetValue(Factory, Nothing), WinFilterTreeNodeModel)
+            Dim modelProperty = Factory.GetType().GetProperty("Model", BindingFlags.NonPublic Or BindingFlags.Instance)
+            Dim model As WinFilterTreeNodeModel = TryCast(modelProperty.GetValue(Factory, Nothing), WinFilterTreeNodeModel)
             Dim node As New CustomClauseNode(model)
             ' The first operand carries the clause name as text. Braces and quotes are trimmed
             ' from both ends, so "'Abc'" becomes "Abc". At least two operands are required.
@@ -179,8 +179,8 @@ Public Class CustomCriteriaToTreeProcessor : Inherits CriteriaToTreeProcessor
                 If theOperator.OperatorType <> UnaryOperatorType.Not Then
                     Throw New UnknownObjectException("Error evaluting Unary operator operand; Invalid operatortype {0}", theOperator.OperatorType)
                 End If
-                Dim factoryMethod = Factory.GetType().GetProperty("Model", BindingFlags.NonPublic Or BindingFlags.Instance)
-                Dim model As WinFilterTreeNodeModel = TryCast(factoryMethod.GetValue(Factory, Nothing), WinFilterTreeNodeModel)
+                Dim modelProperty = Factory.GetType().GetProperty("Model", BindingFlags.NonPublic Or BindingFlags.Instance)
+                Dim model As WinFilterTreeNodeModel = TryCast(modelProperty.GetValue(Factory, Nothing), WinFilterTreeNodeModel)
                 ' A negated single clause becomes a NotAnd group with that clause as its only
                 ' child.
                 Dim newNode = New CustomGroupNode(model)

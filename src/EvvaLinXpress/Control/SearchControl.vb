@@ -1282,7 +1282,7 @@ Namespace EvvaLinXpress.Control
         End Function
 
         Private Function GetCriteriaOperandForUnaryOperator(node As AbstractSearch.AbstractSearchNode) As CriteriaOperator
-            Dim [cType] As EvvaLinObjectModelInformation.DataTypeEnum = GetModelType(node.EvvaLinObjectKey)
+            Dim dataType As EvvaLinObjectModelInformation.DataTypeEnum = GetModelType(node.EvvaLinObjectKey)
 
             Select Case node.NodeType
                 Case AbstractSearch.SearchType.AndNode,
@@ -1300,7 +1300,7 @@ Namespace EvvaLinXpress.Control
                             Return CreateFunctionOperatorFromNode(node)
                         Case EvvaLinObjectModelInformation.DataTypeComparersEnum.NotTextLike
                             'Should be binary
-                            Dim bo As BinaryOperator = New BinaryOperator With {.LeftOperand = New OperandProperty(node.EvvaLinObjectKey), .OperatorType = ConvertBinaryOperatorType(node.EvvaLinModeOperator), .RightOperand = New OperandValue(ConvertDataValueType([cType], node.DataValue))}
+                            Dim bo As BinaryOperator = New BinaryOperator With {.LeftOperand = New OperandProperty(node.EvvaLinObjectKey), .OperatorType = ConvertBinaryOperatorType(node.EvvaLinModeOperator), .RightOperand = New OperandValue(ConvertDataValueType(dataType, node.DataValue))}
                             Return bo
                         Case Else
                             Throw New UnknownObjectException("Operator type does not belong to a Unary operator, was attempted anyway: {0}", node.EvvaLinModeOperator)

@@ -31,8 +31,8 @@ Namespace Common.Metrics.Templates.ComputerTemplates
                     ' Captures the quoted text after a colon with an optional space. The greedy
                     ' group runs to the last quote on the line. When several entries match, the
                     ' loop keeps overwriting, so the last one wins.
-                    Dim regEx As System.Text.RegularExpressions.MatchCollection = System.Text.RegularExpressions.Regex.Matches(configInfo, ":\s?""(.*)""")
-                    For Each entry As System.Text.RegularExpressions.Match In regEx
+                    Dim addressMatches As System.Text.RegularExpressions.MatchCollection = System.Text.RegularExpressions.Regex.Matches(configInfo, ":\s?""(.*)""")
+                    For Each entry As System.Text.RegularExpressions.Match In addressMatches
                         Me.RemoteAddress = entry.Groups(1).Value
                     Next
                 Catch ex As Exception

@@ -132,117 +132,117 @@ Namespace Common.Metrics.Templates.ComputerTemplates
         ''' </summary>
         Public Function GetCustomVirtualValues() As List(Of IMetricVirtualValue) Implements IMetricTemplate.GetCustomVirtualValues
 
-            Dim instructions As New List(Of IMetricVirtualValue)
-            instructions.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PID,
+            Dim virtualValues As New List(Of IMetricVirtualValue)
+            virtualValues.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PID,
                                                             .ValueType = IMetricVirtualValue.ValueTypes.Int,
                                                             .ValueDescription = "The PID of the process",
                                                             .CondenseMethod = IMetricVirtualValue.CondenseMethods.LastValue,
                                                             .IsArchived = True})
 
             ' This is the only column with a ValueSize and the only one not marked as archived.
-            instructions.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PROCESS_NAME,
+            virtualValues.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PROCESS_NAME,
                                                             .ValueType = IMetricVirtualValue.ValueTypes.String,
                                                             .ValueSize = 100,
                                                             .ValueDescription = "Process that was investigated",
                                                             .CondenseMethod = IMetricVirtualValue.CondenseMethods.LastValue})
 
-            instructions.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_IS_PROCESS_SUS,
+            virtualValues.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_IS_PROCESS_SUS,
                                                             .ValueType = IMetricVirtualValue.ValueTypes.String,
                                                             .ValueDescription = "True if all the threads are suspended",
                                                             .CondenseMethod = IMetricVirtualValue.CondenseMethods.LastValue,
                                                             .IsArchived = True})
 
-            instructions.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_USER,
+            virtualValues.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_USER,
                                                             .ValueType = IMetricVirtualValue.ValueTypes.String,
                                                             .ValueDescription = "The user that started the process",
                                                             .CondenseMethod = IMetricVirtualValue.CondenseMethods.LastValue,
                                                             .IsArchived = True})
 
-            instructions.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PROCESS_PATH,
+            virtualValues.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PROCESS_PATH,
                                                             .ValueType = IMetricVirtualValue.ValueTypes.String,
                                                             .ValueDescription = "The EXE path of the process",
                                                             .CondenseMethod = IMetricVirtualValue.CondenseMethods.LastValue,
                                                             .IsArchived = True})
 
-            instructions.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PROCESS_COMMAND_LINE,
+            virtualValues.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PROCESS_COMMAND_LINE,
                                                             .ValueType = IMetricVirtualValue.ValueTypes.String,
                                                             .ValueDescription = "The command line of the process",
                                                             .CondenseMethod = IMetricVirtualValue.CondenseMethods.LastValue,
                                                             .IsArchived = True})
 
-            instructions.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PROCESS_READ_OPERATION_COUNT,
+            virtualValues.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PROCESS_READ_OPERATION_COUNT,
                                                             .ValueType = IMetricVirtualValue.ValueTypes.Long,
                                                             .ValueDescription = "The number of read operations performed",
                                                             .CondenseMethod = IMetricVirtualValue.CondenseMethods.LastValue,
                                                             .IsArchived = True})
 
-            instructions.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PROCESS_WRITE_OPERATION_COUNT,
+            virtualValues.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PROCESS_WRITE_OPERATION_COUNT,
                                                             .ValueType = IMetricVirtualValue.ValueTypes.Long,
                                                             .ValueDescription = "The number of write operations performed",
                                                             .CondenseMethod = IMetricVirtualValue.CondenseMethods.LastValue,
                                                             .IsArchived = True})
 
-            instructions.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PROCESS_READ_TRANS_COUNT,
+            virtualValues.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PROCESS_READ_TRANS_COUNT,
                                                             .ValueType = IMetricVirtualValue.ValueTypes.Long,
                                                             .ValueDescription = "The amount of data read",
                                                             .CondenseMethod = IMetricVirtualValue.CondenseMethods.LastValue,
                                                             .IsArchived = True})
 
-            instructions.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PROCESS_WRITE_TRANS_COUNT,
+            virtualValues.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PROCESS_WRITE_TRANS_COUNT,
                                                             .ValueType = IMetricVirtualValue.ValueTypes.Long,
                                                             .ValueDescription = "The amount of data written",
                                                             .CondenseMethod = IMetricVirtualValue.CondenseMethods.LastValue,
                                                             .IsArchived = True})
 
-            instructions.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_CPU_TIME,
+            virtualValues.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_CPU_TIME,
                                                             .ValueType = IMetricVirtualValue.ValueTypes.Int,
                                                             .ValueDescription = "CPU processing time used",
                                                             .CondenseMethod = IMetricVirtualValue.CondenseMethods.LastValue,
                                                             .IsArchived = True})
 
-            instructions.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PROCESS_HANDLE_COUNT,
+            virtualValues.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PROCESS_HANDLE_COUNT,
                                                             .ValueType = IMetricVirtualValue.ValueTypes.Int,
                                                             .ValueDescription = "The total number of handles currently open by this process.",
                                                             .CondenseMethod = IMetricVirtualValue.CondenseMethods.LastValue,
                                                             .IsArchived = True})
 
-            instructions.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PROCESS_THREAD_COUNT,
+            virtualValues.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PROCESS_THREAD_COUNT,
                                                             .ValueType = IMetricVirtualValue.ValueTypes.Int,
                                                             .ValueDescription = "The number of active threads in this process",
                                                             .CondenseMethod = IMetricVirtualValue.CondenseMethods.LastValue,
                                                             .IsArchived = True})
 
-            instructions.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_WORKING_SET_64,
+            virtualValues.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_WORKING_SET_64,
                                                             .ValueType = IMetricVirtualValue.ValueTypes.Long,
                                                             .ValueDescription = "The amount of physical memory, in bytes, allocated for the associated process.",
                                                             .CondenseMethod = IMetricVirtualValue.CondenseMethods.LastValue,
                                                             .IsArchived = True})
 
-            instructions.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PEAK_WORKING_SET_64,
+            virtualValues.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PEAK_WORKING_SET_64,
                                                             .ValueType = IMetricVirtualValue.ValueTypes.Long,
                                                             .ValueDescription = "The maximum amount of physical memory, in bytes, used by the associated process",
                                                             .CondenseMethod = IMetricVirtualValue.CondenseMethods.LastValue,
                                                             .IsArchived = True})
 
-            instructions.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PRIVATE_MEM_SIZE_64,
+            virtualValues.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PRIVATE_MEM_SIZE_64,
                                                             .ValueType = IMetricVirtualValue.ValueTypes.Long,
                                                             .ValueDescription = "The amount of private memory, in bytes, allocated for the associated process.",
                                                             .CondenseMethod = IMetricVirtualValue.CondenseMethods.LastValue,
                                                             .IsArchived = True})
 
-            instructions.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_VIRT_MEM_USAGE_64,
+            virtualValues.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_VIRT_MEM_USAGE_64,
                                                             .ValueType = IMetricVirtualValue.ValueTypes.Long,
                                                             .ValueDescription = "The amount of the virtual memory, in bytes, allocated for the associated process.",
                                                             .CondenseMethod = IMetricVirtualValue.CondenseMethods.LastValue,
                                                             .IsArchived = True})
 
-            instructions.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PEAK_VIRT_MEM_USAGE_64,
+            virtualValues.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_PEAK_VIRT_MEM_USAGE_64,
                                                             .ValueType = IMetricVirtualValue.ValueTypes.Long,
                                                             .ValueDescription = "The maximum virtual address space the process has used at any one time.",
                                                             .CondenseMethod = IMetricVirtualValue.CondenseMethods.LastValue,
                                                             .IsArchived = True})
 
-            Return instructions
+            Return virtualValues
         End Function
 
         Public Function GetPreArrayEnumerationInstructions() As List(Of IDataGatherInstruction) Implements IMetricTemplate.GetPreArrayEnumerationInstructions
@@ -401,8 +401,8 @@ Namespace Common.Metrics.Templates.ComputerTemplates
                     ' The collected value must be a TimeSpan, or the cast throws and the Catch
                     ' ends collection. The TimeSpan itself is stored and is later published with
                     ' ValueTypes.TimeSpan.
-                    Dim panelCpuTime = CType(collectedData.Item(String.Format("{0}.{1}.TotalProcessorTime", targetKey, processID)), TimeSpan)
-                    vr.DataValues.Add(COLUMN_NAME_CPU_TIME, panelCpuTime)
+                    Dim cpuTime = CType(collectedData.Item(String.Format("{0}.{1}.TotalProcessorTime", targetKey, processID)), TimeSpan)
+                    vr.DataValues.Add(COLUMN_NAME_CPU_TIME, cpuTime)
 
                     vr.DataValues.Add(COLUMN_NAME_PROCESS_HANDLE_COUNT, collectedData.Item(String.Format("{0}.{1}.HandleCount", targetKey, processID)))
 
