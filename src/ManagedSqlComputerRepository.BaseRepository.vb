@@ -508,10 +508,10 @@ Partial Public Class ManagedSqlComputerRepository
     ''' </summary>
     Public Function GetObjectModelLookupInformation(Optional doRefresh As Boolean = False) As Dictionary(Of String, EvvaLinObjectModelInformation) Implements IManagedComputerRepository.GetObjectModelLookupInformation
         Dim sqlStatement As String
-        Dim tmpLookup As Dictionary(Of String, EvvaLinObjectModelInformation) = Nothing
+        Dim relatedLookup As Dictionary(Of String, EvvaLinObjectModelInformation) = Nothing
         Dim evvaLinDataType As EvvaLinObjectModelInformation.DataTypeEnum
         Dim valueSelectStatement As String
-        Dim valueValueList As String
+        Dim helpText As String
         Dim valueJoinList As String
         Dim valueWhereList As String
         Dim objModInfo As EvvaLinObjectModelInformation
@@ -2777,7 +2777,7 @@ Partial Public Class ManagedSqlComputerRepository
                                 ' These are reset for each row so that one field's list does not
                                 ' carry over into the next.
                                 valueSelectStatement = ""
-                                valueValueList = ""
+                                helpText = ""
                                 valueJoinList = ""
                                 valueWhereList = ""
 
@@ -2832,7 +2832,7 @@ Partial Public Class ManagedSqlComputerRepository
                                 ' passed along as well. Any later '|' parts are ignored.
                                 columnListArray = row.Item(3).ToString.Split("|"c)
                                 If columnListArray.Count > 1 Then
-                                    valueValueList = columnListArray(1)
+                                    helpText = columnListArray(1)
                                 End If
 
                                 ' The key is Computer.Edf.<LTGuid>, matching
@@ -2846,20 +2846,20 @@ Partial Public Class ManagedSqlComputerRepository
                                                                       valueSelectStatement,
                                                                       valueJoinList,
                                                                       valueWhereList,
-                                                                      valueValueList,
+                                                                      helpText,
                                                                       "")
                             Next
                         End If
                     End Using
                 End If
                 ' Get additional items from related entities
-                tmpLookup = CType(_context.Clients(), ManagedSqlClientRepository).GetObjectModelLookupInformation(doRefresh)
+                relatedLookup = CType(_context.Clients(), ManagedSqlClientRepository).GetObjectModelLookupInformation(doRefresh)
                 ' The client entries are re-rooted under Computer., so a client key K becomes
                 ' Computer.K. The CType above requires _context.Clients() to be a
                 ' ManagedSqlClientRepository, and any other type throws InvalidCastException.
-                For Each keyEntry As String In tmpLookup.Keys
+                For Each keyEntry As String In relatedLookup.Keys
                     objModInfo = New EvvaLinObjectModelInformation
-                    objModInfo = CType(tmpLookup(keyEntry).Clone(), EvvaLinObjectModelInformation)
+                    objModInfo = CType(relatedLookup(keyEntry).Clone(), EvvaLinObjectModelInformation)
                     newKey = "Computer." + objModInfo.ObjectModelKey
                     newText = "Computer." + objModInfo.ObjectModelText
                     newCollectionNodes = objModInfo.CollectionNodes
@@ -2880,10 +2880,10 @@ Partial Public Class ManagedSqlComputerRepository
                 ' The same re-rooting is applied to location entries, with Location. added to
                 ' collection nodes. _context.Locations() must be a ManagedSqlLocationRepository.
                 ' Location entries replace any earlier entry that has the same key.
-                tmpLookup = CType(_context.Locations(), ManagedSqlLocationRepository).GetObjectModelLookupInformation(doRefresh)
-                For Each keyEntry As String In tmpLookup.Keys
+                relatedLookup = CType(_context.Locations(), ManagedSqlLocationRepository).GetObjectModelLookupInformation(doRefresh)
+                For Each keyEntry As String In relatedLookup.Keys
                     objModInfo = New EvvaLinObjectModelInformation
-                    objModInfo = CType(tmpLookup(keyEntry).Clone(), EvvaLinObjectModelInformation)
+                    objModInfo = CType(relatedLookup(keyEntry).Clone(), EvvaLinObjectModelInformation)
                     newKey = "Computer." + objModInfo.ObjectModelKey
                     newText = "Computer." + objModInfo.ObjectModelText
                     newCollectionNodes = objModInfo.CollectionNodes

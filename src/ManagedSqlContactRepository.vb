@@ -205,8 +205,8 @@ Public Class ManagedSqlContactRepository
                 For Each dtrow As DataRow In dataset.Tables(0).Rows
                     ' The key is "Contact.Edf." plus LTGuid and the value is "Contact.Edf." plus
                     ' Name. Both are read by position: column 0 is LTGuid, column 1 is Name.
-                    Dim idx As New KeyValuePair(Of String, String)("Contact.Edf." + dtrow(0).ToString(), "Contact.Edf." + dtrow(1).ToString())
-                    retval.Add(idx)
+                    Dim fieldMapEntry As New KeyValuePair(Of String, String)("Contact.Edf." + dtrow(0).ToString(), "Contact.Edf." + dtrow(1).ToString())
+                    retval.Add(fieldMapEntry)
                 Next
             End If
         End Using
@@ -219,26 +219,26 @@ Public Class ManagedSqlContactRepository
     ''' </summary>
     Public Function GetExtraFieldData(contactId As Integer) As IList(Of IManagedExtraFieldData) Implements IManagedContactRepository.GetExtraFieldData
         Dim retval As New List(Of IManagedExtraFieldData)
-        Dim contactIdsSeen As New HashSet(Of Integer)
+        Dim extraFieldIdsSeen As New HashSet(Of Integer)
         ' Rows for the contact and rows with id 0 are both fetched. With a positive contactId,
         ' DESC ordering puts the contact's rows ahead of the id-0 rows.
         Dim sql As String = String.Format("SELECT efd.id,efd.ExtraFieldId, efd.Value,ef.Name,ef.LTGuid FROM ExtraField ef JOIN ExtraFieldData efd ON (ef.ID = efd.ExtraFieldID) WHERE (efd.ID={0} OR efd.id=0) AND ef.form = 13 ORDER BY Efd.id DESC ", contactId)
-        Dim idxContactId As Integer
+        Dim extraFieldId As Integer
 
         Using dataSet = _sqlRepository.RetrieveDataSet(sql)
             If SqlHelper.IsDataSetPopulated(dataSet) Then
                 For Each row As DataRow In dataSet.Tables(0).Rows
-                    idxContactId = CInt(row("ExtraFieldId"))
+                    extraFieldId = CInt(row("ExtraFieldId"))
                     ' Only the first row seen for each ExtraFieldId is kept, so the contact's own
                     ' value wins over the id-0 default.
-                    If Not contactIdsSeen.Contains(idxContactId) Then
+                    If Not extraFieldIdsSeen.Contains(extraFieldId) Then
                         Dim extraFieldData As New ManagedExtraFieldData
                         extraFieldData.ExtraFieldId = CInt(row("ExtraFieldId"))
                         extraFieldData.ExtraFieldName = row("Name").ToString()
                         extraFieldData.ExtraFieldValue = row("Value").ToString()
                         extraFieldData.ExtraFieldGuid = row("LTGuid").ToString()
                         retval.Add(extraFieldData)
-                        contactIdsSeen.Add(idxContactId)
+                        extraFieldIdsSeen.Add(extraFieldId)
                     End If
                 Next
             End If
@@ -254,7 +254,7 @@ Public Class ManagedSqlContactRepository
     Public Function GetObjectModelLookupInformation(Optional doRefresh As Boolean = False) As Dictionary(Of String, EvvaLinObjectModelInformation)
         Dim clientLookup As Dictionary(Of String, EvvaLinObjectModelInformation)
         Dim locationLookup As Dictionary(Of String, EvvaLinObjectModelInformation)
-        Dim actualModelKey As String
+        Dim displayText As String
         ' The lookup is built once and cached on this instance. It is rebuilt when it is missing,
         ' when it is empty (so an empty result is rebuilt on every call), or when doRefresh is
         ' set.
@@ -338,14 +338,14 @@ Public Class ManagedSqlContactRepository
                         For Each dtrow As DataRow In dataset.Tables(0).Rows
                             'Extra Data Field.Default.<Extra Field Name>
                             If (dtrow(2).ToString().Length > 0) Then
-                                actualModelKey = "Contact.Extra Data Field." + dtrow(2).ToString() + "." + dtrow(1).ToString()
+                                displayText = "Contact.Extra Data Field." + dtrow(2).ToString() + "." + dtrow(1).ToString()
                             Else
-                                actualModelKey = "Contact.Extra Data Field.Default." + dtrow(1).ToString()
+                                displayText = "Contact.Extra Data Field.Default." + dtrow(1).ToString()
                             End If
                             Dim defaultValue As String = ""
                             Dim helpText As String = ""
-                            Dim collectionNodes As String = ""
-                            Dim collectionNodeId As String = ""
+                            Dim relatedTable As String = ""
+                            Dim fieldAccess As String = ""
                             Dim fldType As EvvaLinObjectModelInformation.DataTypeEnum = Nothing
                             ' FType "0", any unlisted value and "2" all map to text. Only "1" maps
                             ' to boolean, and only "2" gets a default value built from Fill.
@@ -406,10 +406,10 @@ Public Class ManagedSqlContactRepository
                             ' Name. Renaming a field or its section therefore changes only the
                             ' text, and the "Contact.Edf." keys stay aligned with
                             ' GetDynamicFieldMapNames.
-                            ManagedSqlHelpers.AddModelInformation(_contactObjectModelLookup, "Contact.Edf." + dtrow(0).ToString(), actualModelKey, "",
+                            ManagedSqlHelpers.AddModelInformation(_contactObjectModelLookup, "Contact.Edf." + dtrow(0).ToString(), displayText, "",
                                                                   fldType,
                                                                   defaultValue,
-                                                                  collectionNodes, collectionNodeId, helpText, "")
+                                                                  relatedTable, fieldAccess, helpText, "")
 
                         Next
                     End If

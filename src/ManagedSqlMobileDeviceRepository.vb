@@ -125,13 +125,13 @@ Public Class ManagedSqlMobileDeviceRepository
             If SqlHelper.IsDataSetPopulated(dataSet) Then
                 For Each row As DataRow In dataSet.Tables(0).Rows
                     If IsDBNull(row("AppName")) Then Continue For
-                    Dim hardware = New ManagedMobileDeviceApp
+                    Dim app = New ManagedMobileDeviceApp
                     ' The app-less row from the LEFT JOIN is skipped above.
-                    hardware.AppId = CInt(row("AppId"))
-                    If Not IsDBNull(row("AppName")) Then hardware.AppName = row("AppName")
-                    If Not IsDBNull(row("AppVersion")) Then hardware.AppVersion = row("AppVersion")
-                    If Not IsDBNull(row("Entered")) Then hardware.Entered = CDate(row("Entered"))
-                    retrievedApps.Add(hardware)
+                    app.AppId = CInt(row("AppId"))
+                    If Not IsDBNull(row("AppName")) Then app.AppName = row("AppName")
+                    If Not IsDBNull(row("AppVersion")) Then app.AppVersion = row("AppVersion")
+                    If Not IsDBNull(row("Entered")) Then app.Entered = CDate(row("Entered"))
+                    retrievedApps.Add(app)
                 Next
             End If
         End Using

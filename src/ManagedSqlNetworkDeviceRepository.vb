@@ -120,12 +120,12 @@ Public Class ManagedSqlNetworkDeviceRepository
     Public Function GetByDeviceId(argDeviceId As Integer) As IManagedNetworkDevice _
         Implements IManagedNetworkDeviceRepository.GetByDeviceId
 
-        Dim sentinel As New SqlHelper("NetworkDevices")
+        Dim helper As New SqlHelper("NetworkDevices")
         Dim device As New ManagedNetworkDevice
         device.DeviceId = argDeviceId
-        BuildSelectStatement(sentinel)
-        sentinel.AddQuickWhereData("DeviceId", argDeviceId, SqlHelper.ColumnTypes.SqlInteger)
-        Dim sql As String = sentinel.BuildQuickSelectStatmenet()
+        BuildSelectStatement(helper)
+        helper.AddQuickWhereData("DeviceId", argDeviceId, SqlHelper.ColumnTypes.SqlInteger)
+        Dim sql As String = helper.BuildQuickSelectStatmenet()
         Using dSet = _sqlRepository.RetrieveDataSet(sql)
             If Not SqlHelper.IsDataSetPopulated(dSet) Then
                 Return Nothing
@@ -289,7 +289,7 @@ Public Class ManagedSqlNetworkDeviceRepository
         Dim networkDeviceEdfReferences As String
         Dim networkDeviceEdfAdditionalInfo As String
 
-        Dim networkDeviceModelInfo As Dictionary(Of String, EvvaLinObjectModelInformation) = Nothing
+        Dim relatedLookup As Dictionary(Of String, EvvaLinObjectModelInformation) = Nothing
         If _networkDeviceObjectModelLookup Is Nothing _
             OrElse _networkDeviceObjectModelLookup.Count = 0 _
             OrElse doRefresh Then
@@ -623,11 +623,11 @@ Public Class ManagedSqlNetworkDeviceRepository
                 End If
             End Using
 
-            networkDeviceModelInfo = DirectCast(_context.Clients(), ManagedSqlClientRepository).GetObjectModelLookupInformation(doRefresh)
+            relatedLookup = DirectCast(_context.Clients(), ManagedSqlClientRepository).GetObjectModelLookupInformation(doRefresh)
 
-            For Each key As String In networkDeviceModelInfo.Keys
+            For Each key As String In relatedLookup.Keys
                 Dim newObj As New EvvaLinObjectModelInformation
-                newObj = DirectCast(networkDeviceModelInfo(key).Clone, EvvaLinObjectModelInformation)
+                newObj = DirectCast(relatedLookup(key).Clone, EvvaLinObjectModelInformation)
                 newObj.ObjectModelKey = "NetworkDevice." & newObj.ObjectModelKey
                 newObj.ObjectModelText = "NetworkDevice." & newObj.ObjectModelText
                 If newObj.CollectionNodes.Length > 0 Then
@@ -636,11 +636,11 @@ Public Class ManagedSqlNetworkDeviceRepository
                 networkDeviceObjectModelLookup("NetworkDevice." & key) = newObj
             Next
 
-            networkDeviceModelInfo = DirectCast(_context.Locations(), ManagedSqlLocationRepository).GetObjectModelLookupInformation(doRefresh)
+            relatedLookup = DirectCast(_context.Locations(), ManagedSqlLocationRepository).GetObjectModelLookupInformation(doRefresh)
 
-            For Each key As String In networkDeviceModelInfo.Keys
+            For Each key As String In relatedLookup.Keys
                 Dim newObj As New EvvaLinObjectModelInformation
-                newObj = DirectCast(networkDeviceModelInfo(key).Clone, EvvaLinObjectModelInformation)
+                newObj = DirectCast(relatedLookup(key).Clone, EvvaLinObjectModelInformation)
                 newObj.ObjectModelKey = "NetworkDevice." & newObj.ObjectModelKey
                 newObj.ObjectModelText = "NetworkDevice." & newObj.ObjectModelText
                 If newObj.CollectionNodes.Length > 0 Then

@@ -51,7 +51,7 @@ Public Class ManagedSqlTicketCategoryRepository
     Public Function GetAll() As IList(Of IManagedTicketCategory) _
         Implements IManagedTicketCategoryRepository.GetAll
         'Create new empty list to add to
-        Dim tickets = New List(Of IManagedTicketCategory)
+        Dim categories = New List(Of IManagedTicketCategory)
 
         'Get sqlStatment and data
         Dim statement = SqlHelper.BuildSelectStatement("infocategory", "",
@@ -63,19 +63,19 @@ Public Class ManagedSqlTicketCategoryRepository
                 Not SqlHelper.IsDataSetPopulated(dSet) _
                 _
                 Then _
-                Return tickets 'Empty List
+                Return categories 'Empty List
 
             ' Only the first table of the data set is read; each row becomes a new
             ' ManagedTicketCategory.
             For Each row As DataRow In dSet.Tables(0).Rows
-                Dim ticket = New ManagedTicketCategory
+                Dim category = New ManagedTicketCategory
                 'Get data from the row (checks for column before adding)
-                GetSetTableDataFromDataRow(row, ticket)
-                tickets.Add(ticket)
+                GetSetTableDataFromDataRow(row, category)
+                categories.Add(category)
             Next
         End Using
 
-        Return tickets
+        Return categories
     End Function
 
     Function Update(ticketCategory As IManagedTicketCategory) As Integer Implements IManagedTicketCategoryRepository.Update

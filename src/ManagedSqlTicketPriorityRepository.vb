@@ -51,24 +51,24 @@ Public Class ManagedSqlTicketPriorityRepository
     Public Function GetAll() As IList(Of IManagedTicketPriority) _
         Implements IManagedTicketPriorityRepository.GetAll
         'Create new empty list to add to
-        Dim tickets = New List(Of IManagedTicketPriority)
+        Dim priorities = New List(Of IManagedTicketPriority)
 
         'Get sqlStatment and data
         Dim statement = SqlHelper.BuildSelectStatement("TicketPriority", _
                                        "", New String() {"Priority", "Name"})
         Using dSet = _sqlRepository.RetrieveDataSet(statement)
             ' An empty list, never Nothing, is returned when the data set is not populated.
-            If Not SqlHelper.IsDataSetPopulated(dSet) Then Return tickets 'Empty List
+            If Not SqlHelper.IsDataSetPopulated(dSet) Then Return priorities 'Empty List
 
             For Each row As DataRow In dSet.Tables(0).Rows
-                Dim ticket = New ManagedTicketPriority
+                Dim priority = New ManagedTicketPriority
                 'Get data from the row (checks for column before adding)
-                GetSetTableDataFromDataRow(row, ticket)
-                tickets.Add(ticket)
+                GetSetTableDataFromDataRow(row, priority)
+                priorities.Add(priority)
             Next
         End Using
 
-        Return tickets
+        Return priorities
     End Function
 
     Function Update(ticketPriority As IManagedTicketPriority) As Integer Implements IManagedTicketPriorityRepository.Update

@@ -48,24 +48,24 @@ Public Class ManagedSqlTicketStatusRepository
     Public Function GetAll() As IList(Of IManagedTicketStatus) _
         Implements IManagedTicketStatusRepository.GetAll
         'Create new empty list to add to
-        Dim tickets = New List(Of IManagedTicketStatus)
+        Dim statuses = New List(Of IManagedTicketStatus)
 
         'Get sqlStatment and data
         Dim statement = SqlHelper.BuildSelectStatement("TicketStatus",
                                        "", New String() {"TicketStatusId", "TicketStatus"})
         Using dSet = _sqlRepository.RetrieveDataSet(statement)
             ' An unpopulated data set gives an empty list rather than Nothing.
-            If Not SqlHelper.IsDataSetPopulated(dSet) Then Return tickets 'Empty List
+            If Not SqlHelper.IsDataSetPopulated(dSet) Then Return statuses 'Empty List
 
             For Each row As DataRow In dSet.Tables(0).Rows
-                Dim ticket = New ManagedTicketStatus
+                Dim status = New ManagedTicketStatus
                 'Get data from the row (checks for column before adding)
-                GetSetTableDataFromDataRow(row, ticket)
-                tickets.Add(ticket)
+                GetSetTableDataFromDataRow(row, status)
+                statuses.Add(status)
             Next
         End Using
 
-        Return tickets
+        Return statuses
     End Function
 
     Function Update(ticketStatus As IManagedTicketStatus) As Integer Implements IManagedTicketStatusRepository.Update
