@@ -672,10 +672,10 @@ Public Class EvvaLinComparer
             If valueOne.Type <> ValueType.Varchar AndAlso compareType = CInt(Comparers.Between) Then
                 If valueTwo.Value.IndexOf(" and ") > -1 Then
                     Dim values As String() = Split(valueTwo.Value, " and ")
-                    Dim xxTV = New TypedComparisonValue(values(0), valueTwo.Type, valueTwo.Culture)
-                    Dim yyTV = New TypedComparisonValue(values(1), valueTwo.Type, valueTwo.Culture)
-                    Return (DoComparison(valueOne, CInt(Comparers.GreaterThanOrEqual), xxTV, noBlankExistsCheck, onlyPartialStringEquality) _
-                            AndAlso DoComparison(valueOne, CInt(Comparers.LessThanOrEqual), yyTV, noBlankExistsCheck, onlyPartialStringEquality))
+                    Dim lowerBound = New TypedComparisonValue(values(0), valueTwo.Type, valueTwo.Culture)
+                    Dim upperBound = New TypedComparisonValue(values(1), valueTwo.Type, valueTwo.Culture)
+                    Return (DoComparison(valueOne, CInt(Comparers.GreaterThanOrEqual), lowerBound, noBlankExistsCheck, onlyPartialStringEquality) _
+                            AndAlso DoComparison(valueOne, CInt(Comparers.LessThanOrEqual), upperBound, noBlankExistsCheck, onlyPartialStringEquality))
                 Else
                     Logger?.Debug("Between parameter in improper format. Should be 'xx and yy'. No and found. Provided: {0}. Monitor returning false.", valueTwo.Value)
                     Return False

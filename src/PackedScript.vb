@@ -2208,8 +2208,8 @@ Public Class PackedScript
     Public Shared Function DoComparison(ByVal v1 As String, ByVal comparerCode As String, ByVal v2 As String, Optional ByVal noBlankExistsCheck As Boolean = False) As Boolean
         If Not IsNumeric(comparerCode) Then Throw New Exception(String.Format("Non-numeric comparer: `{0}`", comparerCode))
         If Not ComparerLookupDictionary.ContainsKey(CInt(comparerCode)) Then Throw New Exception(String.Format("Invalid comparer: `{0}`  dictionary count: {1}", comparerCode, ComparerLookupDictionary.Count))
-        Dim result As EvvaLinComparer.Comparers = ComparerLookupDictionary.Item(CInt(comparerCode))
-        Return EvvaLinComparer.DoComparison(v1, result, v2, noBlankExistsCheck, False)
+        Dim comparer As EvvaLinComparer.Comparers = ComparerLookupDictionary.Item(CInt(comparerCode))
+        Return EvvaLinComparer.DoComparison(v1, comparer, v2, noBlankExistsCheck, False)
     End Function
 
     ''' <summary>

@@ -275,25 +275,25 @@ Public Module PatchUtilities
         ' that write to the same path download once.
         Dim failedDownloadHash As New Hashtable
         Dim downloadedFileHash As New Hashtable
-        Dim cleanUrl As String
+        Dim localFilePath As String
         If varList Is Nothing Then varList = New Dictionary(Of String, String)
 
         progressLog.AppendLine("Downloading required files")
         For Each nextDownload In definitionBasics.DownloadFiles
-            cleanUrl = patchingHost.ExpandEnvironment(CheckForReplacementVariables(nextDownload.FileLocation, varList))
-            If downloadedFileHash.Contains(cleanUrl) Then
+            localFilePath = patchingHost.ExpandEnvironment(CheckForReplacementVariables(nextDownload.FileLocation, varList))
+            If downloadedFileHash.Contains(localFilePath) Then
                 progressLog.AppendLine(String.Format("   Skipping {0} - already downloaded", nextDownload.DownloadUrl))
             Else
                 progressLog.AppendLine(String.Format("   Attempting to download from {0}", nextDownload.DownloadUrl))
-                If patchingHost.DownloadFile(nextDownload.DownloadUrl, cleanUrl) = True Then
+                If patchingHost.DownloadFile(nextDownload.DownloadUrl, localFilePath) = True Then
                     progressLog.AppendLine("      Succeeded")
-                    If Not downloadedFileHash.ContainsKey(cleanUrl) Then
-                        downloadedFileHash.Add(cleanUrl, nextDownload.DownloadUrl)
+                    If Not downloadedFileHash.ContainsKey(localFilePath) Then
+                        downloadedFileHash.Add(localFilePath, nextDownload.DownloadUrl)
                     End If
                     ' A later entry that succeeds for the same path clears an earlier failure, so
                     ' only paths that never downloaded block the install.
-                    If failedDownloadHash.Contains(cleanUrl) Then
-                        failedDownloadHash.Remove(cleanUrl)
+                    If failedDownloadHash.Contains(localFilePath) Then
+                        failedDownloadHash.Remove(localFilePath)
                     End If
                     ' The alias variable points at the local path, so later commands and scripts
                     ' can refer to the file (varList is never Nothing here, see above).
@@ -301,15 +301,15 @@ Public Module PatchUtilities
                         ' This file has an alias name, create the variable and
                         Dim aliasVarName = nextDownload.AliasNameAsVariable()
                         If varList.ContainsKey(aliasVarName) Then
-                            varList(aliasVarName) = cleanUrl
+                            varList(aliasVarName) = localFilePath
                         Else
-                            varList.Add(aliasVarName, cleanUrl)
+                            varList.Add(aliasVarName, localFilePath)
                         End If
                     End If
                 Else
                     progressLog.AppendLine("      Failed")
-                    If Not failedDownloadHash.Contains(cleanUrl) Then
-                        failedDownloadHash.Add(cleanUrl, nextDownload.DownloadUrl)
+                    If Not failedDownloadHash.Contains(localFilePath) Then
+                        failedDownloadHash.Add(localFilePath, nextDownload.DownloadUrl)
                     End If
                 End If
             End If

@@ -390,8 +390,8 @@ Public Class ScriptInstance
         ' Depth 1 is the master script. Calls are allowed up to depth 14, so the deepest subscript
         ' runs at depth 15. The presence of @disablerecursioncheck@, whatever its value, removes
         ' the limit.
-        Dim sdiConst As Integer = 15
-        If Me.CurrentScriptDepth < sdiConst Then
+        Dim maxScriptDepth As Integer = 15
+        If Me.CurrentScriptDepth < maxScriptDepth Then
             Return True
         End If
 
@@ -436,14 +436,14 @@ Public Class ScriptInstance
     End Sub
 
     Public Sub SafeAddScript(ps As PackedScript)
-        Dim t As Guid = New Guid(ps.ScriptGuid)
+        Dim scriptGuid As Guid = New Guid(ps.ScriptGuid)
 
         SyncLock _lockObject
             ' Globals are copied only the first time a script guid is seen. The calls inside take
             ' _lockObject again, which is allowed because SyncLock can be re-entered on the same
             ' thread.
-            If _knownScripts.ContainsKey(t) = False Then
-                _knownScripts.Add(t, ps)
+            If _knownScripts.ContainsKey(scriptGuid) = False Then
+                _knownScripts.Add(scriptGuid, ps)
                 CopyGlobalVariablesIntoScript(ps)
             End If
         End SyncLock
@@ -1188,12 +1188,12 @@ Public Class ScriptInstance
         knownScriptsNode = myDoc.CreateElement("Scripts")
         rootNode.AppendChild(knownScriptsNode)
 
-        For Each t As Guid In _knownScripts.Keys
+        For Each scriptGuid As Guid In _knownScripts.Keys
 
             Dim thisScriptNode As XmlElement = myDoc.CreateElement("Script")
             knownScriptsNode.AppendChild(thisScriptNode)
-            AddNodeAndValue(myDoc, thisScriptNode, "Guid", t.ToString())
-            AddNodeAndValue(myDoc, thisScriptNode, "Xml", _knownScripts(t).ConvertToXml())
+            AddNodeAndValue(myDoc, thisScriptNode, "Guid", scriptGuid.ToString())
+            AddNodeAndValue(myDoc, thisScriptNode, "Xml", _knownScripts(scriptGuid).ConvertToXml())
         Next
 
         Return myDoc.OuterXml
@@ -1216,27 +1216,27 @@ Public Class ScriptInstance
                 If Not node Is Nothing Then
 
 
-                    Dim ds2 As DataSet
-                    Dim retVal As Object
+                    Dim variableDataSet As DataSet
+                    Dim variableValue As Object
 
 
                     If node.Name = "DS" Then
 
-                        ds2 = New DataSet
+                        variableDataSet = New DataSet
 
                         Using E3 As New System.IO.StringReader(node.InnerText)
-                            ds2.ReadXml(E3)
+                            variableDataSet.ReadXml(E3)
                         End Using
 
-                        retVal = ds2
+                        variableValue = variableDataSet
 
                     Else
-                        retVal = node.InnerText
+                        variableValue = node.InnerText
                     End If
                     If isInternalVariable Then
-                        SetInternalVariableValue(variableName, retVal)
+                        SetInternalVariableValue(variableName, variableValue)
                     Else
-                        SetScriptVariableValue(variableName, retVal, Nothing)
+                        SetScriptVariableValue(variableName, variableValue, Nothing)
                     End If
                     node = node.NextSibling
                 End If

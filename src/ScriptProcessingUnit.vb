@@ -415,7 +415,7 @@ Public Class ScriptProcessingUnit
   ''' <remarks></remarks>
   Public Function ActuateScriptInstance(si As ScriptInstance) As Boolean
     ' Returns True to requeue the instance and False to drop it from the queue.
-    Dim tpOne As String = String.Empty
+    Dim stepToken As String = String.Empty
     Dim functionResult As ScriptFunctionResult
     Dim myParams As New List(Of String)
 
@@ -445,7 +445,7 @@ Public Class ScriptProcessingUnit
             si.CurrentToken = String.Empty
             Dim depth = si.CurrentScriptDepth
             si.LoadCurrentStep()
-            tpOne = si.CurrentToken
+            stepToken = si.CurrentToken
             If si.IsFinished Then
               Return False
             ElseIf si.CurrentScriptDepth < depth Then
@@ -468,7 +468,7 @@ Public Class ScriptProcessingUnit
         End If
       Else
         ' A step still in progress keeps its token from the earlier pass.
-        tpOne = si.CurrentToken
+        stepToken = si.CurrentToken
       End If
 
       AddEvent(ThreadEventLevels.Normal, $"Running Script Function: {si.CurrentStepInformation.FunctionId}")
@@ -491,12 +491,12 @@ Public Class ScriptProcessingUnit
         ' Allow that Scriptfunction to handle the processing of script parameters (usually just DoVariableReplacements)
         sf.ProcessScriptParameters(_myHost, si, mySPs)
         ' Log this step
-        LogCurrentStep(si, _myHost, mySPs, sf, tpOne)
+        LogCurrentStep(si, _myHost, mySPs, sf, stepToken)
 
         ' Now execute the function itself
         Try
           ' Logging happens after ProcessScriptParameters, so the log shows replaced values.
-          functionResult = sf.ExecuteScriptFunction(_myHost, si, mySPs, tpOne)
+          functionResult = sf.ExecuteScriptFunction(_myHost, si, mySPs, stepToken)
           If functionResult.ResultCode = ScriptFunctionResult.ResultCodes.StepFailed Then
             ' The %errorlevel%, %lastfailfunc% and %lastfailparam% variables are set before the
             ' result is handled. An exception skips these assignments, so %errorlevel% keeps its

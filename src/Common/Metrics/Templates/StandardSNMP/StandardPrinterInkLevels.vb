@@ -506,35 +506,35 @@ Public Class StandardPrinterInkLevels
         ' Orders keys numerically by the first part and then the second, so "1.10" sorts after
         ' "1.2". Keys are expected in the "a.b" form produced by the target-key regex.
         resultList.Sort(Function(v1 As LTMC.IMetricVirtualRecord, v2 As LTMC.IMetricVirtualRecord)
-                            Dim IndexSplit1 As String() = v1.RecordKey.Split("."c)
-                            Dim x As Integer
-                            Dim y As Integer
+                            Dim recordKeyParts As String() = v1.RecordKey.Split("."c)
+                            Dim secondMajor As Integer
+                            Dim secondMinor As Integer
 
-                            Dim I1 As Integer
-                            Dim I2 As Integer
+                            Dim firstMajor As Integer
+                            Dim firstMinor As Integer
 
-                            If (IndexSplit1.Length > 0) Then
-                                Integer.TryParse(IndexSplit1(0), I1)
-                                Integer.TryParse(IndexSplit1(1), I2)
+                            If (recordKeyParts.Length > 0) Then
+                                Integer.TryParse(recordKeyParts(0), firstMajor)
+                                Integer.TryParse(recordKeyParts(1), firstMinor)
                             Else
-                                I1 = 0
-                                I2 = 0
+                                firstMajor = 0
+                                firstMinor = 0
                             End If
 
                             Dim ToReturn As Integer
-                            IndexSplit1 = v2.RecordKey.Split("."c)
-                            If (IndexSplit1.Length > 0) Then
-                                Integer.TryParse(IndexSplit1(0), x)
-                                Integer.TryParse(IndexSplit1(1), y)
+                            recordKeyParts = v2.RecordKey.Split("."c)
+                            If (recordKeyParts.Length > 0) Then
+                                Integer.TryParse(recordKeyParts(0), secondMajor)
+                                Integer.TryParse(recordKeyParts(1), secondMinor)
                             Else
-                                x = 0
-                                y = 0
+                                secondMajor = 0
+                                secondMinor = 0
                             End If
 
-                            If (I1 = x) Then
-                                ToReturn = I2 - y
+                            If (firstMajor = secondMajor) Then
+                                ToReturn = firstMinor - secondMinor
                             Else
-                                ToReturn = I1 - x
+                                ToReturn = firstMajor - secondMajor
                             End If
 
                             Return ToReturn
