@@ -80,7 +80,7 @@ Public Class AvailableOptionsAttribute
         End Get
     End Property
     Public Sub New(ot As OptionType, limitToList As OptionLimitation, ParamArray parArray As String())
-        Dim first As Boolean
+        Dim hasPendingKey As Boolean
         Dim key As String = Nothing
         _optionType = ot
         _restrictToList = limitToList
@@ -91,15 +91,15 @@ Public Class AvailableOptionsAttribute
                     _availableOptions.Add(New KeyValuePair(Of String, String)(s, s))
                 Next
             Case OptionType.KeyList
-                first = False
+                hasPendingKey = False
                 ' Arguments alternate key, then text. For example, ("1","One","2","Two") gives
                 ' (1,One) and (2,Two). An odd last argument is read as a key and never added.
                 For Each s As String In parArray
-                    If first Then
+                    If hasPendingKey Then
                         _availableOptions.Add(New KeyValuePair(Of String, String)(key, s))
-                        first = False
+                        hasPendingKey = False
                     Else
-                        first = True
+                        hasPendingKey = True
                         key = s
                     End If
                 Next

@@ -113,9 +113,9 @@ Namespace EvvaLinXpress.Control
         End Select
         MyBase.NodeChanged(FilterChangedAction.OperationChanged)
         Model.EndUpdate(FilterChangedAction.OperationChanged, Me)
-        Dim fc1 = FocusInfo.OnRight()
-        If fc1.Node Is FocusInfo.Node Then
-          FocusInfo = fc1
+        Dim nextFocusInfo = FocusInfo.OnRight()
+        If nextFocusInfo.Node Is FocusInfo.Node Then
+          FocusInfo = nextFocusInfo
         End If
       Else
         MyBase.ChangeElement(element, value)
@@ -151,9 +151,9 @@ Namespace EvvaLinXpress.Control
         If defaultOperation = Me.Operation OrElse prop IsNot Nothing OrElse Not Model.IsValidClause(prop, Operation) Then
           ' The starting operation comes from the custom ObjectLookup, keyed by property name. A
           ' field missing from it falls back to Equals.
-          Dim property1 As EvvaLinObjectModelInformation = If(_customSearchControl.ObjectLookup.ContainsKey(newProp.PropertyName), _customSearchControl.ObjectLookup(newProp.PropertyName), Nothing)
-          If Not property1 Is Nothing Then
-            Operation = CType(GetDefaultClause(property1.DataType), ClauseType)
+          Dim objectInfo As EvvaLinObjectModelInformation = If(_customSearchControl.ObjectLookup.ContainsKey(newProp.PropertyName), _customSearchControl.ObjectLookup(newProp.PropertyName), Nothing)
+          If Not objectInfo Is Nothing Then
+            Operation = CType(GetDefaultClause(objectInfo.DataType), ClauseType)
             ' Standard operations are validated by the base class. Custom ones use the operand
             ' counts in CustomValidateAdditionalOperands.
             If [Enum].IsDefined(GetType(ClauseType), Operation) Then
