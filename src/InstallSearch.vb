@@ -135,7 +135,7 @@ Public Class InstallSearch
         ''' fills it through CloneChildren.
         ''' </summary>
         Public Function CreateSearchClone() As AbstractSearchNode
-            Dim returnObject = New AbstractSearchNode With {
+            Return New AbstractSearchNode With {
                 .NodeType = NodeType,
                 .ComparisonOperator = ComparisonOperator,
                 .EvvaLinObjectKey = EvvaLinObjectKey,
@@ -143,8 +143,6 @@ Public Class InstallSearch
                 .DataKey = DataKey,
                 .DataValue = DataValue
                 }
-
-            Return returnObject
         End Function
     End Class
 

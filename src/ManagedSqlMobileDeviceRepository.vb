@@ -184,7 +184,6 @@ Public Class ManagedSqlMobileDeviceRepository
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function GetColumnPreviewData(argColumnName As String, Optional argTargetId As Integer = 0) As String Implements IManagedMobileDeviceRepository.GetColumnPreviewData
-        Dim retVal As String
         Dim sqlStatement As String
 
         ' Column names that start with "edf" in any case are extra fields, looked up by name
@@ -200,8 +199,7 @@ Public Class ManagedSqlMobileDeviceRepository
 
             Using dataSet = _sqlRepository.RetrieveDataSet(sqlStatement)
                 If dataSet IsNot Nothing AndAlso dataSet.Tables.Count > 0 AndAlso dataSet.Tables(0).Rows.Count > 0 Then
-                    retVal = dataSet.Tables(0).Rows(0).Item(0).ToString
-                    Return retVal
+                    Return dataSet.Tables(0).Rows(0).Item(0).ToString
                 End If
             End Using
             Return ""
@@ -216,8 +214,7 @@ Public Class ManagedSqlMobileDeviceRepository
                         ' The stored integer is cast to the enum so that the preview shows its
                         ' name. A number with no matching member comes back as digits. If no
                         ' row is found, the result is "".
-                        retVal = CType(dataSet.Tables(0).Rows(0).Item(0), MobileOperatingSystem).ToString()
-                        Return retVal
+                        Return CType(dataSet.Tables(0).Rows(0).Item(0), MobileOperatingSystem).ToString()
                     End If
                 End Using
                 Return ""
@@ -240,8 +237,7 @@ Public Class ManagedSqlMobileDeviceRepository
 
                 Using dataSet = _sqlRepository.RetrieveDataSet(sqlStatement)
                     If dataSet IsNot Nothing AndAlso dataSet.Tables.Count > 0 AndAlso dataSet.Tables(0).Rows.Count > 0 Then
-                        retVal = CType(dataSet.Tables(0).Rows(0).Item(0), MobileDeviceType).ToString()
-                        Return retVal
+                        Return CType(dataSet.Tables(0).Rows(0).Item(0), MobileDeviceType).ToString()
                     End If
                 End Using
                 Return ""
@@ -262,8 +258,7 @@ Public Class ManagedSqlMobileDeviceRepository
 
                 Using dataSet = _sqlRepository.RetrieveDataSet(sqlStatement)
                     If dataSet IsNot Nothing AndAlso dataSet.Tables.Count > 0 AndAlso dataSet.Tables(0).Rows.Count > 0 Then
-                        retVal = CType(dataSet.Tables(0).Rows(0).Item(0), MobilePropertyStatus).ToString()
-                        Return retVal
+                        Return CType(dataSet.Tables(0).Rows(0).Item(0), MobilePropertyStatus).ToString()
                     End If
                 End Using
                 Return ""
@@ -302,8 +297,7 @@ Public Class ManagedSqlMobileDeviceRepository
 
         Using dataSet = _sqlRepository.RetrieveDataSet(sqlStatement)
             If dataSet IsNot Nothing AndAlso dataSet.Tables.Count > 0 AndAlso dataSet.Tables(0).Rows.Count > 0 Then
-                retVal = dataSet.Tables(0).Rows(0).Item(0).ToString
-                Return retVal
+                Return dataSet.Tables(0).Rows(0).Item(0).ToString
             End If
         End Using
 

@@ -119,8 +119,7 @@ Public Class ManagedSqlTicketDataRepository
         If row.Table.Columns.Contains("Attachment") Then
             ' The stored bytes are decoded as ASCII, so any byte above 127 becomes '?' in the
             ' string. A DBNull attachment fails the cast to Byte().
-            Dim attachmentString = Encoding.ASCII.GetString(CType(row("Attachment"), Byte()))
-            ticketData.Attachment = attachmentString
+            ticketData.Attachment = Encoding.ASCII.GetString(CType(row("Attachment"), Byte()))
         End If
         If row.Table.Columns.Contains("Data") Then
             ticketData.Data = CStr(row("Data"))

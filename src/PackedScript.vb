@@ -2020,8 +2020,7 @@ Public Class PackedScript
     ''' throws.
     ''' </summary>
     Public Function DoFunctionSearch(ByVal argSearch As String) As DataRow()
-        Dim foundRows() As DataRow = _scriptStepsTable.Select(argSearch)
-        Return foundRows
+        Return _scriptStepsTable.Select(argSearch)
     End Function
 
     ''' <summary>

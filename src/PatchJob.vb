@@ -213,7 +213,7 @@ Public Class PatchJob
             Return Nothing
         End If
 
-        Dim pj As New PatchJob(New Guid(splitted(1))) With {
+        Return New PatchJob(New Guid(splitted(1))) With {
                 .JobType = Convert.ToInt32(splitted(2)),
                 .PolicyType = Convert.ToInt32(splitted(3)),
                 .OperationType = Convert.ToInt32(splitted(4)),
@@ -227,8 +227,6 @@ Public Class PatchJob
                 .StartDate = Convert.ToDateTime(splitted(12), Globalization.CultureInfo.InvariantCulture),
                 .FinishDate = Convert.ToDateTime(splitted(13), Globalization.CultureInfo.InvariantCulture)
             }
-
-        Return pj
     End Function
 #End Region
 

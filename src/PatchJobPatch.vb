@@ -72,14 +72,12 @@ Public Class PatchJobPatch
             Return Nothing
         End If
 
-        Dim pj As New PatchJobPatch(New Guid(splitted(1))) With {
+        Return New PatchJobPatch(New Guid(splitted(1))) With {
                 .PatchId = splitted(2),
                 .Operation = Convert.ToInt32(splitted(3)),
                 .ResultCode = Convert.ToInt32(splitted(4)),
                 .HResult = Convert.ToInt64(splitted(5)),
                 .Type = Convert.ToInt32(splitted(6))
             }
-
-        Return pj
     End Function
 End Class

@@ -46,8 +46,7 @@ Public Class PermissionRepository
         Using SQL_Con As IEvvaLinConnection = Me.ConnectionFactory.CreateConnection(ConnectionSettings)
             ' Only the first column of the first row is used. If the scalar comes back as Nothing,
             ' CLng yields 0.
-            Dim Ret = CLng(SQL_Con.ExecuteScalarQuery(Query))
-            Return Ret
+            Return CLng(SQL_Con.ExecuteScalarQuery(Query))
         End Using
     End Function
 
@@ -62,8 +61,7 @@ Public Class PermissionRepository
         Query.Parameters = Params.ToArray
 
         Using SQL_Con As IEvvaLinConnection = Me.ConnectionFactory.CreateConnection(ConnectionSettings)
-            Dim Ret = CLng(SQL_Con.ExecuteScalarQuery(Query))
-            Return Ret
+            Return CLng(SQL_Con.ExecuteScalarQuery(Query))
         End Using
     End Function
 
@@ -203,8 +201,7 @@ Public Class PermissionRepository
         Using SQL_Con As IEvvaLinConnection = Me.ConnectionFactory.CreateConnection(ConnectionSettings)
             ' COUNT(*) always returns one row, even for an empty table, so the result is 0 rather
             ' than missing. Convert.ToInt32 narrows MySQL's 64-bit count.
-            Dim Ret = Convert.ToInt32(SQL_Con.ExecuteScalarQuery(Query))
-            Return Ret
+            Return Convert.ToInt32(SQL_Con.ExecuteScalarQuery(Query))
         End Using
     End Function
 
@@ -219,8 +216,7 @@ Public Class PermissionRepository
         Query.Parameters = Params.ToArray
 
         Using SQL_Con As IEvvaLinConnection = Me.ConnectionFactory.CreateConnection(ConnectionSettings)
-            Dim Ret = CStr(SQL_Con.ExecuteScalarQuery(Query))
-            Return Ret
+            Return CStr(SQL_Con.ExecuteScalarQuery(Query))
         End Using
     End Function
 
@@ -234,8 +230,7 @@ Public Class PermissionRepository
         Query.Parameters = Params.ToArray
 
         Using SQL_Con As IEvvaLinConnection = Me.ConnectionFactory.CreateConnection(ConnectionSettings)
-            Dim Ret = CStr(SQL_Con.ExecuteScalarQuery(Query))
-            Return Ret
+            Return CStr(SQL_Con.ExecuteScalarQuery(Query))
         End Using
     End Function
 

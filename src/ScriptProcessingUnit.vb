@@ -425,13 +425,11 @@ Public Class ScriptProcessingUnit
       ThreadSubTask = "Checking if NewStep"
       If si.CurrentScriptState = ScriptInstance.ScriptStates.NewStep Then
         ' Do pre-processing checks
-        ' Failure by default
-        Dim retValue = False
         ' Kill is honoured only at a step boundary, when no step is in progress.
         If si.KillInstance Then
           si.FailScript()
           si.CurrentScriptStateMessage = "Kill command was issued."
-          Return retValue
+          Return False
         Else
 
           ' Do we need to add a new step or are we in the processing of running a step?

@@ -42,38 +42,30 @@ Public Class ScriptQueueRequestResult
     ''' caller passes Nothing.
     ''' </summary>
     Public Shared Function CreateSucceededResult(Optional ByVal message As String = "") As ScriptQueueRequestResult
-        Dim ret As New ScriptQueueRequestResult() With {
+        Return New ScriptQueueRequestResult() With {
             .QueueResult = QueueResults.Succeeded,
             .ResultObject = message
         }
-
-        Return ret
     End Function
 
     Public Shared Function CreateFailedResult(Optional ByVal message As String = "") As ScriptQueueRequestResult
-        Dim ret As New ScriptQueueRequestResult() With {
+        Return New ScriptQueueRequestResult() With {
             .QueueResult = QueueResults.Failed,
             .ResultObject = message
         }
-
-        Return ret
     End Function
 
     Public Shared Function CreateSucceededBoolean() As ScriptQueueRequestResult
-        Dim ret As New ScriptQueueRequestResult() With {
+        Return New ScriptQueueRequestResult() With {
             .QueueResult = QueueResults.Succeeded,
             .ResultObject = True
         }
-
-        Return ret
     End Function
 
     Public Shared Function CreateFailedBoolean(Optional ByVal message As String = "") As ScriptQueueRequestResult
-        Dim ret As New ScriptQueueRequestResult() With {
+        Return New ScriptQueueRequestResult() With {
             .QueueResult = QueueResults.Failed,
             .ResultObject = False
         }
-
-        Return ret
     End Function
 End Class

@@ -68,12 +68,10 @@ Public Class ScriptStackObject
     End Property
 
     Public Shared Function CreateRequestTokenObject(ByVal g As Guid) As ScriptStackObject
-        Dim ret As New ScriptStackObject() With {
+        Return New ScriptStackObject() With {
             .ObjectType = StackObjectTypes.RequestToken,
             .ObjectGuid = g
         }
-
-        Return ret
     End Function
 
     ''' <summary>
@@ -81,12 +79,10 @@ Public Class ScriptStackObject
     ''' ScriptStack.PushCurrentScriptInformation builds its entries here.
     ''' </summary>
     Public Shared Function CreateCurrentScriptInformationObject(ByVal scriptInfo As String) As ScriptStackObject
-        Dim ret As New ScriptStackObject() With {
+        Return New ScriptStackObject() With {
             .ObjectType = StackObjectTypes.CallingScriptInformation,
             .ObjectData = scriptInfo
         }
-
-        Return ret
     End Function
 
     ''' <summary>
@@ -94,12 +90,10 @@ Public Class ScriptStackObject
     ''' entry.
     ''' </summary>
     Public Shared Function CreateDataSetObject(ByVal ds As DataSet) As ScriptStackObject
-        Dim ret As New ScriptStackObject() With {
+        Return New ScriptStackObject() With {
             .ObjectType = StackObjectTypes.DataSetResult,
             .ObjectDataSet = ds
         }
-
-        Return ret
     End Function
 
 End Class

@@ -202,8 +202,7 @@ Public Class CustomCriteriaToTreeProcessor : Inherits CriteriaToTreeProcessor
     ''' </summary>
     Public Shared Shadows Function GetTree(ByVal nodesFactory As INodesFactory, ByVal op As CriteriaOperator, ByVal skippedCriteria As IList(Of CriteriaOperator)) As INode
         Dim p = New CustomCriteriaToTreeProcessor(nodesFactory, skippedCriteria)
-        Dim node As INode = p.Process(op)
-        Return node
+        Return p.Process(op)
     End Function
 
     Public Shadows Function Process(ByVal op As CriteriaOperator) As INode

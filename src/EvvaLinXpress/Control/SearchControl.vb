@@ -184,7 +184,7 @@ Namespace EvvaLinXpress.Control
             End If
         End Sub
 
-        Dim bm As BarManager
+        Dim _barManager As BarManager
         Dim myTooltipController As DevExpress.Utils.ToolTipController
 
         Private Sub BarManager1_HighlightedLinkChanged(ByVal sender As Object, e As DevExpress.XtraBars.HighlightedLinkChangedEventArgs)
@@ -216,31 +216,31 @@ Namespace EvvaLinXpress.Control
 
         Private Sub BuildPopupMenu()
             ' One BarManager and tooltip controller are created on first use and reused. The
-            ' control must already be on a form, because bm.Form is taken from FindForm here.
-            If (bm Is Nothing) Then
-                bm = New BarManager
-                AddHandler bm.HighlightedLinkChanged, AddressOf BarManager1_HighlightedLinkChanged
-                bm.Form = Me.FindForm
+            ' control must already be on a form, because _barManager.Form is taken from FindForm here.
+            If (_barManager Is Nothing) Then
+                _barManager = New BarManager
+                AddHandler _barManager.HighlightedLinkChanged, AddressOf BarManager1_HighlightedLinkChanged
+                _barManager.Form = Me.FindForm
                 myTooltipController = New ToolTipController
             End If
 
-            Dim popupMenu As PopupMenu = New PopupMenu(bm)
+            Dim popupMenu As PopupMenu = New PopupMenu(_barManager)
 
             Select Case TargetType
                 Case TypeEnum.Computer
-                    Dim top As New DevExpress.XtraBars.BarSubItem(bm, computerConst)
+                    Dim top As New DevExpress.XtraBars.BarSubItem(_barManager, computerConst)
                     popupMenu.ItemLinks.Add(top)
                     BuildBarButtonSubMenu(top, MyBase.FilterColumns)
                 Case TypeEnum.NetworkDevice
-                    Dim top As New DevExpress.XtraBars.BarSubItem(bm, netDevConst)
+                    Dim top As New DevExpress.XtraBars.BarSubItem(_barManager, netDevConst)
                     popupMenu.ItemLinks.Add(top)
                     BuildBarButtonSubMenu(top, MyBase.FilterColumns)
                 Case TypeEnum.Contact
-                    Dim top As New DevExpress.XtraBars.BarSubItem(bm, contactConst)
+                    Dim top As New DevExpress.XtraBars.BarSubItem(_barManager, contactConst)
                     popupMenu.ItemLinks.Add(top)
                     BuildBarButtonSubMenu(top, MyBase.FilterColumns)
                 Case TypeEnum.MobileDevice
-                    Dim top As New DevExpress.XtraBars.BarSubItem(bm, mobileDeviceConst)
+                    Dim top As New DevExpress.XtraBars.BarSubItem(_barManager, mobileDeviceConst)
                     popupMenu.ItemLinks.Add(top)
                     BuildBarButtonSubMenu(top, MyBase.FilterColumns)
             End Select
@@ -275,12 +275,10 @@ Namespace EvvaLinXpress.Control
                                                 newSubMenuCaption As String) As Integer
             ' Returns the first link whose caption matches exactly (case-sensitive), or -1 when
             ' there is none.
-            Dim index As Integer
             For i As Integer = 0 To dXMenuItemCollection.Count - 1
 
                 If dXMenuItemCollection(i).Item.Caption = newSubMenuCaption Then
-                    index = i
-                    Return index
+                    Return i
                 End If
             Next
             Return -1
@@ -305,7 +303,7 @@ Namespace EvvaLinXpress.Control
                 Dim tempItem As DevExpress.XtraBars.BarSubItem
 
                 If subMenuindex = -1 Then 'Does not exist yet
-                    tempItem = New DevExpress.XtraBars.BarSubItem(bm, s(0))
+                    tempItem = New DevExpress.XtraBars.BarSubItem(_barManager, s(0))
                     subMenuitem.AddItem(tempItem)
                 Else
                     ' An existing item with the same caption that is not a submenu cannot hold
@@ -319,7 +317,7 @@ Namespace EvvaLinXpress.Control
             ElseIf s.Count = 1 Then
                 'Add button to sub-menu and add finally the click event
                 Dim toolTipInfo As ToolTipItem = New ToolTipItem
-                Dim dxBarButton As DevExpress.XtraBars.BarButtonItem = New DevExpress.XtraBars.BarButtonItem(bm, s(0))
+                Dim dxBarButton As DevExpress.XtraBars.BarButtonItem = New DevExpress.XtraBars.BarButtonItem(_barManager, s(0))
                 dxBarButton.Tag = col
                 AddHandler dxBarButton.ItemClick, AddressOf OnCustomBarPropertyClick
                 dxBarButton.Tag = col
@@ -433,12 +431,10 @@ Namespace EvvaLinXpress.Control
         ''' <returns>Integer -1 if nothing is found; Integer is the index if it is found</returns>
         Private Function GetSubMenuIndex(ByVal dXMenuItemCollection As DXMenuItemCollection,
                                          ByVal newSubMenuCaption As String) As Integer
-            Dim index As Integer
             For i As Integer = 0 To dXMenuItemCollection.Count - 1
 
                 If dXMenuItemCollection(i).Caption = newSubMenuCaption Then
-                    index = i
-                    Return index
+                    Return i
                 End If
             Next
             Return -1
@@ -1300,8 +1296,7 @@ Namespace EvvaLinXpress.Control
                             Return CreateFunctionOperatorFromNode(node)
                         Case EvvaLinObjectModelInformation.DataTypeComparersEnum.NotTextLike
                             'Should be binary
-                            Dim bo As BinaryOperator = New BinaryOperator With {.LeftOperand = New OperandProperty(node.EvvaLinObjectKey), .OperatorType = ConvertBinaryOperatorType(node.EvvaLinModeOperator), .RightOperand = New OperandValue(ConvertDataValueType(dataType, node.DataValue))}
-                            Return bo
+                            Return New BinaryOperator With {.LeftOperand = New OperandProperty(node.EvvaLinObjectKey), .OperatorType = ConvertBinaryOperatorType(node.EvvaLinModeOperator), .RightOperand = New OperandValue(ConvertDataValueType(dataType, node.DataValue))}
                         Case Else
                             Throw New UnknownObjectException("Operator type does not belong to a Unary operator, was attempted anyway: {0}", node.EvvaLinModeOperator)
                     End Select

@@ -130,7 +130,7 @@ Namespace Common.Metrics.Templates.ComputerTemplates
         Public Function GetCustomVirtualValues() As List(Of Interfaces.Consumers.Metrics.IMetricVirtualValue) Implements Interfaces.Consumers.Metrics.IMetricTemplate.GetCustomVirtualValues
             ' Column names here must match the keys used in ConvertCollectedDataToRecords and when
             ' reading records back. The address column keeps the spelling "RemoteAdress".
-            Dim returnValues As List(Of Interfaces.Consumers.Metrics.IMetricVirtualValue) = New List(Of Interfaces.Consumers.Metrics.IMetricVirtualValue) From {
+            Return New List(Of Interfaces.Consumers.Metrics.IMetricVirtualValue) From {
                 New Interfaces.Classes.Metrics.MetricVirtualValue With {
                     .ValueName = COLUMN_NAME_REMOTE_ADDRESS,
                     .ValueType = Interfaces.Consumers.Metrics.IMetricVirtualValue.ValueTypes.String,
@@ -167,7 +167,6 @@ Namespace Common.Metrics.Templates.ComputerTemplates
                     .IsArchived = True
                 }
             }
-            Return returnValues
         End Function
 
         Public Function GetPreArrayEnumerationInstructions() As List(Of Interfaces.Consumers.Metrics.IDataGatherInstruction) Implements Interfaces.Consumers.Metrics.IMetricTemplate.GetPreArrayEnumerationInstructions

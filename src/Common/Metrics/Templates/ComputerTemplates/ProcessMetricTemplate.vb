@@ -535,18 +535,14 @@ Namespace Common.Metrics.Templates.ComputerTemplates
         ''' No charts are offered. An empty list is returned rather than Nothing.
         ''' </summary>
         Public Function GetAvailableCharts(dataStore As IMetricDataStore, includeSpecficCharts As Boolean) As List(Of IMetricAvailableChart) Implements IMetricTemplate.GetAvailableCharts
-            Dim charts As New List(Of IMetricAvailableChart)
-
-            Return charts
+            Return New List(Of IMetricAvailableChart)
         End Function
 
         ''' <summary>
         ''' Returns a new, empty MetricChartInformation whatever chartKey or date range is given.
         ''' </summary>
         Public Function GetChartInformation(chartKey As String, dataStore As IMetricDataStore, startDate As Date, endDate As Date) As IMetricChartInformation Implements IMetricTemplate.GetChartInformation
-            Dim chartInfo As New MetricChartInformation()
-
-            Return chartInfo
+            Return New MetricChartInformation()
         End Function
 
 #End Region
