@@ -393,8 +393,7 @@ Public Class ScriptDebuggingInformation
         Dim sk As New KeyValuePair(Of Integer, Integer)(scriptSection, scriptStep)
 
         If Not _scriptDeguggingInfo.Item(scriptId).StepDebuggingInfo.ContainsKey(sk) Then
-            Dim sv As New StepDebuggingInformation
-            _scriptDeguggingInfo.Item(scriptId).StepDebuggingInfo.Add(sk, sv)
+            _scriptDeguggingInfo.Item(scriptId).StepDebuggingInfo.Add(sk, New StepDebuggingInformation)
         End If
 
         ' Every call overwrites all three fields, so leaving out the optional arguments resets
@@ -537,7 +536,6 @@ Public Class ScriptDebuggingInformation
         Dim ele As XmlElement
         Dim svv As ScriptVariableValue
         Dim varName As String
-        Dim varChange As Boolean
 
         Dim rootNode As XmlElement = doc.CreateElement(RuntimeRootNode)
         doc.AppendChild(rootNode)
@@ -593,8 +591,7 @@ Public Class ScriptDebuggingInformation
                 ele.InnerText = svv.VariableValue
                 varEle.AppendChild(ele)
                 ele = doc.CreateElement(RuntimeVarableValueCanChange)
-                varChange = svv.CanChange
-                ele.InnerText = varChange.ToString()
+                ele.InnerText = svv.CanChange.ToString()
                 varEle.AppendChild(ele)
             Next
         End SyncLock '  _internalVariables

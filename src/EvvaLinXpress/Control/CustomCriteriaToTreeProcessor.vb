@@ -32,7 +32,6 @@ Public Class CustomCriteriaToTreeProcessor : Inherits CriteriaToTreeProcessor
             Dim model As WinFilterTreeNodeModel = TryCast(modelProperty.GetValue(Factory, Nothing), WinFilterTreeNodeModel)
             Dim newNode = New CustomGroupNode(model)
             newNode.NodeType = theOperator.OperatorType
-            Dim node As CustomGroupNode = newNode
             For Each criteriaOperator As CriteriaOperator In theOperator.Operands
                 Dim operand As INode = Process(criteriaOperator)
                 ' An operand that yields Nothing is dropped, so a group can end up with fewer
@@ -40,11 +39,11 @@ Public Class CustomCriteriaToTreeProcessor : Inherits CriteriaToTreeProcessor
                 If operand IsNot Nothing Then
                     ' The parent link is set by hand because this group is built without the
                     ' factory.
-                    operand.SetParentNode(node)
-                    node.SubNodes.Add(operand)
+                    operand.SetParentNode(newNode)
+                    newNode.SubNodes.Add(operand)
                 End If
             Next criteriaOperator
-            Return node
+            Return newNode
         End If
 
         Select Case operatorType
@@ -185,10 +184,9 @@ Public Class CustomCriteriaToTreeProcessor : Inherits CriteriaToTreeProcessor
                 ' child.
                 Dim newNode = New CustomGroupNode(model)
                 newNode.NodeType = GroupType.NotAnd
-                Dim node As CustomGroupNode = newNode
-                operand.SetParentNode(node)
-                node.SubNodes.Add(operand)
-                Return node
+                operand.SetParentNode(newNode)
+                newNode.SubNodes.Add(operand)
+                Return newNode
             End If
         End If
         ' Other unary operators, and a Not whose operand is neither a group nor a clause, are

@@ -134,7 +134,7 @@ Namespace Common.Metrics.Templates.StandardSNMP
                 ' Each ValueName is a DESC constant that also serves as the column name in
                 ' ConvertCollectedDataToRecords. The two must stay identical for stored values to
                 ' line up with their definitions.
-                Dim vvs As New List(Of IMetricVirtualValue) From {
+                _virtualValues = New List(Of IMetricVirtualValue) From {
                     New MetricVirtualValue With {
                         .ValueName = UPS_IDENT_MANUFACTURER_DESC2,
                         .ValueType = IMetricVirtualValue.ValueTypes.String,
@@ -220,7 +220,6 @@ Namespace Common.Metrics.Templates.StandardSNMP
                          .CondenseMethod = IMetricVirtualValue.CondenseMethods.Average
                     }
                 }
-                _virtualValues = vvs
             End If
 
             Return _virtualValues
