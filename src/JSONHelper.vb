@@ -6,12 +6,12 @@ Imports System.Web.Script.Serialization
 ''' </summary>
 Public Module JSONHelper
     Public Function FromJSON(Of T)(json As String) As T
-        Dim o As New JavaScriptSerializer
-        Return o.Deserialize(Of T)(json)
+        Dim serializer As New JavaScriptSerializer
+        Return serializer.Deserialize(Of T)(json)
     End Function
 
     Public Function ToJSON(Of T)(thing As T) As String
-        Dim o As New JavaScriptSerializer
-        Return o.Serialize(thing)
+        Dim serializer As New JavaScriptSerializer
+        Return serializer.Serialize(thing)
     End Function
 End Module

@@ -61,13 +61,13 @@ Public Class ManagedComputerDeviceInformation
 			If Devices Is Nothing Then
 				Return Nothing
 			End If
-			Dim rval As Integer = 0
-			For Each d In Devices
-				If d.DeviceType = "DesktopMonitor" Then
-					rval += 1
+			Dim monitors As Integer = 0
+			For Each device In Devices
+				If device.DeviceType = "DesktopMonitor" Then
+					monitors += 1
 				End If
 			Next
-			Return rval
+			Return monitors
 		End Get
 	End Property
 

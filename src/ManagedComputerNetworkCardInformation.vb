@@ -32,18 +32,18 @@ Public Class ManagedComputerNetworkCardInformation
     Return Nothing
    End If
 
-   Dim num As Integer = 0
+   Dim activeCount As Integer = 0
    Using ncEnum = NetworkCards.GetEnumerator()
     While ncEnum.MoveNext()
      ' A card counts as active only if its IPAddress is non-empty. VB string comparison treats
      ' Nothing as "", so a Nothing address is not counted either.
      If (ncEnum.Current.IPAddress <> "") Then
-      num = num + 1
+      activeCount = activeCount + 1
      End If
     End While
    End Using
 
-   Return num
+   Return activeCount
   End Get
  End Property
 
@@ -89,18 +89,18 @@ Public Class ManagedComputerNetworkCardInformation
     Return Nothing
    End If
 
-   Dim num As Integer = 0
+   Dim wifiCount As Integer = 0
    Using ncEnum = NetworkCards.GetEnumerator()
     While ncEnum.MoveNext()
      ' Only this exact adapter-type text counts. Cards of any other type fall into neither the
      ' Wifi nor the wired count.
      If (ncEnum.Current.AdapterType = "Wifi Adapter") Then
-      num = num + 1
+      wifiCount = wifiCount + 1
      End If
     End While
    End Using
 
-   Return num
+   Return wifiCount
   End Get
  End Property
 
@@ -111,16 +111,16 @@ Public Class ManagedComputerNetworkCardInformation
     Return Nothing
    End If
 
-   Dim num As Integer = 0
+   Dim wiredCount As Integer = 0
    Using ncEnum = NetworkCards.GetEnumerator()
     While ncEnum.MoveNext()
      If (ncEnum.Current.AdapterType = "Ethernet Adapter") Then
-      num = num + 1
+      wiredCount = wiredCount + 1
      End If
     End While
    End Using
 
-   Return num
+   Return wiredCount
   End Get
  End Property
 #End Region

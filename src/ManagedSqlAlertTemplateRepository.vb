@@ -26,8 +26,8 @@ Public Class ManagedSqlAlertTemplateRepository
         sqlHelp.AddQuickSetData("Name", alertTemplate.Name, SqlHelper.ColumnTypes.SqlText)
         sqlHelp.AddQuickSetData("Comment", alertTemplate.Comment, SqlHelper.ColumnTypes.SqlText)
         sqlHelp.AddQuickWhereData("AlertActionId", alertActionId, SqlHelper.ColumnTypes.SqlInteger)
-        Dim q As String = sqlHelp.BuildQuickSelectStatmenet()
-        Using ds As DataSet = _sqlRepository.RetrieveDataSet(q)
+        Dim sql As String = sqlHelp.BuildQuickSelectStatmenet()
+        Using ds As DataSet = _sqlRepository.RetrieveDataSet(sql)
             If (Not SqlHelper.IsDataSetPopulated(ds)) Then Return Nothing
             Dim row As DataRow = ds.Tables(0).Rows(0)
             alertTemplate.Name = row("Name")
@@ -55,9 +55,9 @@ Public Class ManagedSqlAlertTemplateRepository
     ''' </summary>
     Public Function GetAll() As IList(Of IManagedAlertTemplate) Implements IManagedAlertTemplateRepository.GetAll
         Dim alertTemplateList As New List(Of IManagedAlertTemplate)
-        Dim q As String = SqlHelper.BuildSelectStatement("AlertTemplate", "", New String() {"AlertActionId", "Name", "Comment"})
+        Dim sql As String = SqlHelper.BuildSelectStatement("AlertTemplate", "", New String() {"AlertActionId", "Name", "Comment"})
 
-        Using ds As DataSet = _sqlRepository.RetrieveDataSet(q)
+        Using ds As DataSet = _sqlRepository.RetrieveDataSet(sql)
             If SqlHelper.IsDataSetPopulated(ds) Then
                 For Each row As DataRow In ds.Tables(0).Rows
                     Dim alertTemplate As New ManagedAlertTemplate

@@ -25,8 +25,8 @@ Friend Class ManagedSqlClientRepository
         client.ClientId = argClientID
         AddQuickSetData(tabletohelp, client)
         tabletohelp.AddQuickWhereData("ClientID", argClientID, SqlHelper.ColumnTypes.SqlInteger)
-        Dim q As String = tabletohelp.BuildQuickSelectStatmenet()
-        Using ds As DataSet = _sqlRepository.RetrieveDataSet(q)
+        Dim sql As String = tabletohelp.BuildQuickSelectStatmenet()
+        Using ds As DataSet = _sqlRepository.RetrieveDataSet(sql)
             If (Not SqlHelper.IsDataSetPopulated(ds)) Then Return Nothing
             ' If several rows come back, only the first is used.
             Dim row As DataRow = ds.Tables(0).Rows(0)
@@ -58,11 +58,11 @@ Friend Class ManagedSqlClientRepository
     ''' </summary>
     Public Function GetAll() As IList(Of IManagedClient) Implements IManagedClientRepository.GetAll
         Dim retList As List(Of IManagedClient) = New List(Of IManagedClient)
-        Dim q As String = SqlHelper.BuildSelectStatement("Clients", "", New String() {"ClientID", "ExternalID", "GUID",
+        Dim sql As String = SqlHelper.BuildSelectStatement("Clients", "", New String() {"ClientID", "ExternalID", "GUID",
                                                          "Name", "FirstName", "LastName", "Company", "Address1", "Address2", "City",
                                             "State", "Zip", "Country", "Phone", "Fax", "Comment", "Permissions", "Last_Date", "Last_User",
                                             "SupportMins", "Flags", "Score"})
-        Using ds As DataSet = _sqlRepository.RetrieveDataSet(q)
+        Using ds As DataSet = _sqlRepository.RetrieveDataSet(sql)
             If (SqlHelper.IsDataSetPopulated(ds)) Then
                 For Each row As DataRow In ds.Tables(0).Rows()
                     Dim ManClient = New ManagedClient

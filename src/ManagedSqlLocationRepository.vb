@@ -298,9 +298,9 @@ Public Class ManagedSqlLocationRepository
                             ' The comment is the text after the first | in Fill, for any field
                             ' type. Fill A~B|Pick one gives Pick one, and later segments are
                             ' ignored.
-                            Dim pd() = row.Item(3).ToString.Split("|"c)
-                            If pd.Count > 1 Then
-                                edf_comment = pd(1)
+                            Dim fillParts() = row.Item(3).ToString.Split("|"c)
+                            If fillParts.Count > 1 Then
+                                edf_comment = fillParts(1)
                             End If
 
                             ' The entry is keyed by the field's LTGuid, while field_name is the

@@ -473,12 +473,12 @@ Public Class MetricsEngine
         If _computerEffectiveMetricTimeTracking.ContainsKey(effectiveMetricPolicyId) Then
             Return _computerEffectiveMetricTimeTracking(effectiveMetricPolicyId)
         Else
-            Dim temp As New MetricTimeTracking
+            Dim tracker As New MetricTimeTracking
             Try
-                _computerEffectiveMetricTimeTracking.Add(effectiveMetricPolicyId, temp)
+                _computerEffectiveMetricTimeTracking.Add(effectiveMetricPolicyId, tracker)
             Catch ex As Exception
             End Try
-            Return temp
+            Return tracker
         End If
     End Function
 
@@ -486,12 +486,12 @@ Public Class MetricsEngine
         If _networkDeviceEffectiveMetricTimeTracking.ContainsKey(effectiveMetricPolicyId) Then
             Return _networkDeviceEffectiveMetricTimeTracking(effectiveMetricPolicyId)
         Else
-            Dim temp As New MetricTimeTracking
+            Dim tracker As New MetricTimeTracking
             Try
-                _networkDeviceEffectiveMetricTimeTracking.Add(effectiveMetricPolicyId, temp)
+                _networkDeviceEffectiveMetricTimeTracking.Add(effectiveMetricPolicyId, tracker)
             Catch ex As Exception
             End Try
-            Return temp
+            Return tracker
         End If
     End Function
 
@@ -509,9 +509,9 @@ Public Class MetricsEngine
             ' checkTime comes from DateTime.Now, but LastCollection is written from
             ' DateTime.UtcNow. Converting to universal time keeps both sides of the
             ' subtraction in UTC.
-            Dim s As Double = (checkTime.ToUniversalTime - mtt.LastCollection).TotalSeconds
+            Dim elapsedSeconds As Double = (checkTime.ToUniversalTime - mtt.LastCollection).TotalSeconds
 
-            If s > emp.SampleIntervalInSeconds Then
+            If elapsedSeconds > emp.SampleIntervalInSeconds Then
                 Return True
             End If
         Else

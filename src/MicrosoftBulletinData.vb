@@ -25,9 +25,9 @@ Public Class MicrosoftBulletinData
 
     Private Sub AddNodeAndData(nodeName As String, nodeValue As String, parentNode As XmlElement, doc As XmlDocument)
 
-        Dim tmp = doc.CreateElement(nodeName)
-        tmp.InnerText = nodeValue
-        parentNode.AppendChild(tmp)
+        Dim element = doc.CreateElement(nodeName)
+        element.InnerText = nodeValue
+        parentNode.AppendChild(element)
 
     End Sub
     ''' <summary>

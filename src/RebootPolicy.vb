@@ -81,45 +81,45 @@ Public Class RebootPolicy
     ''' Numbers are written with ToString, and LastDay as True or False.
     ''' </summary>
     Public Function ConvertToXml() As String
-        Dim retVal As New XmlDocument
-        Dim RootNode = retVal.CreateElement("RebootPolicy")
-        retVal.AppendChild(RootNode)
+        Dim doc As New XmlDocument
+        Dim RootNode = doc.CreateElement("RebootPolicy")
+        doc.AppendChild(RootNode)
 
         'storing members to node
-        AddNodeAndData(REBOOT_MODE, RebootMode.ToString(), RootNode, retVal)
-        AddNodeAndData(DEADLINE_PROMPT_DURATION, DeadlinePromptDuration.ToString(), RootNode, retVal)
-        AddNodeAndData(REBOOT_ACTION, RebootAction.ToString(), RootNode, retVal)
-        AddNodeAndData(EXTENDED_REBOOT, ExtendReboot.ToString(), RootNode, retVal)
+        AddNodeAndData(REBOOT_MODE, RebootMode.ToString(), RootNode, doc)
+        AddNodeAndData(DEADLINE_PROMPT_DURATION, DeadlinePromptDuration.ToString(), RootNode, doc)
+        AddNodeAndData(REBOOT_ACTION, RebootAction.ToString(), RootNode, doc)
+        AddNodeAndData(EXTENDED_REBOOT, ExtendReboot.ToString(), RootNode, doc)
 
-        AddNodeAndData(POLICY_DAY, Day.ToString(), RootNode, retVal)
-        AddNodeAndData(START_TIME, StartTime.ToString(), RootNode, retVal)
-        AddNodeAndData(POLICY_DURATION, Duration.ToString(), RootNode, retVal)
+        AddNodeAndData(POLICY_DAY, Day.ToString(), RootNode, doc)
+        AddNodeAndData(START_TIME, StartTime.ToString(), RootNode, doc)
+        AddNodeAndData(POLICY_DURATION, Duration.ToString(), RootNode, doc)
 
-        AddNodeAndData(CUSTOM_ACTION, CustomAction.ToString(), RootNode, retVal)
-        AddNodeAndData(POLICY_DATES, Dates.ToString(), RootNode, retVal)
-        AddNodeAndData(MONTHLY_OCCURRENCE, MonthlyOccurrence.ToString(), RootNode, retVal)
-        AddNodeAndData(LAST_DAY, LastDay.ToString(), RootNode, retVal)
-        AddNodeAndData(POLICY_OCCURRENCE, Occurrence.ToString(), RootNode, retVal)
-        AddNodeAndData(CUSTOM_DAYS, CustomDays.ToString(), RootNode, retVal)
-        AddNodeAndData(POLICY_OPTIONS, Options.ToString(), RootNode, retVal)
+        AddNodeAndData(CUSTOM_ACTION, CustomAction.ToString(), RootNode, doc)
+        AddNodeAndData(POLICY_DATES, Dates.ToString(), RootNode, doc)
+        AddNodeAndData(MONTHLY_OCCURRENCE, MonthlyOccurrence.ToString(), RootNode, doc)
+        AddNodeAndData(LAST_DAY, LastDay.ToString(), RootNode, doc)
+        AddNodeAndData(POLICY_OCCURRENCE, Occurrence.ToString(), RootNode, doc)
+        AddNodeAndData(CUSTOM_DAYS, CustomDays.ToString(), RootNode, doc)
+        AddNodeAndData(POLICY_OPTIONS, Options.ToString(), RootNode, doc)
 
-        AddNodeAndData(IGNORE_TIME, IgnoreTime.ToString(), RootNode, retVal)
+        AddNodeAndData(IGNORE_TIME, IgnoreTime.ToString(), RootNode, doc)
 
-        AddNodeAndData(REBOOT_ALERT, RebootAlert.ToString(), RootNode, retVal)
-        AddNodeAndData(REBOOT_TICKET_CATEGORY, RebootTicketCategory.ToString(), RootNode, retVal)
-        AddNodeAndData(REBOOT_REPORT_CATEGORY, RebootReportCategory.ToString(), RootNode, retVal)
+        AddNodeAndData(REBOOT_ALERT, RebootAlert.ToString(), RootNode, doc)
+        AddNodeAndData(REBOOT_TICKET_CATEGORY, RebootTicketCategory.ToString(), RootNode, doc)
+        AddNodeAndData(REBOOT_REPORT_CATEGORY, RebootReportCategory.ToString(), RootNode, doc)
 
-        AddNodeAndData(SERVER_ALERT_MESSAGE, ServerAlertMessage, RootNode, retVal)
-        AddNodeAndData(PROMPT_INTERVAL, PromptInterval.ToString(), RootNode, retVal)
-        AddNodeAndData(REBOOT_DEADLINE, RebootDeadline.ToString(), RootNode, retVal)
-        AddNodeAndData(WORKSTATION_SUPPRESSED_OPTIONS, WorkstationSuppressedOptions.ToString(), RootNode, retVal)
+        AddNodeAndData(SERVER_ALERT_MESSAGE, ServerAlertMessage, RootNode, doc)
+        AddNodeAndData(PROMPT_INTERVAL, PromptInterval.ToString(), RootNode, doc)
+        AddNodeAndData(REBOOT_DEADLINE, RebootDeadline.ToString(), RootNode, doc)
+        AddNodeAndData(WORKSTATION_SUPPRESSED_OPTIONS, WorkstationSuppressedOptions.ToString(), RootNode, doc)
 
-        AddNodeAndData(REBOOT_MESSAGE, RebootMessage, RootNode, retVal)
-        AddNodeAndData(DEADLINE_MESSAGE, DeadlineMessage, RootNode, retVal)
-        AddNodeAndData(BEFORE_SCRIPT, BeforeScript, RootNode, retVal)
-        AddNodeAndData(AFTER_SCRIPT, AfterScript, RootNode, retVal)
+        AddNodeAndData(REBOOT_MESSAGE, RebootMessage, RootNode, doc)
+        AddNodeAndData(DEADLINE_MESSAGE, DeadlineMessage, RootNode, doc)
+        AddNodeAndData(BEFORE_SCRIPT, BeforeScript, RootNode, doc)
+        AddNodeAndData(AFTER_SCRIPT, AfterScript, RootNode, doc)
 
-        Return retVal.OuterXml()
+        Return doc.OuterXml()
 
     End Function
 
