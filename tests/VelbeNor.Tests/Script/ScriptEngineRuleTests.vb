@@ -163,8 +163,9 @@ Public Class ScriptEngineRuleTests
     Public Sub NewScriptStartsWhileAnotherLoops()
         Dim unit As ScriptProcessingUnit = Nothing
         Dim host As New ScriptHost()
-        Dim looping = Start(host, NewScript(1, S(IfStep, 1), S(ThenStep, 139, ":loop"), S(ThenStep, 29, "tick"), S(ThenStep, 129, ":loop")), unit)
-        Assert.True(WaitFor(Function() looping.ScriptLog.Contains("tick")))
+        Dim looping = Start(host, NewScript(1, S(IfStep, 1), S(ThenStep, 139, ":loop"), S(ThenStep, 101, "@n@", "0", "1", "n"), S(ThenStep, 129, ":loop")), unit,
+                            New Dictionary(Of String, String) From {{"@n@", "0"}})
+        Assert.True(WaitFor(Function() Var(looping, "@n@") <> "0"))
         Dim quick = Start(host, NewScript(2, S(IfStep, 1), S(ThenStep, 29, "quick")), unit)
         Dim started = WaitFor(Function() quick.IsFinished, 5)
         looping.KillInstance = True
