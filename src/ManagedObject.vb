@@ -135,14 +135,14 @@ Public Class ManagedObject
     ''' </summary>
     Private Function GetFieldMapInformationFromProperty(pi As Reflection.PropertyInfo, dataContext As IContext, originalObject As IManagedObject) As IFieldMapInformation
         Dim ret As New FieldMapInformation
-        Dim c As EvvaLinComparerAttribute = Nothing
-        Dim ao As AvailableOptionsAttribute = Nothing
-        c = MyPropertyManager.GetCustomAttribute(Of EvvaLinComparerAttribute)(pi)
-        ao = MyPropertyManager.GetCustomAttribute(Of AvailableOptionsAttribute)(pi)
+        Dim comparerAttribute As EvvaLinComparerAttribute = Nothing
+        Dim optionsAttribute As AvailableOptionsAttribute = Nothing
+        comparerAttribute = MyPropertyManager.GetCustomAttribute(Of EvvaLinComparerAttribute)(pi)
+        optionsAttribute = MyPropertyManager.GetCustomAttribute(Of AvailableOptionsAttribute)(pi)
 
         ' Conform
-        If (c IsNot Nothing) Then
-            For Each comp As EvvaLinComparer.Comparers In c.ComparerArray
+        If (comparerAttribute IsNot Nothing) Then
+            For Each comp As EvvaLinComparer.Comparers In comparerAttribute.ComparerArray
                 ret.ApproriateComparerList.Add(comp)
             Next
         Else
@@ -159,18 +159,18 @@ Public Class ManagedObject
         End If
 
         ' Populate list
-        If (ao IsNot Nothing) Then
-            Select Case ao.MyOptionType
+        If (optionsAttribute IsNot Nothing) Then
+            Select Case optionsAttribute.MyOptionType
                 Case AvailableOptionsAttribute.OptionType.SimpleList, AvailableOptionsAttribute.OptionType.KeyList
-                    For Each op In ao.AvailableOptions
+                    For Each op In optionsAttribute.AvailableOptions
                         ret.AvaialbleOptions.Add(op)
                     Next
                 Case AvailableOptionsAttribute.OptionType.ContextCall
                     If (dataContext IsNot Nothing) Then
-                        Dim contextMethod As Reflection.MethodInfo = dataContext.GetType.GetMethod(ao.ContextRepository)
+                        Dim contextMethod As Reflection.MethodInfo = dataContext.GetType.GetMethod(optionsAttribute.ContextRepository)
                         Dim repository As Object = contextMethod.Invoke(dataContext, Nothing)
                         Dim foundOptions As List(Of KeyValuePair(Of String, String)) =
-                            repository.GetType.GetMethod(ao.FunctionCall).Invoke(repository, Nothing)
+                            repository.GetType.GetMethod(optionsAttribute.FunctionCall).Invoke(repository, Nothing)
                         For Each op In foundOptions
                             ret.AvaialbleOptions.Add(op)
                         Next
@@ -179,7 +179,7 @@ Public Class ManagedObject
             ' LimitToList is only applied when at least one option was found, so an empty option
             ' list never restricts input.
             If (ret.AvaialbleOptions.Count > 0) Then
-                ret.SetLimitedToList(ao.LimitToList)
+                ret.SetLimitedToList(optionsAttribute.LimitToList)
             End If
         End If
 
