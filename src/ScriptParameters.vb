@@ -33,11 +33,10 @@ Public Class ScriptParameters
       ' Stops at the shorter of the limit and the original count. A limit of 5 with 3 originals
       ' fills indices 0 to 2 only.
       If (Me.OriginalParameters.Count > i) Then
-        Dim tmpConvert = si.DoVariableReplacements(Me.OriginalParameters.Item(i))
         ' Adds rather than sets, so ProcessedParameters must start empty for its indices to
         ' match OriginalParameters. Replacement runs once, so a substituted value is kept
         ' as it is.
-        Me.ProcessedParameters.Add(tmpConvert)
+        Me.ProcessedParameters.Add(si.DoVariableReplacements(Me.OriginalParameters.Item(i)))
       End If
     Next
   End Sub
