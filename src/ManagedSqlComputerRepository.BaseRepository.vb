@@ -1082,7 +1082,7 @@ Partial Public Class ManagedSqlComputerRepository
                                                       EvvaLinObjectModelInformation.DataTypeEnum.TypeNumber,
                                                       "",
                                                       "",
-                                                      "(SELECT MIN(inv_memoryslots.speed) FROM inv_memoryslots WHERE inv_memoryslots.computerid = computers.computerid)",
+                                                      "(SELECT MIN(inv_memoryslots.speed) FROM inv_memoryslots WHERE inv_memoryslots.computerid = computers.computerid AND inv_memoryslots.speed <> 0)",
                                                       "Lowest memory stick speed <> 0 in Megahertz",
                                                       "")
 

@@ -619,7 +619,7 @@ Public Class ManagedSqlContext
                 sb.AppendLine(",")
             End If
             firstRun = False
-            sb.Append($"   {dc} as `{sih.DataColumns(dc)}`")
+            sb.Append($"   {dc} as `{sih.DataColumns(dc).Replace("`", "``")}`")
         Next
         sb.AppendLine("")
         sb.AppendLine($"FROM {sih.BaseTableName} ")

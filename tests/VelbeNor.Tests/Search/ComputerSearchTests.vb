@@ -42,6 +42,18 @@ Namespace Search
             either.AddEvvaLinObjectComparisonNode("Computer.Edf." & edf, Op.IsTrue, "")
             either.AddEvvaLinObjectComparisonNode("Computer.EvvaLin.Roles", Op.HasRole, role)
             Assert.Equal({q, r}, Run(target, s))
+
+            ' A role name with a backtick, with all columns: the name is the column's alias.
+            s = NewSearch("Computer.General.Name", marker)
+            s.RootNode.AddEvvaLinObjectComparisonNode("Computer.EvvaLin.Roles", Op.HasRole, "Mail`s").DataKey = role
+            Assert.Equal({r}, Run(target, s))
+
+            ' An empty memory slot (speed 0) does not count as the lowest speed.
+            Insert("Inv_MemorySlots", "ComputerID", q, "Speed", 0)
+            Insert("Inv_MemorySlots", "ComputerID", q, "Speed", 1333)
+            s = NewSearch("Computer.General.Name", marker)
+            s.RootNode.AddEvvaLinObjectComparisonNode("Computer.Hardware.MemorySpeedMin", Op.Equals, "1333")
+            Assert.Equal({q}, Run(target, s))
         End Sub
 
         <Fact>
