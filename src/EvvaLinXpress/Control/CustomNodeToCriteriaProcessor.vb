@@ -169,7 +169,7 @@ Namespace EvvaLinXpress.Control
         ''' <summary>
         ''' Prefixes each reserved character with "@". The list holds only "-".
         ''' </summary>
-        Private Function EscapeChars(ByRef s As String) As String
+        Private Function EscapeChars(ByVal s As String) As String
             Dim ReservedChars As New List(Of String)() From {
                 "-"
             }

@@ -84,6 +84,17 @@ Namespace SearchControlTests
         End Sub
 
         <Fact>
+        Public Sub HasRole_OnAHyphenatedProperty_LeavesTheClausesPropertyAsItWas()
+            Dim clause As New ClauseNode(Nothing) With {.Operation = CType(ClauseTypeEnumHelper.HasRole, DevExpress.Data.Filtering.Helpers.ClauseType),
+                .FirstOperand = New DevExpress.Data.Filtering.OperandProperty("Due-Date")}
+            clause.AdditionalOperands.Add(New DevExpress.Data.Filtering.OperandValue("Mail"))
+            Dim processor As New CustomNodeToCriteriaProcessor
+            Dim first = processor.Visit(clause).ToString()
+            Assert.Equal(first, processor.Visit(clause).ToString())
+            Assert.Equal("Due-Date", clause.FirstOperand.PropertyName)
+        End Sub
+
+        <Fact>
         Public Sub CollectionMatches_ListsTheCatalogsCollections_AndOffersOnlyThatCollectionsFields()
             Dim m = Marker(), c As SearchControl = Nothing
             Dim ntfs = Ui.NewComputer(m & "n", "Windows 10")
