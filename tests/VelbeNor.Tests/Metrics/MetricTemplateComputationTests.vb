@@ -75,6 +75,8 @@ Namespace Metrics
             Assert.Equal({"sleep.11", "sleep.12"}, store.GetMostRecentVirtualRecords().Select(Function(r) r.RecordKey))
             Assert.Equal(12, Om(store, "Process.sleep.12.ThreadCount"))
             Assert.Equal(TimeSpan.FromSeconds(11), Om(store, "Process.sleep.11.TotalProcessorTime"))
+            ' The record holds what its declared Long column stores: the time in ticks.
+            Assert.Equal(Of Object)(TimeSpan.FromSeconds(11).Ticks, store.GetMostRecentVirtualRecords()(0).DataValues("TotalProcessorTime"))
         End Sub
 
         <Fact>

@@ -195,8 +195,8 @@ Namespace Common.Metrics.Templates.ComputerTemplates
                                                             .IsArchived = True})
 
             virtualValues.Add(New MetricVirtualValue() With {.ValueName = COLUMN_NAME_CPU_TIME,
-                                                            .ValueType = IMetricVirtualValue.ValueTypes.Int,
-                                                            .ValueDescription = "CPU processing time used",
+                                                            .ValueType = IMetricVirtualValue.ValueTypes.Long,
+                                                            .ValueDescription = "CPU processing time used, in ticks of 100 nanoseconds",
                                                             .CondenseMethod = IMetricVirtualValue.CondenseMethods.LastValue,
                                                             .IsArchived = True})
 
@@ -399,10 +399,10 @@ Namespace Common.Metrics.Templates.ComputerTemplates
                     vr.DataValues.Add(COLUMN_NAME_PROCESS_WRITE_TRANS_COUNT, collectedData.Item(String.Format("{0}.{1}.WriteTransferCount", targetKey, processID)))
 
                     ' The collected value must be a TimeSpan, or the cast throws and the Catch
-                    ' ends collection. The TimeSpan itself is stored and is later published with
-                    ' ValueTypes.TimeSpan.
+                    ' ends collection. Its ticks are stored, and it is later published as a
+                    ' TimeSpan again with ValueTypes.TimeSpan.
                     Dim cpuTime = CType(collectedData.Item(String.Format("{0}.{1}.TotalProcessorTime", targetKey, processID)), TimeSpan)
-                    vr.DataValues.Add(COLUMN_NAME_CPU_TIME, cpuTime)
+                    vr.DataValues.Add(COLUMN_NAME_CPU_TIME, cpuTime.Ticks)
 
                     vr.DataValues.Add(COLUMN_NAME_PROCESS_HANDLE_COUNT, collectedData.Item(String.Format("{0}.{1}.HandleCount", targetKey, processID)))
 
@@ -491,7 +491,7 @@ Namespace Common.Metrics.Templates.ComputerTemplates
 
                     dataStore.UpdateObjectModelValue(New MetricObjectModelValue() With {.ObjectModelKey = String.Format("{0}.{1}.TotalProcessorTime", METRIC_SHORT_NAME, vr.RecordKey),
                                                  .ValueType = IMetricObjectModelValue.ValueTypes.TimeSpan,
-                                                 .Value = vr.DataValues(COLUMN_NAME_CPU_TIME)})
+                                                 .Value = TimeSpan.FromTicks(CLng(vr.DataValues(COLUMN_NAME_CPU_TIME)))})
 
                     dataStore.UpdateObjectModelValue(New MetricObjectModelValue() With {.ObjectModelKey = String.Format("{0}.{1}.HandleCount", METRIC_SHORT_NAME, vr.RecordKey),
                                                  .ValueType = IMetricObjectModelValue.ValueTypes.Int,
