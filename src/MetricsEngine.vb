@@ -716,7 +716,9 @@ Public Class MetricsEngine
 
             store = GetComputerDataStore(emp.TemplateGuid)
             gatherInstructions = template.GetPeriodicCollectionInstructions(emp.TargetKey, emp.ConfigurationMetdata, store, allGatherResults)
-            allGatherInstructions.AddRange(gatherInstructions)
+            If gatherInstructions IsNot Nothing Then
+                allGatherInstructions.AddRange(gatherInstructions)
+            End If
         Next
         If allGatherInstructions.Count > 0 Then
             allGatherResults = EngineHost.GetComputerInformation(allGatherInstructions)
